@@ -1,0 +1,470 @@
+Option Explicit On
+Imports System.Collections.Generic
+
+''' <summary>
+''' One catalog entry: its fixed description (source layer, field names, layer and geometry codes)
+''' plus statistics gathered per run through ResetStatistics and AddStatistic. The constructor is
+''' private, so instances only come from GetIndicators.
+''' </summary>
+Public Class clsIndicator
+    Private mintCategoryId As Integer
+    Private mintIndicatorId As Integer
+    Private mstrIndicatorName As String
+    Private mintLayerType As Integer
+    Private mintGeometryType As Integer
+    Private mobjFeaturePathInfo As clsFeaturePathInfo
+
+    Private mstrFieldName As String
+    Private mintFieldOrdinalA As Integer
+    Private mintFieldOrdinalB As Integer
+    Private mintFieldOrdinalC As Integer
+    Private mintFieldOrdinalD As Integer
+    Private mstrFields() As String
+    Private mobjTimeSpan As TimeSpan
+    Private mdblMaxValue As Double
+    Private mdblMinValue As Double
+    Private mintCount As Integer
+
+    Private mblnAutoLoad As Boolean
+
+    Private mobjDataValues As Dictionary(Of Integer, Double)
+    Private mobjUniqueValues As List(Of Double)
+
+    ''' <summary>
+    ''' Computed from the recorded unique values, not from mdblMaxValue. Returns 0 when nothing is
+    ''' recorded, and also before ResetStatistics has created the list.
+    ''' </summary>
+    Public ReadOnly Property MaxValue() As Double
+        Get
+            If mobjUniqueValues Is Nothing OrElse mobjUniqueValues.Count = 0 Then
+                Return 0
+            Else
+                Return (From obj In mobjUniqueValues Select obj).Max
+            End If
+        End Get
+    End Property
+    ''' <summary>
+    ''' AddStatistic keeps only positive values, so this is the smallest positive value seen. The
+    ''' only time it returns 0 is when no values are recorded.
+    ''' </summary>
+    Public ReadOnly Property MinValue() As Double
+        Get
+            If mobjUniqueValues Is Nothing OrElse mobjUniqueValues.Count = 0 Then
+                Return 0
+            Else
+                Return (From obj In mobjUniqueValues Select obj).Min
+            End If
+        End Get
+    End Property
+    ''' <summary>
+    ''' The four ordinals are only stored here; nothing in this class reads or fills them.
+    ''' </summary>
+    Public Property FieldOrdinalA() As Integer
+        Get
+            Return mintFieldOrdinalA
+        End Get
+        Set(ByVal value As Integer)
+            mintFieldOrdinalA = value
+        End Set
+    End Property
+    Public Property FieldOrdinalB() As Integer
+        Get
+            Return mintFieldOrdinalB
+        End Get
+        Set(ByVal value As Integer)
+            mintFieldOrdinalB = value
+        End Set
+    End Property
+    Public Property FieldOrdinalC() As Integer
+        Get
+            Return mintFieldOrdinalC
+        End Get
+        Set(ByVal value As Integer)
+            mintFieldOrdinalC = value
+        End Set
+    End Property
+    Public Property FieldOrdinalD() As Integer
+        Get
+            Return mintFieldOrdinalD
+        End Get
+        Set(ByVal value As Integer)
+            mintFieldOrdinalD = value
+        End Set
+    End Property
+    Public ReadOnly Property AutoLoad() As Boolean
+        Get
+            Return mblnAutoLoad
+        End Get
+    End Property
+    Public ReadOnly Property CategoryId() As Integer
+        Get
+            Return mintCategoryId
+        End Get
+    End Property
+    Public ReadOnly Property IndicatorId() As Integer
+        Get
+            Return mintIndicatorId
+        End Get
+    End Property
+    Public ReadOnly Property IndicatorName() As String
+        Get
+            Return mstrIndicatorName
+        End Get
+    End Property
+    ''' <summary>
+    ''' Returns the array itself, so changing an element changes this indicator. It is Nothing when
+    ''' no fields were given.
+    ''' </summary>
+    Public ReadOnly Property Fields() As String()
+        Get
+            Return mstrFields
+        End Get
+    End Property
+    ''' <summary>
+    ''' Joins the field names with ", ". For example, {"Nonatt_mi", "Attain_mi"} gives "Nonatt_mi,
+    ''' Attain_mi". A Nothing array gives "".
+    ''' </summary>
+    Public ReadOnly Property FieldsToString() As String
+        Get
+            Dim strField As String
+            Dim strResult As String = ""
+            If mstrFields Is Nothing Then Return strResult
+
+            For Each strField In mstrFields
+                strResult &= IIf(strResult.Length > 0, ", ", "") & strField
+            Next
+            Return strResult
+        End Get
+    End Property
+    Public ReadOnly Property LayerType() As Integer
+        Get
+            Return mintLayerType
+        End Get
+    End Property
+    Public Property DefaultFeaturePathInfo() As clsFeaturePathInfo
+        Get
+            Return mobjFeaturePathInfo
+        End Get
+        Set(ByVal value As clsFeaturePathInfo)
+            mobjFeaturePathInfo = value
+        End Set
+    End Property
+    Public ReadOnly Property FieldName() As String
+        Get
+            Return mstrFieldName
+        End Get
+    End Property
+    Public ReadOnly Property GeometryType() As Integer
+        Get
+            Return mintGeometryType
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Keyed the same way GetDataValue reads it. Either this setter or ResetStatistics must run
+    ''' before GetDataValue.
+    ''' </summary>
+    Public Property DataValues() As Dictionary(Of Integer, Double)
+        Get
+            Return mobjDataValues
+        End Get
+        Set(ByVal value As Dictionary(Of Integer, Double))
+            mobjDataValues = value
+        End Set
+    End Property
+    Public ReadOnly Property UniqueValues() As List(Of Double)
+        Get
+            Return mobjUniqueValues
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The ByRef arguments are only read. The field array is kept as the same array instance the
+    ''' caller passed.
+    ''' </summary>
+    Private Sub New(ByVal intIndicatorCategory As Integer, ByVal intIndicatorId As Integer, ByRef blnAutoLoad As Boolean, ByRef strIndicatorName As String, ByRef intLayerType As Integer, intGeometryType As Integer, ByRef strFieldName As String, ByRef strFields() As String)
+        mintCategoryId = intIndicatorCategory
+        mintIndicatorId = intIndicatorId
+        mstrIndicatorName = strIndicatorName
+        mblnAutoLoad = blnAutoLoad
+        mintLayerType = intLayerType
+        mintGeometryType = intGeometryType
+        mstrFieldName = strFieldName
+        mstrFields = strFields
+    End Sub
+
+    ''' <summary>
+    ''' Builds new indicator objects on every call, so statistics are never shared between calls.
+    ''' Categories 1 to 4 are filled; any other value returns an empty dictionary. Ids are category
+    ''' × 100 + n and must stay strictly between the category bounds that GetIndicator tests, e.g.
+    ''' 201 to 298 for category 2.
+    ''' </summary>
+    Public Shared Function GetIndicators(ByRef intCategory As Integer) As Dictionary(Of Integer, clsIndicator)
+        Dim objIndicators As New Dictionary(Of Integer, clsIndicator)
+
+        Dim int01Watershed As Integer
+        Dim int02ProjectArea As Integer
+        Dim int03Population As Integer
+        Dim int04Streams As Integer
+        Dim int05CountyBoundaries As Integer
+        Dim int06RoadsLocal As Integer
+        Dim int07RoadsState As Integer
+
+        Dim int01NfipClaimsperSquareMile As Integer
+        Dim int02FemaRiskDeciles As Integer
+        Dim int03AverageAnnualizedFloodLoss As Integer
+        Dim int04PopulationinFloodplain As Integer
+        Dim int05ErosionPotential As Integer
+        Dim int06RepetitiveLossPropertiesperSquareMile As Integer
+        Dim int07SiteSpecificFloodingIssuesPerSqMile As Integer
+
+        Dim int01percentImpervious As Integer
+        Dim int02PopulationDensity As Integer
+        Dim int03PercentofWatershedasWetlands As Integer
+        Dim int04PercentAsHydricSoils As Integer
+        Dim int05PercentofStreamMileswithRiparianBuffer As Integer
+        Dim int06PercentofWatershedwithTreeCover As Integer
+        Dim int07PercentWithCriticalHabitat As Integer
+        Dim int08PercentOfStreamMilesWithHighValueDesignation As Integer
+        Dim int09SiteSpecificWatershedHealthIssuesPerSquareMile As Integer
+        Dim int10PercentageOfTotalAreaConvertedToImperviousCover As Integer
+        Dim int13ActiveDamsPerSquareMile As Integer
+
+        Dim int01EstimatedSedimentLoading As Integer
+        Dim int02EstimatedNitrogenLoading As Integer
+        Dim int03EstimatedPhosphorousLoading As Integer
+        Dim int04PercentofStreamMilesImpaired As Integer
+        Dim int05PercentofStreamMileswithTMDL As Integer
+        Dim int06LegacyDamsPerSquareMile As Integer
+        Dim int07PercentofWatershedwithSSOs As Integer
+        Dim int08SiteSpecificWaterQualityIssues As Integer
+        Dim int09AgriculturalConsiderations1 As Integer
+        Dim int11WaterDegradationSources As Integer
+
+        ' These locals only carry the ids. They must match the constants in the nested Indicators
+        ' classes, or lookups by constant will miss.
+        Select Case intCategory
+
+            Case 1 '01Other
+                int01Watershed = 101
+                int02ProjectArea = 102
+                int03Population = 103
+                int04Streams = 104
+                int05CountyBoundaries = 105
+                int06RoadsLocal = 106
+                int07RoadsState = 107
+
+                ' When the optional arguments are left out, the field name is "" and the field
+                ' list is Nothing. Entry 103 therefore has a field list but no field name.
+                AddNewItemToDictionary(objIndicators, intCategory, int01Watershed, False, 2, 4, "Analysis Area", "Watersheds_ERRI_Small_2009")
+                AddNewItemToDictionary(objIndicators, intCategory, int02ProjectArea, True, 2, 4, "Project Area", "Project_Area_FINAL")
+                AddNewItemToDictionary(objIndicators, intCategory, int03Population, False, 2, 4, "Population", "Census_2010_Blocks", , {"POPULATION"})
+                AddNewItemToDictionary(objIndicators, intCategory, int04Streams, True, 2, 3, "Stream", "Total_streams")
+                AddNewItemToDictionary(objIndicators, intCategory, int05CountyBoundaries, True, 2, 4, "County", "PA_Counties")
+                AddNewItemToDictionary(objIndicators, intCategory, int06RoadsLocal, True, 2, 3, "Local Road", "PA_Roads_Local")
+                AddNewItemToDictionary(objIndicators, intCategory, int07RoadsState, True, 2, 3, "State Road", "PA_Roads_State")
+
+            Case 2 '02Flooding
+                int01NfipClaimsperSquareMile = 201
+                int02FemaRiskDeciles = 202
+                int03AverageAnnualizedFloodLoss = 203
+                int04PopulationinFloodplain = 204
+                int05ErosionPotential = 205
+                int06RepetitiveLossPropertiesperSquareMile = 206
+                int07SiteSpecificFloodingIssuesPerSqMile = 207
+
+                AddNewItemToDictionary(objIndicators, intCategory, int01NfipClaimsperSquareMile, True, 2, 1, "NFIP Claims per Square Mile", "NFIP_Insurance_Claims_2009", "NFIP")
+                AddNewItemToDictionary(objIndicators, intCategory, int02FemaRiskDeciles, True, 2, 4, "FEMA Risk Deciles", "FEMA_Flood_Risk_CensusBlockGroup_Deciles", "RISK", {"DENRISKDEC"})
+                AddNewItemToDictionary(objIndicators, intCategory, int03AverageAnnualizedFloodLoss, True, 2, 4, "Average Annualized Flood Loss per Square Mile", "HAZUS_Total_Annualized_Loss", "ALL", {"TotalLoss"})
+                AddNewItemToDictionary(objIndicators, intCategory, int04PopulationinFloodplain, True, 2, 4, "Percent Population in Floodplain", "Population_in_FEMA_Floodplain_AreaWeighted", "POPFP", {"AREA_POP"})
+                AddNewItemToDictionary(objIndicators, intCategory, int05ErosionPotential, True, 2, 4, "Percent Highly Erodible Land", "Soils_ErodableLand", "EROSION", {"muwathelcl"})
+                AddNewItemToDictionary(objIndicators, intCategory, int06RepetitiveLossPropertiesperSquareMile, True, 2, 1, "Repetitive Loss Properties per Square Mile", "NFIP_RepetativeLoss_2009", "REPLOSS")
+                AddNewItemToDictionary(objIndicators, intCategory, int07SiteSpecificFloodingIssuesPerSqMile, True, 2, 1, "Site Specific Flood Issues per Square Mile", "Site_Specific_Issues_Flooding_Sample", "FLDISS", {"Importance"})
+
+            Case 3 '03WatershedHealth
+                int01percentImpervious = 301
+                int02PopulationDensity = 302
+                int03PercentofWatershedasWetlands = 303
+                int04PercentAsHydricSoils = 304
+                int05PercentofStreamMileswithRiparianBuffer = 305
+                int06PercentofWatershedwithTreeCover = 306
+                int07PercentWithCriticalHabitat = 307
+                int08PercentOfStreamMilesWithHighValueDesignation = 308
+                int09SiteSpecificWatershedHealthIssuesPerSquareMile = 309
+                int10PercentageOfTotalAreaConvertedToImperviousCover = 310
+
+                ' Ids 311 and 312 are not defined. Gaps are harmless because lookups go by
+                ' dictionary key, not position.
+                int13ActiveDamsPerSquareMile = 313
+
+                AddNewItemToDictionary(objIndicators, intCategory, int01percentImpervious, True, 1, 7, "Percent Impervious", "Watershed_Health_Impervious20006", "PCTIMP")
+                AddNewItemToDictionary(objIndicators, intCategory, int02PopulationDensity, True, 2, 4, "Population Density", "Census_2010_Blocks", "POPDENS", {"POPULATION"})
+                AddNewItemToDictionary(objIndicators, intCategory, int03PercentofWatershedasWetlands, True, 2, 4, "Percent Wetlands", "NationalWetlandIndex", "PCTWTLD")
+                AddNewItemToDictionary(objIndicators, intCategory, int04PercentAsHydricSoils, True, 2, 4, "Percent Hydric Soils", "Soils", "PCTHYDC", {"hydricrati"})
+                AddNewItemToDictionary(objIndicators, intCategory, int05PercentofStreamMileswithRiparianBuffer, True, 1, 7, "Riparian Buffer Quality", "Watershed_Health_RiparianBuffer_rblcrank", "RIPBUF")
+                AddNewItemToDictionary(objIndicators, intCategory, int06PercentofWatershedwithTreeCover, True, 1, 7, "Percent Tree Cover", "Watershed_Health_TreeCover", "TREECVR")
+                AddNewItemToDictionary(objIndicators, intCategory, int07PercentWithCriticalHabitat, True, 1, 7, "Critical Habitat Quality", "Watershed_Health_Critical_Habitat_cressg", "CRITHBT")
+                AddNewItemToDictionary(objIndicators, intCategory, int08PercentOfStreamMilesWithHighValueDesignation, True, 2, 3, "Percent of Stream Miles that are HQ/EV", "HighValueStreams_DesignatedUse2010", "HGHVAL", {"MAP_SYMBOL"})
+                AddNewItemToDictionary(objIndicators, intCategory, int09SiteSpecificWatershedHealthIssuesPerSquareMile, True, 2, 1, "Site Specific Watershed Health Issues per Square Mile", "Site_Specific_Issues_WaterQuality_Sample", "HLTHISS", {"importance"})
+                AddNewItemToDictionary(objIndicators, intCategory, int10PercentageOfTotalAreaConvertedToImperviousCover, True, 1, 7, "Percent Increase in Impervious Cover", "Watershed_Health_ImperviousChange2001_2006", "IMPCHGE")
+                AddNewItemToDictionary(objIndicators, intCategory, int13ActiveDamsPerSquareMile, True, 2, 1, "Active Dams per Square Mile", "ActiveDams", "ACTVDAM")
+
+            Case 4 '04WaterQuality
+                int01EstimatedSedimentLoading = 401
+                int02EstimatedNitrogenLoading = 402
+                int03EstimatedPhosphorousLoading = 403
+                int04PercentofStreamMilesImpaired = 404
+                int05PercentofStreamMileswithTMDL = 405
+                int06LegacyDamsPerSquareMile = 406
+                int07PercentofWatershedwithSSOs = 407
+                int08SiteSpecificWaterQualityIssues = 408
+                int09AgriculturalConsiderations1 = 409
+                ' Id 410 is not defined here or in Category04WaterQuality.
+                int11WaterDegradationSources = 411
+
+                AddNewItemToDictionary(objIndicators, intCategory, int01EstimatedSedimentLoading, True, 1, 7, "Estimated Annual Sediment Load per Square Mile", "WaterQuality_Sediment_tonsyr", "SDMENT")
+                AddNewItemToDictionary(objIndicators, intCategory, int02EstimatedNitrogenLoading, True, 1, 7, "Estimated Annual Nitrogen Load per Square Mile", "WaterQuality_Annual_tn", "NITRGN")
+                AddNewItemToDictionary(objIndicators, intCategory, int03EstimatedPhosphorousLoading, True, 1, 7, "Estimated Annual Phosphorous Load per Square Mile", "WaterQuality_Annual_tp", "PHOSPH")
+                AddNewItemToDictionary(objIndicators, intCategory, int04PercentofStreamMilesImpaired, True, 2, 3, "Percent of Stream Miles Impaired", "Total_streams", "IMPRED", {"Nonatt_mi", "Attain_mi"})
+                AddNewItemToDictionary(objIndicators, intCategory, int05PercentofStreamMileswithTMDL, True, 2, 3, "Percent of Stream Miles with TMDL", "TMDL_Streams", "TMDL")
+                AddNewItemToDictionary(objIndicators, intCategory, int06LegacyDamsPerSquareMile, True, 2, 1, "Legacy Dams per Square Mile", "Legacy_Dams", "LEGADAM")
+                AddNewItemToDictionary(objIndicators, intCategory, int07PercentofWatershedwithSSOs, True, 2, 4, "Sanitary Sewer Overflows per  Square Mile", "SSOs_Municipality", "PCT_SSO", {"SUM_COUNT"})
+                AddNewItemToDictionary(objIndicators, intCategory, int08SiteSpecificWaterQualityIssues, True, 2, 1, "Site Specific Water Quality Issues per Square Mile", "Site_Specific_Issues_Watershed_Health_Sample", "WQISSUE", {"importance"})
+                AddNewItemToDictionary(objIndicators, intCategory, int09AgriculturalConsiderations1, True, 2, 4, "Percent Agricultural Land", "Agriculture_DVRPC_Lancast_LU", "PCTAGL", {"LU_Type"})
+                AddNewItemToDictionary(objIndicators, intCategory, int11WaterDegradationSources, True, 2, 1, "Water Degradation Sources per Square Mile", "Water_Resources_2011_07_Degradation_83", "WTRDGRD", {"TYPE"})
+
+        End Select
+
+        Return objIndicators
+    End Function
+
+    ''' <summary>
+    ''' Dictionary.Add throws ArgumentException on a repeated id, so each id may appear only once
+    ''' per category.
+    ''' </summary>
+    Private Shared Sub AddNewItemToDictionary(ByRef dictX As Dictionary(Of Integer, clsIndicator), ByVal intCategoryId As Integer, intIndicatorId As Integer, blnAutoLoad As Boolean, ByRef intLayerType As Integer, intGeometryType As Integer, ByRef strName As String, ByRef strDefaultFeatureName As String, Optional ByRef strFieldName As String = "", Optional ByRef strFields() As String = Nothing)
+        dictX.Add(intIndicatorId, New clsIndicator(intCategoryId, intIndicatorId, blnAutoLoad, strName, intLayerType, intGeometryType, strFieldName, strFields))
+    End Sub
+
+    ''' <summary>
+    ''' Derives the category from the id's hundreds range. Both range ends are exclusive, so the
+    ''' Type00Min and Type99Max constants (100, 199, 200, …) map to -1 and return Nothing. Nothing
+    ''' is also returned when the category or the id is absent. objCategories must not be Nothing.
+    ''' </summary>
+    Public Shared Function GetIndicator(ByRef objCategories As Dictionary(Of Integer, clsCategory), ByRef intIndicatorId As Integer) As clsIndicator
+        Dim objIndicator As clsIndicator = Nothing
+        Dim intCategoryId As Integer = -1
+        If intIndicatorId > 100 And intIndicatorId < 199 Then
+            intCategoryId = 1
+        ElseIf intIndicatorId > 200 And intIndicatorId < 299 Then
+            intCategoryId = 2
+        ElseIf intIndicatorId > 300 And intIndicatorId < 399 Then
+            intCategoryId = 3
+        ElseIf intIndicatorId > 400 And intIndicatorId < 499 Then
+            intCategoryId = 4
+        End If
+        ' AndAlso makes sure the Item calls run only after their ContainsKey checks succeed.
+        If objCategories.ContainsKey(intCategoryId) AndAlso objCategories.Item(intCategoryId).Indicators.ContainsKey(intIndicatorId) Then
+            objIndicator = objCategories.Item(intCategoryId).Indicators.Item(intIndicatorId)
+        End If
+        Return objIndicator
+    End Function
+
+    ''' <summary>
+    ''' Must run before AddStatistic, which needs the unique-value list to exist. Assigning Nothing
+    ''' to the TimeSpan sets it to zero.
+    ''' </summary>
+    Public Sub ResetStatistics()
+        mobjDataValues = New Dictionary(Of Integer, Double)
+        mobjUniqueValues = New List(Of Double)
+        mobjTimeSpan = Nothing
+        mintCount = 0
+    End Sub
+    ''' <summary>
+    ''' The first call replaces the stored duration and later calls add to it. For example, 2 s then
+    ''' 3 s gives 5 s with a count of 2. The count includes every call, but values ≤ 0 and exact
+    ''' repeats are left out of the unique list.
+    ''' </summary>
+    Public Sub AddStatistic(ByRef objTimeSpan As TimeSpan, ByVal dblValue As Double)
+        If mintCount = 0 Then
+            mobjTimeSpan = objTimeSpan
+        Else
+            mobjTimeSpan += objTimeSpan
+        End If
+        mintCount += 1
+        ' Contains scans the whole list, so each call costs time in proportion to the values
+        ' already kept.
+        If dblValue > 0 AndAlso Not mobjUniqueValues.Contains(dblValue) Then mobjUniqueValues.Add(dblValue)
+    End Sub
+
+    ''' <summary>
+    ''' A missing key returns 0, so callers cannot tell an absent watershed from a true zero.
+    ''' </summary>
+    Public Function GetDataValue(intWatershedWorkingOid As Integer) As Double
+        If mobjDataValues.ContainsKey(intWatershedWorkingOid) Then Return mobjDataValues(intWatershedWorkingOid)
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' Named ids matching those built in GetIndicators. Type00Min and Type99Max are only range
+    ''' bounds and never resolve to an indicator.
+    ''' </summary>
+    Public Class Indicators
+        Public Class Category01Other
+
+            Public Const Type00Min As Integer = 100
+            Public Const Type01Watershed As Integer = 101
+            Public Const Type02ProjectArea As Integer = 102
+            Public Const Type03Population As Integer = 103
+            Public Const Type04Streams As Integer = 104
+            Public Const Type05CountyBoundaries As Integer = 105
+            Public Const Type06RoadsLocal As Integer = 106
+            Public Const Type07RoadsState As Integer = 107
+            Public Const Type99Max As Integer = 199
+        End Class
+        Public Class Category02Flooding
+
+            Public Const Type00Min As Integer = 200
+            Public Const Type01NfipClaimsperSquareMile As Integer = 201
+            Public Const Type02FemaRiskDeciles As Integer = 202
+            Public Const Type03AverageAnnualizedFloodLoss As Integer = 203
+            Public Const Type04PopulationinFloodplain As Integer = 204
+            Public Const Type05ErosionPotential As Integer = 205
+            Public Const Type06RepetitiveLossPropertiesperSquareMile As Integer = 206
+            Public Const Type07SiteSpecificFloodingIssuesPerSqMile As Integer = 207
+            Public Const Type99Max As Integer = 299
+
+        End Class
+        Public Class Category03WatershedHealth
+
+            Public Const Type00Min As Integer = 300
+            Public Const Type01PercentImpervious As Integer = 301
+            Public Const Type02PopulationDensity As Integer = 302
+            Public Const Type03PercentofWatershedasWetlands As Integer = 303
+            Public Const Type04PercentAsHydricSoils As Integer = 304
+            Public Const Type05PercentofStreamMileswithRiparianBuffer As Integer = 305
+            Public Const Type06PercentofWatershedwithTreeCover As Integer = 306
+            Public Const Type07PercentWithCriticalHabitat As Integer = 307
+            Public Const Type08PercentOfStreamMilesWithHighValueDesignation As Integer = 308
+            Public Const Type09SiteSpecificWatershedHealthIssuesPerSquareMile As Integer = 309
+            Public Const Type10PercentageOfTotalAreaConvertedToImperviousCover As Integer = 310
+            Public Const Type13ActiveDamsPerSquareMile As Integer = 313
+            Public Const Type99Max As Integer = 399
+        End Class
+        Public Class Category04WaterQuality
+
+            Public Const Type00Min As Integer = 400
+            Public Const Type01EstimatedSedimentLoading As Integer = 401
+            Public Const Type02EstimatedNitrogenLoading As Integer = 402
+            Public Const Type03EstimatedPhosphorousLoading As Integer = 403
+            Public Const Type04PercentofStreamMilesImpaired As Integer = 404
+            Public Const Type05PercentofStreamMileswithTMDL As Integer = 405
+            Public Const Type06LegacyDamsPerSquareMile As Integer = 406
+            Public Const Type07PercentofWatershedwithSSOs As Integer = 407
+            Public Const Type08SiteSpecificWaterQualityIssues As Integer = 408
+            Public Const Type09AgriculturalConsiderations1 As Integer = 409
+            Public Const Type11WaterDegradationSources As Integer = 411
+            Public Const Type99Max As Integer = 499
+        End Class
+    End Class
+End Class
