@@ -400,7 +400,7 @@ Public Class MiraTro
 
     Public Sub Shutdown() Implements ESRI.ArcGIS.esriSystem.IExtension.Shutdown
         If Not (mobjIApplication Is Nothing) Then
-            SetupEvents(mobjIApplication)
+            RemoveEvents()
         End If
         mobjIApplication = Nothing
     End Sub
@@ -486,11 +486,11 @@ Public Class MiraTro
     Public Sub Load(Stream As ESRI.ArcGIS.esriSystem.IVariantStream) Implements ESRI.ArcGIS.esriSystem.IPersistVariant.Load
         Dim strXml As String = Stream.Read
         SettingsFromXml(strXml)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(Stream)
+        clsGeneral.ReleaseComObject(Stream)
     End Sub
     Public Sub Save(Stream As ESRI.ArcGIS.esriSystem.IVariantStream) Implements ESRI.ArcGIS.esriSystem.IPersistVariant.Save
         Stream.Write(SettingsToXml)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(Stream)
+        clsGeneral.ReleaseComObject(Stream)
     End Sub
 
     ''' <summary>

@@ -7,6 +7,13 @@ Imports System.Collections.Generic
 ''' private, so instances only come from GetIndicators.
 ''' </summary>
 Public Class clsIndicator
+    ''' <summary>
+    ''' Values of LayerType: 2 is a feature layer (1 is a raster).
+    ''' </summary>
+    Public Enum enuLayerType
+        Feature = 2
+    End Enum
+
     Private mintCategoryId As Integer
     Private mintIndicatorId As Integer
     Private mstrIndicatorName As String
@@ -191,6 +198,8 @@ Public Class clsIndicator
         mintGeometryType = intGeometryType
         mstrFieldName = strFieldName
         mstrFields = strFields
+        ' An empty path until PopulateDefaultFeatureClasses reads a default dataset for the id.
+        mobjFeaturePathInfo = New clsFeaturePathInfo("")
     End Sub
 
     ''' <summary>

@@ -177,6 +177,8 @@ Partial Public Class frm00Main
 
             End If
         Else
+            ' The settings go to the extension, which keeps them with the document.
+            Call SettingsSave()
             e.Cancel = False
         End If
     End Sub
@@ -184,6 +186,81 @@ Partial Public Class frm00Main
         ' Closing goes through FormClosing, so while processing runs this button works as a cancel
         ' request.
         Me.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Saves the settings and runs the analysis only while the Spatial Analyst licence is held.
+    ''' </summary>
+    Private Sub btnRun_Click(sender As System.Object, e As System.EventArgs) Handles btnRun.Click
+        Call SettingsSave()
+        If GetSpatialAnalystLicense() Then
+            Call RunAnalysis()
+            Call ReleaseSpatialAnalystLicense()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Clips the analysis area into the results location, preprocesses every weighted indicator,
+    ''' scores and stores every watershed and draws the result, logging each step. Errors are shown
+    ''' together at the end.
+    ''' </summary>
+    Private Sub RunAnalysis()
+        Dim aoIWorkspace As IWorkspace
+        Dim aoIFeatureClassWatershed As IFeatureClass
+        Dim aoIFeatureClassWatershedWorking As IFeatureClass
+        Dim objFcInfoWatershed As clsFeaturePathInfo
+        Dim objFcInfoWatershedWorking As clsFeaturePathInfo
+        Dim objErrors As List(Of clsErrorMsg) = Nothing
+        Dim objCategory As clsCategory
+        Dim objIndicator As clsIndicator
+        Dim objDatagrid As DataGridView
+        Dim intFieldOid As Integer
+        Dim dtStart As DateTime = DateTime.Now
+
+        Call EnableForm(False)
+        pbProgress.Value = 0
+        pbProgress.Maximum = 4
+        For Each objDatagrid In mobjGrids
+            pbProgress.Maximum += objDatagrid.RowCount - 1
+        Next
+        pbProgress.Visible = True
+        lblProgress.Visible = True
+
+        aoIWorkspace = clsDbFunctions.GetFileWorkspace(txtGeodatabase.Tag.ToString)
+        objFcInfoWatershedWorking = New clsFeaturePathInfo(txtResultsLocation.Tag.ToString)
+        Call OpenLogDetail()
+        If CheckFields(aoIWorkspace, objErrors) Then
+            For Each objCategory In mobjCategories.Values
+                For Each objIndicator In objCategory.Indicators.Values
+                    objIndicator.ResetStatistics()
+                Next
+            Next
+
+            objFcInfoWatershed = CType(cboFeatureLayerAnalysisArea.SelectedItem, clsComboLayerItem).FcInfoFeature
+            aoIFeatureClassWatershedWorking = GetWorkingWatershedFeatureClass(aoIWorkspace, objFcInfoWatershed, objFcInfoWatershedWorking, mobjCategories, objErrors)
+            If aoIFeatureClassWatershedWorking IsNot Nothing AndAlso Not mblnCancel Then
+                aoIFeatureClassWatershed = GetFeatureClassNew(aoIWorkspace, objFcInfoWatershed, objErrors)
+                intFieldOid = aoIFeatureClassWatershedWorking.FindField("ObjectId_")
+                If PreProcessData(aoIWorkspace, aoIFeatureClassWatershedWorking, 0, aoIFeatureClassWatershedWorking.OIDFieldName, objFcInfoWatershedWorking, _
+                                  aoIFeatureClassWatershed, intFieldOid, objErrors) AndAlso Not mblnCancel Then
+                    Call StoreData(aoIWorkspace, CType(MiraTro.AppHandle.FindExtensionByName("ESRI Object Editor"), ESRI.ArcGIS.Editor.IEditor), _
+                                   aoIFeatureClassWatershed, aoIFeatureClassWatershedWorking, aoIFeatureClassWatershedWorking.FeatureCount(Nothing), intFieldOid)
+                    If Not mblnCancel Then Call RenderAnalysisLayer(aoIWorkspace, objFcInfoWatershedWorking, objErrors)
+                End If
+            End If
+
+            Call WriteIndicatorStatistics()
+            Call WriteLogMsgDetail(True, "Elapsed time: " & FormatTimeSpan(DateTime.Now - dtStart))
+        End If
+        Call CloseLogDetail()
+
+        pbProgress.Visible = False
+        lblProgress.Visible = False
+        Call EnableForm(True)
+        If objErrors IsNot Nothing AndAlso objErrors.Count > 0 Then
+            Call DisplayError("The following errors occurred:", objErrors)
+        End If
+        Call UpdateControlState()
     End Sub
 
 #Region "Settings"
@@ -488,6 +565,42 @@ LayersLoaded:
         clsGeneral.ReleaseComObject(CObj(aoIWorkspace))
         clsGeneral.ReleaseComObject(CObj(objILayer))
         System.Windows.Forms.Cursor.Current = Cursors.Default
+    End Sub
+
+    ''' <summary>
+    ''' Adds the layer of the indicator's default dataset, feature or raster, to the group layer.
+    ''' </summary>
+    Private Sub AddIndicatorLayer(ByRef aoIWorkspace As IWorkspace, ByRef aoIMap As IMap, ByRef aoIGroupLayer As IGroupLayer, _
+                                  ByRef objIndicator As clsIndicator, ByRef objErrors As List(Of clsErrorMsg))
+        Dim objILayer As ILayer
+
+        If objIndicator.LayerType = clsIndicator.enuLayerType.Feature Then
+            objILayer = GetFeatureLayer(aoIWorkspace, objIndicator.DefaultFeaturePathInfo, objErrors)
+        Else
+            objILayer = GetRasterLayer(aoIWorkspace, objIndicator.DefaultFeaturePathInfo, objErrors)
+        End If
+        If objILayer Is Nothing Then
+            Call AddError(objErrors, 1, objIndicator.IndicatorName & ":  Layer " & objIndicator.DefaultFeaturePathInfo.FullPath & " not loaded")
+        Else
+            objILayer.Name = objIndicator.IndicatorName
+            aoIGroupLayer.Add(objILayer)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Adds the feature layer of a listed dataset, such as an analysis area, to the group layer.
+    ''' </summary>
+    Private Sub AddOtherLayer(ByRef aoIWorkspace As IWorkspace, ByRef aoIMap As IMap, ByRef aoIGroupLayer As IGroupLayer, _
+                              ByRef objComboLayerItem As clsComboLayerItem, ByRef objErrors As List(Of clsErrorMsg), ByVal blnVisible As Boolean)
+        Dim objILayer As ILayer = GetFeatureLayer(aoIWorkspace, objComboLayerItem.FcInfoFeature, objErrors)
+
+        If objILayer Is Nothing Then
+            Call AddError(objErrors, 1, objComboLayerItem.Name & ":  Layer " & objComboLayerItem.FullPathDelimited & " not loaded")
+        Else
+            objILayer.Name = objComboLayerItem.Name
+            objILayer.Visible = blnVisible
+            aoIGroupLayer.Add(objILayer)
+        End If
     End Sub
 
     Private Sub ApplyDefaultRendering(ByRef objIWorkspace As IWorkspace, _

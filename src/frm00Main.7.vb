@@ -738,4 +738,14 @@ CleanUp:
 
     End Function
 
+    Private Function GetConversionFactorToFeet1(ByRef aoISpatialReference As ISpatialReference) As Double
+
+        'description: returns the number of source units in one foot, from the linear unit of the spatial reference
+        'arguments: aoISpatialReference - spatial reference of the value to be converted
+        'returns: 0.3048 for metres; dividing a value by it gives feet
+
+        GetConversionFactorToFeet1 = 0.3048 / CType(aoISpatialReference, IProjectedCoordinateSystem).CoordinateUnit.MetersPerUnit
+
+    End Function
+
 End Class

@@ -47,16 +47,34 @@ Partial Public Class frm00Main
         Return objReturn
     End Function
 
+    ''' <summary>
+    ''' Writes a line to the detail log while one is open, after the time when blnWriteTime is set.
+    ''' </summary>
     Private Sub WriteLogMsgDetail(ByVal blnWriteTime As Boolean, ByRef strMsg As String)
+        If mobjTextWriterDetail Is Nothing Then Exit Sub
+        If blnWriteTime Then mobjTextWriterDetail.Write(DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss") & "  ")
+        mobjTextWriterDetail.WriteLine(strMsg)
     End Sub
 
+    ''' <summary>
+    ''' Opens the detail log in the folder that holds the geodatabase, named after the results
+    ''' feature class, e.g. "D:\gis\RESULTS.log" for "D:\gis\dst.gdb\RESULTS".
+    ''' </summary>
     Private Sub OpenLogDetail()
+        Dim objFcInfo As New clsFeaturePathInfo(txtResultsLocation.Tag.ToString)
+        Dim strFolder As String = New clsFeaturePathInfo(objFcInfo.RootPath).RootPath
+
+        mobjTextWriterDetail = New StreamWriter(strFolder & "\" & objFcInfo.FeatureNameNoSuffix & ".log", False)
+        Call WriteLogMsgDetail(True, MiraTro.ApplicationTitle & " analysis of " & objFcInfo.FullPath)
     End Sub
 
     Private Sub WriteLogMsgIndicator(ByRef grdX As DataGridView, ByRef strIndicator As String)
     End Sub
 
     Private Sub CloseLogDetail()
+        If mobjTextWriterDetail Is Nothing Then Exit Sub
+        mobjTextWriterDetail.Close()
+        mobjTextWriterDetail = Nothing
     End Sub
 
     Private Function CheckFields(ByRef aoIWorkspace As IWorkspace, ByRef objErrors As List(Of clsErrorMsg)) As Boolean
