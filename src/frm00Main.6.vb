@@ -582,7 +582,6 @@ LayersLoaded:
         If objILayer Is Nothing Then
             Call AddError(objErrors, 1, objIndicator.IndicatorName & ":  Layer " & objIndicator.DefaultFeaturePathInfo.FullPath & " not loaded")
         Else
-            objILayer.Name = objIndicator.IndicatorName
             aoIGroupLayer.Add(objILayer)
         End If
     End Sub
@@ -597,7 +596,6 @@ LayersLoaded:
         If objILayer Is Nothing Then
             Call AddError(objErrors, 1, objComboLayerItem.Name & ":  Layer " & objComboLayerItem.FullPathDelimited & " not loaded")
         Else
-            objILayer.Name = objComboLayerItem.Name
             objILayer.Visible = blnVisible
             aoIGroupLayer.Add(objILayer)
         End If

@@ -97,6 +97,7 @@ Partial Class frm00Main
         '
         'dgrdFlooding
         '
+        Me.dgrdFlooding.AllowUserToAddRows = False
         Me.dgrdFlooding.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
         Me.dgrdFlooding.Dock = System.Windows.Forms.DockStyle.Fill
         Me.dgrdFlooding.Location = New System.Drawing.Point(3, 3)
@@ -118,6 +119,7 @@ Partial Class frm00Main
         '
         'dgrdWatershedHealth
         '
+        Me.dgrdWatershedHealth.AllowUserToAddRows = False
         Me.dgrdWatershedHealth.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
         Me.dgrdWatershedHealth.Dock = System.Windows.Forms.DockStyle.Fill
         Me.dgrdWatershedHealth.Location = New System.Drawing.Point(3, 3)
@@ -139,6 +141,7 @@ Partial Class frm00Main
         '
         'dgrdWaterQuality
         '
+        Me.dgrdWaterQuality.AllowUserToAddRows = False
         Me.dgrdWaterQuality.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
         Me.dgrdWaterQuality.Dock = System.Windows.Forms.DockStyle.Fill
         Me.dgrdWaterQuality.Location = New System.Drawing.Point(3, 3)

@@ -1,15 +1,156 @@
 Imports System.Reflection
+Imports ArcMap
+Imports nsSellanoDst
 
 ''' <summary>
-''' Shared test helpers: temp folders, a copy of the sample geodatabase, private members of the form,
-''' and a timer that answers the next modal window.
+''' Shared test helpers: temp folders, a copy of the sample geodatabase, the one stand-in ArcMap of the test
+''' process, the form's private members, and a timer that answers modal windows (the stand-in browse window,
+''' message boxes, the result dialog) found in Application.OpenForms.
 ''' </summary>
 Public Module TestHelpers
+
+    Private mobjHost As ArcMapHost
+    Private WithEvents mobjTimer As Timer
+    Private ReadOnly mobjAnswers As New List(Of KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form)))
 
     Public Function NewTempFolder() As String
         Dim strFolder As String = Path.Combine(Path.GetTempPath(), "dst-tests", Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(strFolder)
         Return strFolder
     End Function
+
+    ''' <summary>A fresh copy of stubs/sample/Sample.gdb; returns the copy's .gdb path.</summary>
+    Public Function SampleCopy() As String
+        Dim strSource As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until Directory.Exists(Path.Combine(strSource, "stubs", "sample", "Sample.gdb"))
+            strSource = Path.GetDirectoryName(strSource)
+        Loop
+        strSource = Path.Combine(strSource, "stubs", "sample", "Sample.gdb")
+        Dim strCopy As String = Path.Combine(NewTempFolder(), "Sample.gdb")
+        Directory.CreateDirectory(strCopy)
+        For Each strFile As String In Directory.GetFiles(strSource)
+            File.Copy(strFile, Path.Combine(strCopy, Path.GetFileName(strFile)))
+        Next
+        Return strCopy
+    End Function
+
+    ''' <summary>The stand-in ArcMap of this process: the plug-in registered and started once, as ArcMap
+    ''' starts its extensions once per session.</summary>
+    Public ReadOnly Property Host As ArcMapHost
+        Get
+            If mobjHost Is Nothing Then
+                mobjHost = New ArcMapHost()
+                mobjHost.Register(GetType(MiraTro).Assembly.Location)
+                mobjHost.Start()
+            End If
+            Return mobjHost
+        End Get
+    End Property
+
+    ''' <summary>Closes the host's document (saving it when it has a file) and opens strPath, or a new document.</summary>
+    Public Sub OpenDocument(Optional strPath As String = Nothing)
+        Host.CloseDocument()
+        Host.OpenDocument(strPath)
+    End Sub
+
+    ''' <summary>A new document and the main form shown on it.</summary>
+    Public Function ShowForm() As frm00Main
+        OpenDocument()
+        Dim frm As New frm00Main
+        frm.Show()
+        Application.DoEvents()
+        Return frm
+    End Function
+
+    ''' <summary>Shows the form on a new document and selects a copy of the sample geodatabase through the
+    ''' geodatabase button and the browse window.</summary>
+    Public Function ShowFormWithSample(Optional ByRef strGdb As String = Nothing) As frm00Main
+        Dim frm As frm00Main = ShowForm()
+        strGdb = SampleCopy()
+        AnswerBrowse(strGdb)
+        Control(Of Button)(frm, "btnGeodatabase").PerformClick()
+        Return frm
+    End Function
+
+    ''' <summary>A control of the form by name: the form's own field, else a search of its controls.</summary>
+    Public Function Control(Of T As Control)(objForm As Form, strName As String) As T
+        Dim objProperty As PropertyInfo = objForm.GetType().GetProperty(strName, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+        If objProperty IsNot Nothing Then Return CType(objProperty.GetValue(objForm), T)
+        Return CType(objForm.Controls.Find(strName, True)(0), T)
+    End Function
+
+    Public Function GetField(objX As Object, strName As String) As Object
+        Return objX.GetType().GetField(strName, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(objX)
+    End Function
+
+    Public Function CallPrivate(objX As Object, strName As String, ParamArray objArgs As Object()) As Object
+        Try
+            Return objX.GetType().GetMethod(strName, BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(objX, objArgs)
+        Catch ex As TargetInvocationException
+            Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex.InnerException).Throw()
+            Return Nothing
+        End Try
+    End Function
+
+#Region "Modal windows"
+
+    ''' <summary>Answers the next window that fits, from a timer, while a modal loop runs.</summary>
+    Public Sub Answer(fnFits As Func(Of Form, Boolean), subAction As Action(Of Form))
+        mobjAnswers.Add(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(fnFits, subAction))
+        If mobjTimer Is Nothing Then mobjTimer = New Timer With {.Interval = 50}
+        mobjTimer.Start()
+    End Sub
+
+    Private Sub mobjTimer_Tick(sender As Object, e As EventArgs) Handles mobjTimer.Tick
+        If mobjAnswers.Count = 0 Then mobjTimer.Stop() : Exit Sub
+        Dim objForms As Form() = Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible).ToArray()
+        Dim objNext As KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form)) = mobjAnswers(0)
+        Dim objForm As Form = objForms.LastOrDefault(objNext.Key)
+        If objForm IsNot Nothing Then
+            mobjAnswers.RemoveAt(0)
+            objNext.Value.Invoke(objForm)
+        End If
+    End Sub
+
+    ''' <summary>Types strPath into the stand-in browse window and clicks OK.</summary>
+    Public Sub AnswerBrowse(strPath As String)
+        Answer(Function(f) f.Controls.Find("txtPath", True).Length > 0,
+               Sub(f)
+                   Control(Of TextBox)(f, "txtPath").Text = strPath
+                   Control(Of Button)(f, "btnOK").PerformClick()
+               End Sub)
+    End Sub
+
+    ''' <summary>Clicks the button of the next message box and keeps its text in objTexts.</summary>
+    Public Sub AnswerMessage(objTexts As List(Of String), Optional strButton As String = "OK")
+        Answer(Function(f) f.GetType().Name = "MessageBoxForm",
+               Sub(f)
+                   objTexts.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f)))
+                   f.Controls.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = strButton).PerformClick()
+               End Sub)
+    End Sub
+
+    ''' <summary>Closes the next result dialog and keeps its text in objTexts.</summary>
+    Public Sub AnswerResult(objTexts As List(Of String))
+        Answer(Function(f) TypeOf f Is frmResult,
+               Sub(f)
+                   objTexts.Add(f.Controls.OfType(Of RichTextBox)().First().Text)
+                   f.Close()
+               End Sub)
+    End Sub
+
+    ''' <summary>Lets queued answers run, then checks that none is left.</summary>
+    Public Sub AssertAnswered()
+        Dim dtEnd As DateTime = DateTime.Now.AddSeconds(5)
+        Do While mobjAnswers.Count > 0 AndAlso DateTime.Now < dtEnd
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Dim intLeft As Integer = mobjAnswers.Count
+        mobjAnswers.Clear()
+        Assert.Equal(0, intLeft)
+    End Sub
+
+#End Region
 
 End Module

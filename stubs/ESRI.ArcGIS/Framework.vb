@@ -100,7 +100,7 @@ Namespace ESRI.ArcGIS.ArcMapUI
     Public Class MxDocument
         Implements Framework.IDocument, IMxDocument, IDocumentEvents_Event
 
-        Private ReadOnly mobjMap As New Carto.Map()
+        Private mobjMap As New Carto.Map()
         Private ReadOnly mobjCommandBars As Framework.ICommandBars
 
         Public Event NewDocument As IDocumentEvents_NewDocumentEventHandler Implements IDocumentEvents_Event.NewDocument
@@ -133,11 +133,14 @@ Namespace ESRI.ArcGIS.ArcMapUI
         Public Sub UpdateContents() Implements IMxDocument.UpdateContents
         End Sub
 
+        ' A document opened or begun starts with an empty map: the stand-in document file keeps no layers.
         Public Sub RaiseNewDocument()
+            mobjMap = New Carto.Map()
             RaiseEvent NewDocument()
         End Sub
 
         Public Sub RaiseOpenDocument()
+            mobjMap = New Carto.Map()
             RaiseEvent OpenDocument()
         End Sub
 
