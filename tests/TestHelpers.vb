@@ -72,6 +72,47 @@ Public Module TestHelpers
         Return frm
     End Function
 
+    ''' <summary>The sample selected on one form, then a second form opened on the same document: its lists
+    ''' hold the layers that the first one loaded into the map, as when the user opens the form again.</summary>
+    Public Function ShowFormWithSampleLayers(Optional ByRef strGdb As String = Nothing) As frm00Main
+        Dim frm As frm00Main = ShowFormWithSample(strGdb)
+        AssertAnswered()
+        frm.Close()
+        frm = New frm00Main
+        frm.Show()
+        Application.DoEvents()
+        Return frm
+    End Function
+
+    ''' <summary>Selects the weighting of this name in the Default Weighting list.</summary>
+    Public Sub SelectWeighting(frm As frm00Main, strName As String)
+        Dim cbo As ComboBox = Control(Of ComboBox)(frm, "cboDefaultWeighting")
+        cbo.SelectedIndex = cbo.FindStringExact(strName)
+    End Sub
+
+    ''' <summary>The sample's dataset for each indicator of the "Custom Weighting" (weighting 2).</summary>
+    Public ReadOnly SampleDatasets As New Dictionary(Of Integer, String) From {
+        {201, "NFIP_Insurance_Claims_2009"}, {202, "FEMA_Flood_Risk_CensusBlockGroup_Deciles"}, {205, "Soils_ErodableLand"},
+        {207, "Site_Specific_Issues_Flooding_Sample"}, {301, "Watershed_Health_Impervious20006"}, {302, "Census_2010_Blocks"},
+        {303, "NationalWetlandIndex"}, {305, "Watershed_Health_RiparianBuffer_rblcrank"}, {308, "HighValueStreams_DesignatedUse2010"},
+        {401, "WaterQuality_Sediment_tonsyr"}, {404, "Total_streams"}, {405, "TMDL_Streams"}, {407, "SSOs_Municipality"},
+        {411, "Water_Resources_2011_07_Degradation_83"}}
+
+    ''' <summary>The three indicator grids of the form.</summary>
+    Public Function Grids(frm As frm00Main) As DataGridView()
+        Return {Control(Of DataGridView)(frm, "dgrdFlooding"), Control(Of DataGridView)(frm, "dgrdWaterQuality"), Control(Of DataGridView)(frm, "dgrdWatershedHealth")}
+    End Function
+
+    ''' <summary>Puts the path of each indicator's dataset of objDatasets in its row's Feature Layer cell.</summary>
+    Public Sub SetDatasets(frm As frm00Main, strGdb As String, objDatasets As Dictionary(Of Integer, String))
+        For Each grd As DataGridView In Grids(frm)
+            For intRow As Integer = 0 To grd.RowCount - 2
+                Dim intId As Integer = CInt(grd(1, intRow).Value)
+                If objDatasets.ContainsKey(intId) Then grd(5, intRow).Value = strGdb & "\" & objDatasets(intId)
+            Next
+        Next
+    End Sub
+
     ''' <summary>A control of the form by name: the form's own field, else a search of its controls.</summary>
     Public Function Control(Of T As Control)(objForm As Form, strName As String) As T
         Dim objProperty As PropertyInfo = objForm.GetType().GetProperty(strName, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
