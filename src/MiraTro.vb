@@ -301,7 +301,7 @@ Public Class MiraTro
     Public ReadOnly Property Description() As String _
         Implements ESRI.ArcGIS.esriSystem.IExtensionConfig.Description
         Get
-            Return "Regional Watershed Improvement Decision Support Tool\r\nCopyright � ZALNERIO Technology Corp. 2011\r\nFor Example Agency"
+            Return "Regional Watershed Improvement Decision Support Tool" & vbCrLf & "Copyright © ZALNERIO Technology Corp. 2011" & vbCrLf & "For Example Agency"
         End Get
     End Property
 
@@ -454,11 +454,12 @@ Public Class MiraTro
     End Sub
 
     ''' <summary>
-    ''' After a close the path is empty, the weighting id is -1 (not 1 or 2), and the dictionary
+    ''' After a close the path and the results location are empty, the weighting id is -1 (not 1 or 2), and the dictionary
     ''' is Nothing. The setters recreate the dictionary on their next call.
     ''' </summary>
     Private Shared Sub OnCloseDocument()
         SetGeodatabase("")
+        mstrResultsLocation = ""
         mintDefaultWeightId = -1
         mobjCategorySettings = Nothing
     End Sub
