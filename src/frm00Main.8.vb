@@ -232,16 +232,16 @@ Partial Public Class frm00Main
                     End While
                 End If
                 If objWeights.ContainsKey(2) Then
-                    txtCategoryWeightingFactorFlooding.Text = objWeights.Item(2).ToString
-                    txtCategoryWeightingFactorFlooding1.Text = objWeights.Item(2).ToString
+                    txtCategoryWeightingFactorFlooding.Text = objWeights.Item(2).ToString("N1")
+                    txtCategoryWeightingFactorFlooding1.Text = objWeights.Item(2).ToString("N1")
                 End If
                 If objWeights.ContainsKey(4) Then
-                    txtCategoryWeightingFactorWaterQuality.Text = objWeights.Item(4).ToString
-                    txtCategoryWeightingFactorWaterQuality1.Text = objWeights.Item(4).ToString
+                    txtCategoryWeightingFactorWaterQuality.Text = objWeights.Item(4).ToString("N1")
+                    txtCategoryWeightingFactorWaterQuality1.Text = objWeights.Item(4).ToString("N1")
                 End If
                 If objWeights.ContainsKey(3) Then
-                    txtCategoryWeightingFactorWatershedHealth.Text = objWeights.Item(3).ToString
-                    txtCategoryWeightingFactorWatershedHealth1.Text = objWeights.Item(3).ToString
+                    txtCategoryWeightingFactorWatershedHealth.Text = objWeights.Item(3).ToString("N1")
+                    txtCategoryWeightingFactorWatershedHealth1.Text = objWeights.Item(3).ToString("N1")
                 End If
 
                 objWeights = New Dictionary(Of Integer, Double)

@@ -353,8 +353,8 @@ Partial Public Class frm00Main
     '------------------------------------------------------------------------------------------------------------
     Private Sub DataGridComboboxSelectedItemChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim cbo As ComboBox = CType(sender, ComboBox)
-        ' The editing combo is hosted in the grid's editing panel, so the grid is two parents up.
-        Dim grdX As DataGridView = CType(cbo.Parent.Parent, DataGridView)
+        ' The editing control knows its grid, wherever the grid hosts it.
+        Dim grdX As DataGridView = CType(cbo, DataGridViewComboBoxEditingControl).EditingControlDataGridView
 
         If grdX.CurrentCell.ColumnIndex = 5 Then
             ' Clearing the selection clears the cell instead of keeping the previous layer.
