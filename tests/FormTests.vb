@@ -45,20 +45,8 @@ Public Class FormTests
         Return objWeights
     End Function
 
-    ''' <summary>FullPathDelimited of a list item (the form's private clsComboLayerItem).</summary>
-    Private Shared Function FullPathOf(objItem As Object) As String
-        Return CStr(objItem.GetType().GetProperty("FullPathDelimited").GetValue(objItem))
-    End Function
-
     Private Shared Function GridTotal(grd As DataGridView) As Double
         Return Math.Round(CDbl(grd(3, grd.RowCount - 1).Value), 1)
-    End Function
-
-    Private Shared Function RowOf(grd As DataGridView, intIndicatorId As Integer) As Integer
-        For intRow As Integer = 0 To grd.RowCount - 2
-            If CInt(grd(1, intRow).Value) = intIndicatorId Then Return intRow
-        Next
-        Throw New ArgumentException("No row for indicator " & intIndicatorId)
     End Function
 
     ''' <summary>Begins editing the Feature Layer cell (column 5) of an indicator's row; returns the drop-down.</summary>
@@ -70,17 +58,6 @@ Public Class FormTests
 
     Private Shared Function ItemNames(cbo As ComboBox) As String()
         Return cbo.Items.Cast(Of Object).Select(Function(o) o.ToString()).OrderBy(Function(s) s, StringComparer.Ordinal).ToArray()
-    End Function
-
-    ''' <summary>Types strText into a category weight box and leaves it: its Validating event, then Validated
-    ''' when Validating accepts. Returns whether it was accepted.</summary>
-    Private Shared Function EnterCategoryWeight(frm As frm00Main, strBox As String, strText As String) As Boolean
-        Dim txt As TextBox = Control(Of TextBox)(frm, "txtCategoryWeightingFactor" & strBox)
-        txt.Text = strText
-        Dim e As New CancelEventArgs
-        CallPrivate(txt, "OnValidating", e)
-        If Not e.Cancel Then CallPrivate(txt, "OnValidated", EventArgs.Empty)
-        Return Not e.Cancel
     End Function
 
     ''' <summary>Types strText into the Weight cell of an indicator's row and leaves it: the grid's CellValidating

@@ -1,4 +1,3 @@
-Imports System.ComponentModel
 Imports System.Reflection
 Imports System.Runtime.InteropServices
 Imports ESRI.ArcGIS.ADF.CATIDs
@@ -18,18 +17,6 @@ Public Class HostTests
 
     Private Shared Function Extension() As MiraTro
         Return CType(Host.Application.FindExtensionByName("SELLANO DST"), MiraTro)
-    End Function
-
-    ''' <summary>A property of an item of a private nested class of the form (clsComboLayerItem).</summary>
-    Private Shared Function ItemProperty(objItem As Object, strName As String) As Object
-        Return objItem.GetType().GetProperty(strName).GetValue(objItem)
-    End Function
-
-    Private Shared Function RowOf(grd As DataGridView, intIndicatorId As Integer) As Integer
-        For intRow As Integer = 0 To grd.RowCount - 2
-            If CInt(grd(1, intRow).Value) = intIndicatorId Then Return intRow
-        Next
-        Return -1
     End Function
 
     <Fact>
@@ -109,10 +96,10 @@ Public Class HostTests
                        For Each grd As DataGridView In Grids(CType(f, frm00Main))
                            objGridIds.Add(Enumerable.Range(0, grd.RowCount - 1).Select(Function(i) CInt(grd(1, i).Value)).ToList())
                            objGridTotals.Add(CStr(grd(2, grd.RowCount - 1).Value))
-                           objGridLayers.Add(CType(grd.Columns(5), DataGridViewComboBoxColumn).Items.Cast(Of Object)().Select(Function(o) CStr(ItemProperty(o, "FullPathDelimited"))).ToList())
+                           objGridLayers.Add(CType(grd.Columns(5), DataGridViewComboBoxColumn).Items.Cast(Of Object)().Select(Function(o) FullPathOf(o)).ToList())
                        Next
                        Dim cboArea As ComboBox = Control(Of ComboBox)(f, "cboFeatureLayerAnalysisArea")
-                       objAreas.AddRange(cboArea.Items.Cast(Of Object)().Select(Function(o) CStr(ItemProperty(o, "FullPathDelimited"))))
+                       objAreas.AddRange(cboArea.Items.Cast(Of Object)().Select(Function(o) FullPathOf(o)))
                        strArea = cboArea.Text
                        strTag = CStr(Control(Of TextBox)(f, "txtGeodatabase").Tag)
                        Dim cboWeighting As ComboBox = Control(Of ComboBox)(f, "cboDefaultWeighting")
@@ -153,12 +140,7 @@ Public Class HostTests
         Control(Of Button)(frm, "btnResultsLocation").PerformClick()
         AssertAnswered()
         SelectWeighting(frm, "Custom Weighting")
-        Dim txtFlooding As TextBox = Control(Of TextBox)(frm, "txtCategoryWeightingFactorFlooding")
-        txtFlooding.Text = "45.5"
-        Dim objCancel As New CancelEventArgs
-        CallPrivate(frm, "txtCategoryWeightingFactorFlooding_Validating", txtFlooding, objCancel)
-        Assert.False(objCancel.Cancel)
-        CallPrivate(frm, "txtCategoryWeightingFactorFlooding_Validated", txtFlooding, EventArgs.Empty)
+        Assert.True(EnterCategoryWeight(frm, "Flooding", "45.5"))
         Dim grd As DataGridView = Control(Of DataGridView)(frm, "dgrdFlooding")
         Dim intRow As Integer = RowOf(grd, 201)
         grd(3, intRow).Value = 37.5

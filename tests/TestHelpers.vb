@@ -1,3 +1,4 @@
+Imports System.ComponentModel
 Imports System.Reflection
 Imports ArcMap
 Imports nsSellanoDst
@@ -112,6 +113,29 @@ Public Module TestHelpers
             Next
         Next
     End Sub
+
+    ''' <summary>FullPathDelimited of a list item (the form's private clsComboLayerItem).</summary>
+    Public Function FullPathOf(objItem As Object) As String
+        Return CStr(objItem.GetType().GetProperty("FullPathDelimited").GetValue(objItem))
+    End Function
+
+    Public Function RowOf(grd As DataGridView, intIndicatorId As Integer) As Integer
+        For intRow As Integer = 0 To grd.RowCount - 2
+            If CInt(grd(1, intRow).Value) = intIndicatorId Then Return intRow
+        Next
+        Throw New ArgumentException("No row for indicator " & intIndicatorId)
+    End Function
+
+    ''' <summary>Types strText into a category weight box and leaves it: its Validating event, then Validated
+    ''' when Validating accepts. Returns whether it was accepted.</summary>
+    Public Function EnterCategoryWeight(frm As frm00Main, strBox As String, strText As String) As Boolean
+        Dim txt As TextBox = Control(Of TextBox)(frm, "txtCategoryWeightingFactor" & strBox)
+        txt.Text = strText
+        Dim e As New CancelEventArgs
+        CallPrivate(txt, "OnValidating", e)
+        If Not e.Cancel Then CallPrivate(txt, "OnValidated", EventArgs.Empty)
+        Return Not e.Cancel
+    End Function
 
     ''' <summary>A control of the form by name: the form's own field, else a search of its controls.</summary>
     Public Function Control(Of T As Control)(objForm As Form, strName As String) As T
