@@ -6,7 +6,6 @@ Option Explicit On
 ''' category's result fields sit in the working watershed feature class.
 ''' </summary>
 Public Class clsCategory
-    Private mintCategoryId As Integer
     Private mstrCategoryName As String
     Private mstrFieldName As String
     Private mblnVisible As Boolean
@@ -16,11 +15,6 @@ Public Class clsCategory
     Public Property FieldOrdinalC() As Integer
     Public Property FieldOrdinalD() As Integer
 
-    Public ReadOnly Property CategoryId() As Integer
-        Get
-            Return mintCategoryId
-        End Get
-    End Property
     ''' <summary>
     ''' Names the category's group layer and its dialogs.
     ''' </summary>
@@ -49,7 +43,6 @@ Public Class clsCategory
     End Property
 
     Private Sub New(ByVal intCategoryId As Integer, ByVal strCategoryName As String, ByVal strFieldName As String, ByVal blnVisible As Boolean)
-        mintCategoryId = intCategoryId
         mstrCategoryName = strCategoryName
         mstrFieldName = strFieldName
         mblnVisible = blnVisible

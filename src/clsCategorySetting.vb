@@ -4,7 +4,6 @@ Option Explicit On
 ''' A user's setting for one category: its weight, its default weight and its indicators' settings.
 ''' </summary>
 Public Class clsCategorySetting
-    Private mintCategoryId As Integer
     Private mdblWeight As Double
     Private mdblDefaultWeight As Double
     Private mobjIndicators As New Dictionary(Of Integer, clsIndicatorSetting)
@@ -33,7 +32,6 @@ Public Class clsCategorySetting
         Me.New(intCategoryId, clsDbFunctions.GetDefaultDouble)
     End Sub
     Public Sub New(ByVal intCategoryId As Integer, ByVal dblWeight As Double)
-        mintCategoryId = intCategoryId
         mdblWeight = dblWeight
     End Sub
 
