@@ -24,11 +24,7 @@ Public NotInheritable Class clsCommandMain
 
     Public Sub New()
         MyBase.New()
-        m_category = MiraTro.ApplicationTitle
         m_caption = MiraTro.ApplicationTitle
-        m_name = "nsSellanoDst_clsCommandMain"
-        m_message = "Open the " & MiraTro.ApplicationTitle & " form"
-        m_toolTip = MiraTro.ApplicationTitle
     End Sub
 
     Public Overrides Sub OnCreate(ByVal hook As Object)

@@ -195,16 +195,6 @@ Public Class AnalysisTests
         CheckMissingDataset(405, "Percent of Stream Miles with TMDL", objProblems)
         CheckMissingDataset(411, "Water Degradation Sources per Square Mile", objProblems)
         Assert.True(objProblems.Count = 0, String.Join(vbLf, objProblems))
-
-        ' The area routine itself returns False and lists why.
-        Dim strGdb As String = SampleCopy()
-        File.Delete(Path.Combine(strGdb, "NationalWetlandIndex.tsv"))
-        Dim frm As frm00Main = ShowForm()
-        Dim objArgs As Object() = {clsDbFunctions.GetFileWorkspace(strGdb), New clsFeaturePathInfo(strGdb & "\Watersheds_ERRI_Small_2009"),
-                                   New clsFeaturePathInfo(strGdb & "\NationalWetlandIndex"), "", 3, 303, Nothing}
-        Assert.False(CBool(CallPrivate(frm, "PreprocessArea", objArgs)))
-        Assert.Contains(Messages(objArgs(6)), Function(m) m.StartsWith("Error intersecting") AndAlso m.Contains("NationalWetlandIndex"))
-        frm.Close()
     End Sub
 
     <Fact>

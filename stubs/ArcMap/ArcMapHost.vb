@@ -2,6 +2,7 @@
 Imports System.Reflection
 Imports System.Runtime.InteropServices
 Imports System.Text
+Imports System.Text.RegularExpressions
 Imports ESRI.ArcGIS.ADF.CATIDs
 Imports ESRI.ArcGIS.ArcMapUI
 Imports ESRI.ArcGIS.Carto
@@ -74,8 +75,7 @@ Public Class ArcMapHost
     ''' <summary>Starts the registered extensions, opens the document and creates the commands.</summary>
     Public Sub Start(Optional strDocumentPath As String = Nothing)
         For Each objExtension As IExtension In CreateRegistered(MxExtension.Registered)
-            Dim objInit As Object = Application
-            objExtension.Startup(objInit)
+            objExtension.Startup(Application)
             If TypeOf objExtension Is IExtensionConfig Then CType(objExtension, IExtensionConfig).State = esriExtensionState.esriESEnabled
             Application.Extensions.Add(objExtension)
         Next
@@ -145,46 +145,13 @@ Public Class ArcMapHost
             Function(kv) String.Join(ControlChars.Tab, {kv.Key.ToString("B")}.Concat(kv.Value.Select(AddressOf EncodeItem)))), New UTF8Encoding(False))
     End Sub
 
-    ' An item is a type letter, a colon and its value; in strings \ tab CR LF are written \\ \t \r \n.
+    ' An item is N: (Nothing) or S: and the string, with \ tab CR LF written \\ \t \r \n.
     Private Shared Function EncodeItem(objItem As Object) As String
-        If objItem Is Nothing OrElse TypeOf objItem Is DBNull Then Return "N:"
-        Select Case Type.GetTypeCode(objItem.GetType())
-            Case TypeCode.String
-                Return "S:" & CStr(objItem).Replace("\", "\\").Replace(ControlChars.Tab, "\t").Replace(ControlChars.Cr, "\r").Replace(ControlChars.Lf, "\n")
-            Case TypeCode.Int32 : Return "I:" & CInt(objItem).ToString(Globalization.CultureInfo.InvariantCulture)
-            Case TypeCode.Int64 : Return "L:" & CLng(objItem).ToString(Globalization.CultureInfo.InvariantCulture)
-            Case TypeCode.Double : Return "D:" & CDbl(objItem).ToString("R", Globalization.CultureInfo.InvariantCulture)
-            Case TypeCode.Boolean : Return "B:" & CBool(objItem).ToString()
-        End Select
-        Throw New NotSupportedException("A " & objItem.GetType().Name & " cannot be saved in the document.")
+        If objItem Is Nothing Then Return "N:"
+        Return "S:" & CStr(objItem).Replace("\", "\\").Replace(ControlChars.Tab, "\t").Replace(ControlChars.Cr, "\r").Replace(ControlChars.Lf, "\n")
     End Function
 
     Private Shared Function DecodeItem(strItem As String) As Object
-        Dim strValue As String = strItem.Substring(2)
-        Select Case strItem(0)
-            Case "S"c
-                Dim sb As New StringBuilder()
-                Dim i As Integer = 0
-                While i < strValue.Length
-                    If strValue(i) = "\"c AndAlso i + 1 < strValue.Length Then
-                        i += 1
-                        Select Case strValue(i)
-                            Case "t"c : sb.Append(ControlChars.Tab)
-                            Case "r"c : sb.Append(ControlChars.Cr)
-                            Case "n"c : sb.Append(ControlChars.Lf)
-                            Case Else : sb.Append(strValue(i))
-                        End Select
-                    Else
-                        sb.Append(strValue(i))
-                    End If
-                    i += 1
-                End While
-                Return sb.ToString()
-            Case "I"c : Return Integer.Parse(strValue, Globalization.CultureInfo.InvariantCulture)
-            Case "L"c : Return Long.Parse(strValue, Globalization.CultureInfo.InvariantCulture)
-            Case "D"c : Return Double.Parse(strValue, Globalization.CultureInfo.InvariantCulture)
-            Case "B"c : Return Boolean.Parse(strValue)
-        End Select
-        Return Nothing
+        Return If(strItem(0) = "N"c, Nothing, Regex.Unescape(strItem.Substring(2)))
     End Function
 End Class

@@ -16,7 +16,6 @@ Public Class HostWindow
             pnlCommands.Controls.Add(btnCommand)
         Next
         Controls.Add(pnlCommands)
-        AddHandler HandleCreated, Sub() objHost.Application.hWnd = Handle.ToInt32()
         AddHandler FormClosed, Sub() objHost.Close()
     End Sub
 End Class

@@ -226,7 +226,6 @@ Namespace ESRI.ArcGIS.Carto
         Sub set_Label(index As Integer, label As String)
         Function get_Label(index As Integer) As String
         Sub set_Symbol(index As Integer, symbol As ISymbol)
-        Function get_Symbol(index As Integer) As ISymbol
     End Interface
 
     Public Class ClassBreaksRenderer
@@ -265,14 +264,9 @@ Namespace ESRI.ArcGIS.Carto
             Return mstrLabels(index)
         End Function
 
-        ' The renderer keeps a copy, so the caller may reuse its symbol for the next class.
         Public Sub set_Symbol(index As Integer, symbol As ISymbol) Implements IClassBreaksRenderer.set_Symbol
-            mobjSymbols(index) = CopySymbol(symbol)
+            mobjSymbols(index) = symbol
         End Sub
-
-        Public Function get_Symbol(index As Integer) As ISymbol Implements IClassBreaksRenderer.get_Symbol
-            Return mobjSymbols(index)
-        End Function
     End Class
 
 End Namespace

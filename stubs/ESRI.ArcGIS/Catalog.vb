@@ -1,13 +1,11 @@
 ' Stand-in for ArcObjects (ArcMap is not available here): catalog objects, object filters and the GxDialog (a plain window with a path box, OK and Cancel).
 Imports System.Windows.Forms
 Imports ESRI.ArcGIS.Geodatabase
-Imports ESRI.ArcGIS.DataSourcesGDB
 
 Namespace ESRI.ArcGIS.Catalog
 
     Public Interface IGxObject
         ReadOnly Property FullName As String
-        ReadOnly Property Name As String
         ReadOnly Property Category As String
     End Interface
 
@@ -17,13 +15,10 @@ Namespace ESRI.ArcGIS.Catalog
 
     Public Interface IEnumGxObject
         Function [Next]() As IGxObject
-        Sub Reset()
     End Interface
 
     Public Enum esriDoubleClickResult
         esriDCRDefault = 0
-        esriDCRChooses = 1
-        esriDCRShowsContents = 2
     End Enum
 
     Public Interface IGxObjectFilter
@@ -32,21 +27,19 @@ Namespace ESRI.ArcGIS.Catalog
 
     Friend Class GxObject
         Implements IGxObject
-        Public Sub New(strFullName As String, strName As String, strCategory As String)
+        Public Sub New(strFullName As String, strCategory As String)
             FullName = strFullName
-            Name = strName
             Category = strCategory
         End Sub
         Public ReadOnly Property FullName As String Implements IGxObject.FullName
-        Public ReadOnly Property Name As String Implements IGxObject.Name
         Public ReadOnly Property Category As String Implements IGxObject.Category
     End Class
 
     Friend Class GxDataset
         Inherits GxObject
         Implements IGxDataset
-        Public Sub New(strFullName As String, strName As String, strCategory As String, objDataset As IDataset)
-            MyBase.New(strFullName, strName, strCategory)
+        Public Sub New(strFullName As String, strCategory As String, objDataset As IDataset)
+            MyBase.New(strFullName, strCategory)
             Dataset = objDataset
         End Sub
         Public ReadOnly Property Dataset As IDataset Implements IGxDataset.Dataset
@@ -64,9 +57,6 @@ Namespace ESRI.ArcGIS.Catalog
             mintNext += 1
             Return mobjItems(mintNext - 1)
         End Function
-        Public Sub Reset() Implements IEnumGxObject.Reset
-            mintNext = 0
-        End Sub
     End Class
 
     Friend Module GxObjects
@@ -78,19 +68,9 @@ Namespace ESRI.ArcGIS.Catalog
             Dim strPath As String = strTyped.TrimEnd("\"c, "/"c)
             Dim strFolder As String = Nothing, strName As String = Nothing
             If GdbPaths.SplitDatasetPath(strPath, strFolder, strName) AndAlso IsGdb(strFolder) Then
-                Dim strFile As String = GdbPaths.FindDatasetFile(strPath)
-                If strFile IsNot Nothing Then
-                    Dim objWorkspace As IWorkspace = New FileGDBWorkspaceFactoryClass().OpenFromFile(strFolder, 0)
-                    Dim strFullName As String = strFolder & "\" & strName
-                    Try
-                        If strFile.EndsWith(".asc", StringComparison.OrdinalIgnoreCase) Then
-                            Return New GxDataset(strFullName, strName, "File Geodatabase Raster Dataset", CType(objWorkspace, IRasterWorkspaceEx).OpenRasterDataset(strName))
-                        End If
-                        Return New GxDataset(strFullName, strName, "File Geodatabase Feature Class", CType(objWorkspace, IFeatureWorkspace).OpenFeatureClass(strName))
-                    Catch ex As Exception
-                        ' Not a feature class nor a raster (a plain table): a plain object.
-                    End Try
-                End If
+                Dim objDataset As IDataset = New TsvWorkspace(strFolder).OpenDataset(strName)
+                If TypeOf objDataset Is IRasterDataset Then Return New GxDataset(strFolder & "\" & strName, "File Geodatabase Raster Dataset", objDataset)
+                If TypeOf objDataset Is IFeatureClass Then Return New GxDataset(strFolder & "\" & strName, "File Geodatabase Feature Class", objDataset)
             End If
             Dim strCategory As String = ""
             If IsGdb(strPath) Then
@@ -98,7 +78,7 @@ Namespace ESRI.ArcGIS.Catalog
             ElseIf Directory.Exists(GdbPaths.NormalisePath(strPath)) Then
                 strCategory = "Folder"
             End If
-            Return New GxObject(strPath, strPath.Substring(strPath.LastIndexOfAny({"\"c, "/"c}) + 1), strCategory)
+            Return New GxObject(strPath, strCategory)
         End Function
 
         Private Function IsGdb(strFolder As String) As Boolean

@@ -3,38 +3,30 @@ Imports ESRI.ArcGIS.Geodatabase
 
 Namespace ESRI.ArcGIS.DataSourcesGDB
 
-    Public Class FileGDBWorkspaceFactoryClass
+    Public MustInherit Class TsvWorkspaceFactory
         Implements IWorkspaceFactory
         Public Function OpenFromFile(strFileName As String, hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.OpenFromFile
-            Return WorkspaceOpener.Open(strFileName)
+            If String.IsNullOrEmpty(strFileName) OrElse Not Directory.Exists(GdbPaths.NormalisePath(strFileName)) Then
+                Throw New DirectoryNotFoundException("Workspace not found: " & strFileName)
+            End If
+            Return New TsvWorkspace(strFileName)
         End Function
+    End Class
+
+    Public Class FileGDBWorkspaceFactoryClass
+        Inherits TsvWorkspaceFactory
     End Class
 
     Public Class AccessWorkspaceFactoryClass
-        Implements IWorkspaceFactory
-        Public Function OpenFromFile(strFileName As String, hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.OpenFromFile
-            Return WorkspaceOpener.Open(strFileName)
-        End Function
+        Inherits TsvWorkspaceFactory
     End Class
-
-    Friend Module WorkspaceOpener
-        Friend Function Open(strPath As String) As IWorkspace
-            If String.IsNullOrEmpty(strPath) OrElse Not Directory.Exists(GdbPaths.NormalisePath(strPath)) Then
-                Throw New DirectoryNotFoundException("Workspace not found: " & strPath)
-            End If
-            Return New TsvWorkspace(strPath)
-        End Function
-    End Module
 
 End Namespace
 
 Namespace ESRI.ArcGIS.DataSourcesFile
 
     Public Class ShapefileWorkspaceFactoryClass
-        Implements IWorkspaceFactory
-        Public Function OpenFromFile(strFileName As String, hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.OpenFromFile
-            Return ESRI.ArcGIS.DataSourcesGDB.WorkspaceOpener.Open(strFileName)
-        End Function
+        Inherits DataSourcesGDB.TsvWorkspaceFactory
     End Class
 
 End Namespace

@@ -79,25 +79,6 @@ Namespace ESRI.ArcGIS.Display
         Inherits SimpleFillSymbolClass
     End Class
 
-    Friend Module SymbolCopies
-        ''' <summary>A copy of a stand-in symbol with copies of its colours and outline.</summary>
-        Friend Function CopySymbol(objSymbol As ISymbol) As ISymbol
-            If TypeOf objSymbol Is SimpleFillSymbolClass Then
-                Dim objFill As SimpleFillSymbolClass = objSymbol
-                Return New SimpleFillSymbolClass With {.Style = objFill.Style, .Color = CopyColor(objFill.Color), .Outline = CopySymbol(objFill.Outline)}
-            ElseIf TypeOf objSymbol Is SimpleLineSymbolClass Then
-                Dim objLine As SimpleLineSymbolClass = objSymbol
-                Return New SimpleLineSymbolClass With {.Color = CopyColor(objLine.Color), .Width = objLine.Width}
-            End If
-            Return objSymbol
-        End Function
-
-        Friend Function CopyColor(objColor As IColor) As IColor
-            If objColor Is Nothing Then Return Nothing
-            Return New RgbColorClass With {.RGB = objColor.RGB}
-        End Function
-    End Module
-
     Public Enum esriColorRampAlgorithm
         esriHSVAlgorithm = 0
     End Enum

@@ -12,11 +12,7 @@ Namespace ESRI.ArcGIS.Editor
         Implements IEditor
         Private mstrWorkspacePath As String
 
-        Public Sub New()
-        End Sub
-
         Public Sub StartEditing(objWorkspace As IWorkspace) Implements IEditor.StartEditing
-            If mstrWorkspacePath IsNot Nothing Then Throw New InvalidOperationException("An edit session is already open.")
             mstrWorkspacePath = objWorkspace.PathName
             EditSessions.StartSession(mstrWorkspacePath)
         End Sub

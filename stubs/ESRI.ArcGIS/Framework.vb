@@ -7,7 +7,6 @@ Namespace ESRI.ArcGIS.Framework
         ReadOnly Property Document As IDocument
         ' Object, not IExtension: "ESRI Object Editor" answers the Editor, which is not an IExtension here.
         Function FindExtensionByName(extensionName As String) As Object
-        ReadOnly Property hWnd As Integer
     End Interface
 
     Public Interface IDocument
@@ -36,9 +35,6 @@ Namespace ESRI.ArcGIS.Framework
                 Return mobjDocument
             End Get
         End Property
-
-        ''' <summary>Handle of the host window, 0 while none is shown.</summary>
-        Public Property hWnd As Integer Implements IApplication.hWnd
 
         Public Function FindExtensionByName(extensionName As String) As Object Implements IApplication.FindExtensionByName
             If extensionName = "ESRI Object Editor" Then
@@ -197,8 +193,6 @@ Namespace ESRI.ArcGIS.SystemUI
 
     Public Interface ICommand
         ReadOnly Property Caption As String
-        ReadOnly Property Name As String
-        ReadOnly Property Category As String
         ReadOnly Property Enabled As Boolean
         Sub OnCreate(hook As Object)
         Sub OnClick()
@@ -212,26 +206,10 @@ Namespace ESRI.ArcGIS.ADF.BaseClasses
         Implements SystemUI.ICommand
 
         Protected m_caption As String
-        Protected m_category As String
-        Protected m_name As String
-        Protected m_message As String
-        Protected m_toolTip As String
 
         Public Overridable ReadOnly Property Caption As String Implements SystemUI.ICommand.Caption
             Get
                 Return m_caption
-            End Get
-        End Property
-
-        Public Overridable ReadOnly Property Name As String Implements SystemUI.ICommand.Name
-            Get
-                Return m_name
-            End Get
-        End Property
-
-        Public Overridable ReadOnly Property Category As String Implements SystemUI.ICommand.Category
-            Get
-                Return m_category
             End Get
         End Property
 

@@ -1,5 +1,4 @@
 ' Stand-in for ArcObjects (ArcMap is not available here): tables, feature classes, rows, cursors and raster datasets of the file geodatabase.
-Imports System.Globalization
 Imports ESRI.ArcGIS.Geometry
 Imports NtsGeometry = NetTopologySuite.Geometries.Geometry
 
@@ -58,8 +57,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Property
 
         Public Function FindField(strName As String) As Integer Implements ITable.FindField
-            If strName Is Nothing Then Return -1
-            Return Schema().FindIndex(Function(f) String.Equals(f.Name, strName.Trim(), StringComparison.OrdinalIgnoreCase))
+            Return TsvTable.FieldIndex(Schema(), strName)
         End Function
 
         Public Function Search(objFilter As IQueryFilter, blnRecycling As Boolean) As ICursor Implements ITable.Search
@@ -201,12 +199,6 @@ Namespace ESRI.ArcGIS.Geodatabase
                 Return New Envelope With {.XMin = env.MinX, .YMin = env.MinY, .XMax = env.MaxX, .YMax = env.MaxY}
             End Get
         End Property
-
-        Public ReadOnly Property SpatialReference As ISpatialReference Implements IGeoDataset.SpatialReference
-            Get
-                Return New ProjectedCoordinateSystem(ShapeField().MetresPerUnit)
-            End Get
-        End Property
     End Class
 
     ' A row or feature read by a cursor; Store writes it back.
@@ -229,24 +221,9 @@ Namespace ESRI.ArcGIS.Geodatabase
                 Return v
             End Get
             Set(value As Object)
-                mobjValues(intIndex) = Coerce(value, mlstFields(intIndex))
+                mobjValues(intIndex) = mlstFields(intIndex).Coerce(value)
             End Set
         End Property
-
-        Private Shared Function Coerce(v As Object, f As TsvField) As Object
-            If v Is Nothing OrElse TypeOf v Is DBNull Then Return DBNull.Value
-            If TypeOf v Is String AndAlso f.Type <> "String" AndAlso CStr(v).Trim() = "" Then Return DBNull.Value
-            Select Case f.Type
-                Case "OID", "Integer" : Return CInt(v)
-                Case "Double" : Return CDbl(v)
-                Case "Date" : Return If(TypeOf v Is String, DateTime.Parse(CStr(v), CultureInfo.InvariantCulture), CDate(v))
-                Case "String" : Return Convert.ToString(v, CultureInfo.InvariantCulture)
-                Case Else
-                    If TypeOf v Is NtsShape Then Return DirectCast(v, NtsShape).Geometry
-                    If TypeOf v Is NtsGeometry Then Return v
-                    Throw New ArgumentException("Not a geometry for field " & f.Name)
-            End Select
-        End Function
 
         Public ReadOnly Property OID As Integer Implements IRow.OID
             Get
@@ -318,12 +295,6 @@ Namespace ESRI.ArcGIS.Geodatabase
                     .XMax = g.XllCorner + g.NCols * g.CellSize, .YMax = g.YllCorner + g.NRows * g.CellSize}
             End Get
         End Property
-
-        Public ReadOnly Property SpatialReference As ISpatialReference Implements IGeoDataset.SpatialReference
-            Get
-                Return New ProjectedCoordinateSystem(1.0)
-            End Get
-        End Property
     End Class
 
     Public Class TsvRaster
@@ -334,7 +305,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Sub
         Public ReadOnly Property MeanCellSize As IPnt Implements IRasterProps.MeanCellSize
             Get
-                Return New Pnt With {.X = Grid.CellSize, .Y = Grid.CellSize}
+                Return New Pnt With {.X = Grid.CellSize}
             End Get
         End Property
     End Class

@@ -11,9 +11,7 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Enum
 
     Public Enum esriFieldType
-        esriFieldTypeSmallInteger = 0
         esriFieldTypeInteger = 1
-        esriFieldTypeSingle = 2
         esriFieldTypeDouble = 3
         esriFieldTypeString = 4
         esriFieldTypeDate = 5
@@ -68,7 +66,6 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface IGeoDataset
         ReadOnly Property Extent As IEnvelope
-        ReadOnly Property SpatialReference As ISpatialReference
     End Interface
 
     Public Interface IObjectClass
@@ -95,7 +92,6 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     Public Interface IFields
-        ReadOnly Property FieldCount As Integer
         ReadOnly Property Field(intIndex As Integer) As IField
         Function FindField(strName As String) As Integer
     End Interface

@@ -3,6 +3,7 @@ Imports System.Globalization
 Imports System.Text
 Imports NtsGeometry = NetTopologySuite.Geometries.Geometry
 Imports NetTopologySuite.IO
+Imports ESRI.ArcGIS.Geometry
 
 Namespace ESRI.ArcGIS.Geodatabase
 
@@ -18,6 +19,18 @@ Namespace ESRI.ArcGIS.Geodatabase
                 Return Type = "Point" OrElse Type = "Polyline" OrElse Type = "Polygon"
             End Get
         End Property
+
+        ' A value converted to this field's type (null, or blank text for a non-text field, becomes DBNull).
+        Public Function Coerce(v As Object) As Object
+            If v Is Nothing OrElse TypeOf v Is DBNull OrElse (TypeOf v Is String AndAlso Type <> "String" AndAlso CStr(v).Trim() = "") Then Return DBNull.Value
+            Select Case Type
+                Case "OID", "Integer" : Return CInt(v)
+                Case "Double" : Return CDbl(v)
+                Case "Date" : Return If(TypeOf v Is String, DateTime.Parse(CStr(v), CultureInfo.InvariantCulture), CDate(v))
+                Case "String" : Return Convert.ToString(v, CultureInfo.InvariantCulture)
+                Case Else : Return If(TypeOf v Is NtsShape, DirectCast(v, NtsShape).Geometry, v)
+            End Select
+        End Function
     End Class
 
     Public Class TsvTable
@@ -49,7 +62,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public Shared Function ParseHeader(strLine As String) As List(Of TsvField)
             Dim lst As New List(Of TsvField)
             If String.IsNullOrEmpty(strLine) Then Return lst
-            For Each cell In strLine.TrimStart(ChrW(&HFEFF)).Split(ControlChars.Tab)
+            For Each cell In strLine.Split(ControlChars.Tab)
                 Dim parts = cell.Split(":"c)
                 Dim mpu As Double = 1.0
                 If parts.Length > 2 AndAlso parts(2).Trim() <> "" Then mpu = Double.Parse(parts(2), Inv)
@@ -105,9 +118,14 @@ Namespace ESRI.ArcGIS.Geodatabase
             File.WriteAllText(GdbPaths.NormalisePath(strFile), sb.ToString(), New UTF8Encoding(False))
         End Sub
 
-        Public Function FieldIndex(strName As String) As Integer
+        ' Index of the field named strName (case-insensitive) in lstFields, -1 when absent.
+        Public Shared Function FieldIndex(lstFields As List(Of TsvField), strName As String) As Integer
             If strName Is Nothing Then Return -1
-            Return Fields.FindIndex(Function(f) String.Equals(f.Name, strName.Trim(), StringComparison.OrdinalIgnoreCase))
+            Return lstFields.FindIndex(Function(f) String.Equals(f.Name, strName.Trim(), StringComparison.OrdinalIgnoreCase))
+        End Function
+
+        Public Function FieldIndex(strName As String) As Integer
+            Return FieldIndex(Fields, strName)
         End Function
 
         Public ReadOnly Property ShapeIndex As Integer
@@ -131,82 +149,16 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return m + 1
         End Function
 
-        ' Where clause: comparisons joined by OR / AND (AND binds tighter); `Field op 'text'` or `Field op number`.
+        ' Where clause: `Field = 'text'` (case-sensitive) or `Field = number`, joined by OR; empty matches all.
         Public Function Matches(row As Object(), strWhere As String) As Boolean
             If String.IsNullOrWhiteSpace(strWhere) Then Return True
-            For Each orPart In SplitOutsideQuotes(strWhere, "OR")
-                Dim ok = True
-                For Each cmp In SplitOutsideQuotes(orPart, "AND")
-                    If Not Compare(row, cmp) Then ok = False : Exit For
-                Next
-                If ok Then Return True
+            For Each cmp In strWhere.Split({" OR "}, StringSplitOptions.None)
+                Dim parts = cmp.Split({"="c}, 2)
+                Dim v = row(FieldIndex(parts(0))), lit = parts(1).Trim()
+                If IsDBNull(v) Then Continue For
+                If If(lit.StartsWith("'"), FormatCell(v) = lit.Substring(1, lit.Length - 2).Replace("''", "'"), CDbl(v) = Double.Parse(lit, Inv)) Then Return True
             Next
             Return False
-        End Function
-
-        Private Shared Function SplitOutsideQuotes(s As String, word As String) As List(Of String)
-            Dim res As New List(Of String), start = 0, inQ = False, i = 0
-            While i < s.Length
-                If s(i) = "'"c Then
-                    inQ = Not inQ
-                ElseIf Not inQ AndAlso i + word.Length + 2 <= s.Length AndAlso Char.IsWhiteSpace(s(i)) AndAlso
-                       String.Compare(s, i + 1, word, 0, word.Length, StringComparison.OrdinalIgnoreCase) = 0 AndAlso
-                       Char.IsWhiteSpace(s(i + 1 + word.Length)) Then
-                    res.Add(s.Substring(start, i - start))
-                    i += word.Length + 1 : start = i
-                End If
-                i += 1
-            End While
-            res.Add(s.Substring(start))
-            Return res
-        End Function
-
-        Private Function Compare(row As Object(), cmp As String) As Boolean
-            cmp = cmp.Trim()
-            While cmp.StartsWith("(") AndAlso cmp.EndsWith(")") : cmp = cmp.Substring(1, cmp.Length - 2).Trim() : End While
-            Dim ops = {"<>", ">=", "<=", "=", ">", "<"}
-            Dim pos = -1, op = ""
-            Dim inQ = False
-            For i = 0 To cmp.Length - 1
-                If cmp(i) = "'"c Then inQ = Not inQ
-                If inQ Then Continue For
-                For Each o In ops
-                    If String.CompareOrdinal(cmp, i, o, 0, o.Length) = 0 Then pos = i : op = o : Exit For
-                Next
-                If pos >= 0 Then Exit For
-            Next
-            If pos < 0 Then Throw New ArgumentException("Invalid where clause: " & cmp)
-            Dim name = cmp.Substring(0, pos).Trim().Trim(""""c, "["c, "]"c)
-            Dim lit = cmp.Substring(pos + op.Length).Trim()
-            Dim idx = FieldIndex(name)
-            If idx < 0 Then Throw New ArgumentException("Field not found in where clause: " & name)
-            Dim v = row(idx)
-            Dim c As Integer
-            If lit.StartsWith("'") Then
-                Dim txt = lit.Substring(1, Math.Max(0, lit.Length - 2)).Replace("''", "'")
-                If v Is Nothing OrElse TypeOf v Is DBNull Then Return op = "<>"
-                c = String.Compare(FormatCell(v), txt, StringComparison.OrdinalIgnoreCase)
-            Else
-                If lit.Equals("NULL", StringComparison.OrdinalIgnoreCase) Then Return False
-                If v Is Nothing OrElse TypeOf v Is DBNull Then Return False
-                Dim d As Double
-                If Not Double.TryParse(lit, NumberStyles.Float, Inv, d) Then Throw New ArgumentException("Invalid value in where clause: " & lit)
-                Dim x As Double
-                If TypeOf v Is String Then
-                    If Not Double.TryParse(CStr(v), NumberStyles.Float, Inv, x) Then Return op = "<>"
-                Else
-                    x = Convert.ToDouble(v, Inv)
-                End If
-                c = x.CompareTo(d)
-            End If
-            Select Case op
-                Case "=" : Return c = 0
-                Case "<>" : Return c <> 0
-                Case ">" : Return c > 0
-                Case "<" : Return c < 0
-                Case ">=" : Return c >= 0
-                Case Else : Return c <= 0
-            End Select
         End Function
     End Class
 

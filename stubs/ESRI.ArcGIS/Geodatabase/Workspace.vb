@@ -89,40 +89,28 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Function
     End Class
 
-    ' A coded value domain: one `code<TAB>name` line per value.
+    ' A coded value domain: one `code<TAB>name` line per value (the code is kept as text).
     Public Class TsvCodedValueDomain
         Implements ICodedValueDomain
-        Private ReadOnly mlstCodes As New List(Of Object)
-        Private ReadOnly mlstNames As New List(Of String)
+        Private ReadOnly mlstValues As New List(Of String())
         Public Sub New(strFile As String)
             For Each line In File.ReadAllLines(strFile, Encoding.UTF8)
-                If line.Trim() = "" Then Continue For
-                Dim parts = line.Split(ControlChars.Tab)
-                Dim code = parts(0).Trim().TrimStart(ChrW(&HFEFF))
-                Dim i As Integer, d As Double
-                If Integer.TryParse(code, Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, i) Then
-                    mlstCodes.Add(i)
-                ElseIf Double.TryParse(code, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, d) Then
-                    mlstCodes.Add(d)
-                Else
-                    mlstCodes.Add(code)
-                End If
-                mlstNames.Add(If(parts.Length > 1, parts(1), ""))
+                If line.Trim() <> "" Then mlstValues.Add(line.Split(ControlChars.Tab))
             Next
         End Sub
         Public ReadOnly Property CodeCount As Integer Implements ICodedValueDomain.CodeCount
             Get
-                Return mlstCodes.Count
+                Return mlstValues.Count
             End Get
         End Property
         Public ReadOnly Property Name(intIndex As Integer) As String Implements ICodedValueDomain.Name
             Get
-                Return mlstNames(intIndex)
+                Return If(mlstValues(intIndex).Length > 1, mlstValues(intIndex)(1), "")
             End Get
         End Property
         Public ReadOnly Property Value(intIndex As Integer) As Object Implements ICodedValueDomain.Value
             Get
-                Return mlstCodes(intIndex)
+                Return mlstValues(intIndex)(0)
             End Get
         End Property
     End Class
@@ -135,9 +123,9 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return Path.GetFullPath(GdbPaths.NormalisePath(strPath)).TrimEnd(Path.DirectorySeparatorChar).ToLowerInvariant()
         End Function
 
+        ' A fresh session: any copies still held for the workspace are dropped.
         Public Sub StartSession(strWorkspacePath As String)
-            Dim k = Key(strWorkspacePath)
-            If Not mdicSessions.ContainsKey(k) Then mdicSessions(k) = New Dictionary(Of String, TsvTable)
+            mdicSessions(Key(strWorkspacePath)) = New Dictionary(Of String, TsvTable)
         End Sub
 
         ' Writes (blnSave) or drops the rows stored since StartSession, and closes the session.
@@ -152,10 +140,6 @@ Namespace ESRI.ArcGIS.Geodatabase
                 Next
             End If
         End Sub
-
-        Public Function IsEditing(strWorkspacePath As String) As Boolean
-            Return mdicSessions.ContainsKey(Key(strWorkspacePath))
-        End Function
 
         ' The session's copy of a table file, Nothing when none is held.
         Public Function Pending(strWorkspacePath As String, strFile As String) As TsvTable

@@ -11,7 +11,6 @@ Namespace ESRI.ArcGIS.Geometry
     End Enum
 
     Public Interface IGeometry
-        ReadOnly Property GeometryType As esriGeometryType
     End Interface
 
     Public Interface IArea
@@ -29,16 +28,6 @@ Namespace ESRI.ArcGIS.Geometry
         Public Sub New(objGeometry As NtsGeometry)
             Geometry = objGeometry
         End Sub
-        Public ReadOnly Property GeometryType As esriGeometryType Implements IGeometry.GeometryType
-            Get
-                Select Case Geometry.Dimension
-                    Case NetTopologySuite.Geometries.Dimension.Point : Return esriGeometryType.esriGeometryPoint
-                    Case NetTopologySuite.Geometries.Dimension.Curve : Return esriGeometryType.esriGeometryPolyline
-                    Case NetTopologySuite.Geometries.Dimension.Surface : Return esriGeometryType.esriGeometryPolygon
-                    Case Else : Return esriGeometryType.esriGeometryAny
-                End Select
-            End Get
-        End Property
         Public ReadOnly Property Area As Double Implements IArea.Area
             Get
                 Return Geometry.Area
@@ -68,13 +57,11 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Interface IPnt
         Property X As Double
-        Property Y As Double
     End Interface
 
     Public Class Pnt
         Implements IPnt
         Public Property X As Double Implements IPnt.X
-        Public Property Y As Double Implements IPnt.Y
     End Class
 
     Public Interface ISpatialReference

@@ -67,8 +67,7 @@ Namespace ESRI.ArcGIS.AnalysisTools
             End Get
         End Property
 
-        Private Function Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) As String Implements IGPToolRun.Run
-            Dim outPath = gp.ResolvePath(out_feature_class)
+        Private Sub Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) Implements IGPToolRun.Run
             Dim t = LoadFeatures(gp.ResolvePath(in_features))
             Dim c = LoadFeatures(gp.ResolvePath(clip_features))
             If c.Fields(c.ShapeIndex).Type <> "Polygon" Then Throw New ArgumentException("Clip features must be polygons.")
@@ -84,9 +83,8 @@ Namespace ESRI.ArcGIS.AnalysisTools
                     If r IsNot Nothing Then AddCopy(o, row, r)
                 Next
             End If
-            o.Save(OutputFile(outPath, ".tsv", gp.OverwriteOutput))
-            Return outPath
-        End Function
+            o.Save(OutputFile(gp, out_feature_class, ".tsv"))
+        End Sub
     End Class
 
     Public Class [Select]
@@ -101,16 +99,14 @@ Namespace ESRI.ArcGIS.AnalysisTools
             End Get
         End Property
 
-        Private Function Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) As String Implements IGPToolRun.Run
-            Dim outPath = gp.ResolvePath(out_feature_class)
+        Private Sub Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) Implements IGPToolRun.Run
             Dim t = LoadTable(gp.ResolvePath(in_features))
             Dim o = EmptyCopy(t)
             For Each row In t.Rows
                 If t.Matches(row, Text(where_clause)) Then AddCopy(o, row, Nothing)
             Next
-            o.Save(OutputFile(outPath, ".tsv", gp.OverwriteOutput))
-            Return outPath
-        End Function
+            o.Save(OutputFile(gp, out_feature_class, ".tsv"))
+        End Sub
     End Class
 
     ' ONLY_FID / INPUT: OBJECTID, Shape, FID_<first>, FID_<second>; one row per intersecting pair.
@@ -127,22 +123,17 @@ Namespace ESRI.ArcGIS.AnalysisTools
             End Get
         End Property
 
-        Private Function Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) As String Implements IGPToolRun.Run
-            Dim outPath = gp.ResolvePath(out_feature_class)
+        Private Sub Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) Implements IGPToolRun.Run
             Dim paths = Text(in_features).Split(";"c).Select(Function(p) p.Trim().Trim(""""c).Trim()).Where(Function(p) p <> "").Select(Function(p) gp.ResolvePath(p)).ToList()
             If paths.Count <> 2 Then Throw New ArgumentException("Intersect needs two input feature classes.")
-            Dim ja = Text(join_attributes).ToUpperInvariant(), ot = Text(output_type).ToUpperInvariant()
-            If ja <> "" AndAlso ja <> "ONLY_FID" Then Throw New NotSupportedException("join_attributes " & ja & " is not supported.")
-            If ot <> "" AndAlso ot <> "INPUT" Then Throw New NotSupportedException("output_type " & ot & " is not supported.")
+            RequireOption(join_attributes, "ONLY_FID") : RequireOption(output_type, "INPUT")
             Dim a = LoadFeatures(paths(0)), b = LoadFeatures(paths(1))
             Dim sa = a.ShapeIndex, sb = b.ShapeIndex
             Dim d = Math.Min(Dimension(a.Fields(sa)), Dimension(b.Fields(sb)))
             Dim names As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {"OBJECTID", "Shape"}
-            Dim o As New TsvTable
-            o.Fields.Add(New TsvField("OBJECTID", "OID"))
-            o.Fields.Add(New TsvField("Shape", GeometryType(d), a.Fields(sa).MetresPerUnit))
-            o.Fields.Add(New TsvField(UniqueName(names, "FID_" & DatasetName(paths(0))), "Integer"))
-            o.Fields.Add(New TsvField(UniqueName(names, "FID_" & DatasetName(paths(1))), "Integer"))
+            Dim o = NewTable(New TsvField("Shape", GeometryType(d), a.Fields(sa).MetresPerUnit),
+                             New TsvField(UniqueName(names, "FID_" & DatasetName(paths(0))), "Integer"),
+                             New TsvField(UniqueName(names, "FID_" & DatasetName(paths(1))), "Integer"))
             Dim tree = Index(b)
             For i = 0 To a.Rows.Count - 1
                 Dim ga = Geom(a.Rows(i)(sa))
@@ -155,9 +146,8 @@ Namespace ESRI.ArcGIS.AnalysisTools
                     If r IsNot Nothing Then o.Rows.Add(New Object() {o.Rows.Count + 1, r, RowOid(a, i), RowOid(b, j)})
                 Next
             Next
-            o.Save(OutputFile(outPath, ".tsv", gp.OverwriteOutput))
-            Return outPath
-        End Function
+            o.Save(OutputFile(gp, out_feature_class, ".tsv"))
+        End Sub
     End Class
 
     ' JOIN_ONE_TO_ONE / INTERSECT: one row per target: OBJECTID, Shape, Join_Count, TARGET_FID,
@@ -178,12 +168,8 @@ Namespace ESRI.ArcGIS.AnalysisTools
             End Get
         End Property
 
-        Private Function Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) As String Implements IGPToolRun.Run
-            Dim outPath = gp.ResolvePath(out_feature_class)
-            Dim op = Text(join_operation).ToUpperInvariant(), mo = Text(match_option).ToUpperInvariant()
-            If op <> "" AndAlso op <> "JOIN_ONE_TO_ONE" Then Throw New NotSupportedException("join_operation " & op & " is not supported.")
-            If mo <> "" AndAlso mo <> "INTERSECT" Then Throw New NotSupportedException("match_option " & mo & " is not supported.")
-            Dim radius = Val(Text(search_radius))
+        Private Sub Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) Implements IGPToolRun.Run
+            RequireOption(join_operation, "JOIN_ONE_TO_ONE") : RequireOption(match_option, "INTERSECT")
             Dim t = LoadFeatures(gp.ResolvePath(target_features))
             Dim j = LoadFeatures(gp.ResolvePath(join_features))
 
@@ -196,7 +182,7 @@ Namespace ESRI.ArcGIS.AnalysisTools
                 For Each f In j.Fields
                     If f.IsGeometry OrElse f.Type = "OID" Then Continue For
                     Dim m As New GPFieldMapClass
-                    m.AddInputField(Nothing, GPFieldMappingClass.MakeField(f), -1, -1)
+                    m.AddInputField(Nothing, New Field(f), -1, -1)
                     maps.Add(m)
                 Next
             Else
@@ -205,11 +191,7 @@ Namespace ESRI.ArcGIS.AnalysisTools
 
             Dim names As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {"OBJECTID", "Shape", "Join_Count", "TARGET_FID"}
             Dim st = t.ShapeIndex
-            Dim o As New TsvTable
-            o.Fields.Add(New TsvField("OBJECTID", "OID"))
-            o.Fields.Add(New TsvField("Shape", t.Fields(st).Type, t.Fields(st).MetresPerUnit))
-            o.Fields.Add(New TsvField("Join_Count", "Integer"))
-            o.Fields.Add(New TsvField("TARGET_FID", "Integer"))
+            Dim o = NewTable(New TsvField("Shape", t.Fields(st).Type, t.Fields(st).MetresPerUnit), New TsvField("Join_Count", "Integer"), New TsvField("TARGET_FID", "Integer"))
             Dim targetCols As New List(Of Integer)
             For k = 0 To t.Fields.Count - 1
                 Dim f = t.Fields(k)
@@ -227,7 +209,7 @@ Namespace ESRI.ArcGIS.AnalysisTools
                     cols.Add(c)
                 Next
                 mapCols.Add(cols)
-                o.Fields.Add(New TsvField(UniqueName(names, m.OutputField.Name), GPFieldMappingClass.TsvType(m.OutputField)))
+                o.Fields.Add(New TsvField(UniqueName(names, m.OutputField.Name), Field.ToTsvType(m.OutputField.Type)))
             Next
 
             Dim sj = j.ShapeIndex
@@ -237,11 +219,8 @@ Namespace ESRI.ArcGIS.AnalysisTools
                 Dim matches As New List(Of Integer)
                 If g IsNot Nothing Then
                     Dim prep = PreparedGeometryFactory.Prepare(g)
-                    Dim env = New NG.Envelope(g.EnvelopeInternal)
-                    If radius > 0 Then env.ExpandBy(radius)
-                    For Each k In Candidates(tree, env)
-                        Dim gj = Geom(j.Rows(k)(sj))
-                        If prep.Intersects(gj) OrElse (radius > 0 AndAlso g.IsWithinDistance(gj, radius)) Then matches.Add(k)
+                    For Each k In Candidates(tree, g.EnvelopeInternal)
+                        If prep.Intersects(Geom(j.Rows(k)(sj))) Then matches.Add(k)
                     Next
                 End If
                 Dim row As New List(Of Object) From {i + 1, t.Rows(i)(st), matches.Count, RowOid(t, i)}
@@ -249,13 +228,12 @@ Namespace ESRI.ArcGIS.AnalysisTools
                     row.Add(t.Rows(i)(k))
                 Next
                 For m = 0 To maps.Count - 1
-                    row.Add(ConvertValue(Merge(maps(m).MergeRule, j, matches, mapCols(m)), o.Fields(row.Count).Type))
+                    row.Add(o.Fields(row.Count).Coerce(Merge(maps(m).MergeRule, j, matches, mapCols(m))))
                 Next
                 o.Rows.Add(row.ToArray())
             Next
-            o.Save(OutputFile(outPath, ".tsv", gp.OverwriteOutput))
-            Return outPath
-        End Function
+            o.Save(OutputFile(gp, out_feature_class, ".tsv"))
+        End Sub
 
         ' Sum: the non-null values of every match added (0 when none); First: the first match's value.
         Private Shared Function Merge(rule As esriGPFieldMapMergeRule, j As TsvTable, matches As List(Of Integer), cols As List(Of Integer)) As Object

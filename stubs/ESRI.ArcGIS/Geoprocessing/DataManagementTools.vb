@@ -18,10 +18,9 @@ Namespace ESRI.ArcGIS.DataManagementTools
             End Get
         End Property
 
-        Private Function Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) As String Implements IGPToolRun.Run
+        Private Sub Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) Implements IGPToolRun.Run
             Dim p = gp.ResolvePath(in_table)
             Dim file = FindFile(p, ".tsv")
-            If file Is Nothing Then Throw New FileNotFoundException("Dataset " & p & " does not exist or is not supported.")
             Dim t = TsvTable.Load(file)
             Dim target = t.FieldIndex(Text(Field))
             If target < 0 Then Throw New ArgumentException("Field " & Text(Field) & " does not exist in " & p & ".")
@@ -30,11 +29,10 @@ Namespace ESRI.ArcGIS.DataManagementTools
             Dim source = t.FieldIndex(expr.Substring(1, expr.Length - 2))
             If source < 0 Then Throw New ArgumentException("Field in expression " & expr & " does not exist in " & p & ".")
             For Each row In t.Rows
-                row(target) = ConvertValue(row(source), t.Fields(target).Type)
+                row(target) = t.Fields(target).Coerce(row(source))
             Next
             t.Save(file)
-            Return p
-        End Function
+        End Sub
     End Class
 
     ' Deletes a dataset (data_type "Table": the .tsv, "Raster": the .asc).
@@ -49,18 +47,9 @@ Namespace ESRI.ArcGIS.DataManagementTools
             End Get
         End Property
 
-        Private Function Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) As String Implements IGPToolRun.Run
-            Dim p = gp.ResolvePath(in_data)
-            Dim file As String
-            Select Case Text(data_type).ToUpperInvariant()
-                Case "RASTER", "RASTERDATASET" : file = FindFile(p, ".asc")
-                Case "TABLE", "FEATURECLASS" : file = FindFile(p, ".tsv")
-                Case Else : file = GdbPaths.FindDatasetFile(p)
-            End Select
-            If file Is Nothing Then Throw New FileNotFoundException("Dataset " & p & " does not exist.")
-            IO.File.Delete(file)
-            Return p
-        End Function
+        Private Sub Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) Implements IGPToolRun.Run
+            IO.File.Delete(FindFile(gp.ResolvePath(in_data), If(Text(data_type) = "Raster", ".asc", ".tsv")))
+        End Sub
     End Class
 
 End Namespace

@@ -43,16 +43,11 @@ Namespace ESRI.ArcGIS.Geoprocessing
     Friend Class DETable
         Implements IDETable
         Friend ReadOnly Fields As List(Of TsvField)
-        Private ReadOnly mPath As String
         Friend Sub New(strPath As String)
-            mPath = strPath
-            Fields = GpData.LoadTable(strPath).Fields
+            CatalogPath = strPath
+            Fields = TsvTable.LoadHeader(GpData.FindFile(strPath, ".tsv"))
         End Sub
         Public ReadOnly Property CatalogPath As String Implements IDETable.CatalogPath
-            Get
-                Return mPath
-            End Get
-        End Property
     End Class
 
     Public Interface GPUtilities
@@ -122,7 +117,7 @@ Namespace ESRI.ArcGIS.Geoprocessing
                         Maps.Add(New GPFieldMapClass)
                         k = Maps.Count - 1
                     End If
-                    Maps(k).AddInputField(t, MakeField(f), -1, -1)
+                    Maps(k).AddInputField(t, New Field(f), -1, -1)
                 Next
             Next
         End Sub
@@ -142,29 +137,6 @@ Namespace ESRI.ArcGIS.Geoprocessing
         Public Sub AddFieldMap(fieldMap As IGPFieldMap)
             Maps.Add(fieldMap)
         End Sub
-
-        Friend Shared Function MakeField(f As TsvField) As IField
-            Dim e As IFieldEdit = New ESRI.ArcGIS.Geodatabase.Field
-            e.Name = f.Name
-            Select Case f.Type
-                Case "OID" : e.Type = esriFieldType.esriFieldTypeOID
-                Case "Integer" : e.Type = esriFieldType.esriFieldTypeInteger
-                Case "Double" : e.Type = esriFieldType.esriFieldTypeDouble
-                Case "Date" : e.Type = esriFieldType.esriFieldTypeDate
-                Case Else : e.Type = esriFieldType.esriFieldTypeString
-            End Select
-            Return DirectCast(e, IField)
-        End Function
-
-        ' Stand-in field type for an output field.
-        Friend Shared Function TsvType(f As IField) As String
-            Select Case f.Type
-                Case esriFieldType.esriFieldTypeInteger, esriFieldType.esriFieldTypeSmallInteger, esriFieldType.esriFieldTypeOID : Return "Integer"
-                Case esriFieldType.esriFieldTypeDouble, esriFieldType.esriFieldTypeSingle : Return "Double"
-                Case esriFieldType.esriFieldTypeDate : Return "Date"
-                Case Else : Return "String"
-            End Select
-        End Function
     End Class
 
 End Namespace

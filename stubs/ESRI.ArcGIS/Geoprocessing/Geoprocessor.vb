@@ -32,9 +32,9 @@ Namespace ESRI.ArcGIS.Geoprocessor
             Try
                 Dim tool = TryCast(process, ESRI.ArcGIS.Geoprocessing.IGPToolRun)
                 If tool Is Nothing Then Throw New NotSupportedException("Tool " & process.ToolName & " is not available.")
-                Dim output = tool.Run(Me)
+                tool.Run(Me)
                 mMessages.Add("Succeeded: " & process.ToolName)
-                Return New ESRI.ArcGIS.Geoprocessing.GeoProcessorResult(output)
+                Return New ESRI.ArcGIS.Geoprocessing.GeoProcessorResult()
             Catch ex As Exception
                 mMessages.Add("ERROR: " & ex.Message)
                 mMessages.Add("Failed to execute (" & process.ToolName & ").")
@@ -58,25 +58,15 @@ End Namespace
 Namespace ESRI.ArcGIS.Geoprocessing
 
     Public Interface IGeoProcessorResult
-        ReadOnly Property ReturnValue As Object
     End Interface
 
     Friend Class GeoProcessorResult
         Implements IGeoProcessorResult
-        Private ReadOnly mValue As Object
-        Friend Sub New(value As Object)
-            mValue = value
-        End Sub
-        Public ReadOnly Property ReturnValue As Object Implements IGeoProcessorResult.ReturnValue
-            Get
-                Return mValue
-            End Get
-        End Property
     End Class
 
-    ' What every stand-in tool class does when the geoprocessor runs it; returns the output path.
+    ' What every stand-in tool class does when the geoprocessor runs it.
     Friend Interface IGPToolRun
-        Function Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) As String
+        Sub Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor)
     End Interface
 
     Friend Module GpData
@@ -86,17 +76,16 @@ Namespace ESRI.ArcGIS.Geoprocessing
             Return strPath
         End Function
 
-        ' The dataset's file with the given extension, Nothing when absent.
+        ' The dataset's file with the given extension; throws when there is none.
         Friend Function FindFile(strPath As String, ext As String) As String
             Dim folder As String = Nothing, name As String = Nothing
-            If Not GdbPaths.SplitDatasetPath(strPath, folder, name) Then Return Nothing
-            Return GdbPaths.FindFile(folder, name & ext)
+            Dim f = If(GdbPaths.SplitDatasetPath(strPath, folder, name), GdbPaths.FindFile(folder, name & ext), Nothing)
+            If f Is Nothing Then Throw New FileNotFoundException("Dataset " & strPath & " does not exist or is not supported.")
+            Return f
         End Function
 
         Friend Function LoadTable(strPath As String) As TsvTable
-            Dim f = FindFile(strPath, ".tsv")
-            If f Is Nothing Then Throw New FileNotFoundException("Dataset " & strPath & " does not exist or is not supported.")
-            Return TsvTable.Load(f)
+            Return TsvTable.Load(FindFile(strPath, ".tsv"))
         End Function
 
         Friend Function LoadFeatures(strPath As String) As TsvTable
@@ -106,13 +95,25 @@ Namespace ESRI.ArcGIS.Geoprocessing
         End Function
 
         Friend Function LoadGrid(strPath As String) As AsciiGrid
-            Dim f = FindFile(strPath, ".asc")
-            If f Is Nothing Then Throw New FileNotFoundException("Raster " & strPath & " does not exist or is not supported.")
-            Return AsciiGrid.Load(f)
+            Return AsciiGrid.Load(FindFile(strPath, ".asc"))
         End Function
 
-        ' File to write an output dataset to; an existing one is removed when overwriting is on.
-        Friend Function OutputFile(strPath As String, ext As String, blnOverwrite As Boolean) As String
+        ' A new output table: OBJECTID, then the given fields.
+        Friend Function NewTable(ParamArray fields As TsvField()) As TsvTable
+            Dim o As New TsvTable
+            o.Fields.Add(New TsvField("OBJECTID", "OID"))
+            o.Fields.AddRange(fields)
+            Return o
+        End Function
+
+        ' Refuses an option value other than the one the stand-in does (empty means that one).
+        Friend Sub RequireOption(value As Object, strSupported As String)
+            If Text(value) <> "" AndAlso Not Text(value).Equals(strSupported, StringComparison.OrdinalIgnoreCase) Then Throw New NotSupportedException(Text(value) & " is not supported.")
+        End Sub
+
+        ' File to write the tool's output dataset to; an existing one is removed when overwriting is on.
+        Friend Function OutputFile(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor, value As Object, ext As String) As String
+            Dim strPath = gp.ResolvePath(value)
             Dim folder As String = Nothing, name As String = Nothing
             If Not GdbPaths.SplitDatasetPath(strPath, folder, name) OrElse name = "" Then Throw New ArgumentException("Invalid output path " & strPath & ".")
             folder = GdbPaths.NormalisePath(folder)
@@ -120,7 +121,7 @@ Namespace ESRI.ArcGIS.Geoprocessing
             For Each e In {".tsv", ".asc"}
                 Dim existing = GdbPaths.FindFile(folder, name & e)
                 If existing IsNot Nothing Then
-                    If Not blnOverwrite Then Throw New IOException("Output " & strPath & " already exists.")
+                    If Not gp.OverwriteOutput Then Throw New IOException("Output " & strPath & " already exists.")
                     File.Delete(existing)
                 End If
             Next
@@ -130,18 +131,6 @@ Namespace ESRI.ArcGIS.Geoprocessing
         Friend Function Text(value As Object) As String
             If value Is Nothing OrElse TypeOf value Is DBNull Then Return ""
             Return value.ToString()
-        End Function
-
-        ' A value converted to a stand-in field type (null stays DBNull).
-        Friend Function ConvertValue(value As Object, strType As String) As Object
-            If IsNull(value) Then Return DBNull.Value
-            Select Case strType
-                Case "OID", "Integer" : Return CInt(value)
-                Case "Double" : Return CDbl(value)
-                Case "Date" : Return CDate(value)
-                Case "String" : Return Text(value)
-                Case Else : Return value
-            End Select
         End Function
 
         Friend Function IsNull(value As Object) As Boolean

@@ -24,10 +24,8 @@ Namespace ESRI.ArcGIS.ConversionTools
             End Get
         End Property
 
-        Private Function Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) As String Implements IGPToolRun.Run
-            Dim outPath = gp.ResolvePath(out_rasterdataset)
-            Dim ca = Text(cell_assignment).ToUpperInvariant()
-            If ca <> "" AndAlso ca <> "CELL_CENTER" Then Throw New NotSupportedException("cell_assignment " & ca & " is not supported.")
+        Private Sub Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) Implements IGPToolRun.Run
+            RequireOption(cell_assignment, "CELL_CENTER")
             Dim t = LoadFeatures(gp.ResolvePath(in_features))
             Dim s = t.ShapeIndex
             If t.Fields(s).Type <> "Polygon" Then Throw New ArgumentException("Input features must be polygons.")
@@ -39,7 +37,7 @@ Namespace ESRI.ArcGIS.ConversionTools
             For Each r In polys
                 ext.ExpandToInclude(DirectCast(r(s), NG.Geometry).EnvelopeInternal)
             Next
-            Dim cs = If(Text(cellsize) = "", Math.Min(ext.Width, ext.Height) / 250, CDbl(cellsize))
+            Dim cs = CDbl(cellsize)
             If Not cs > 0 Then Throw New ArgumentException("Invalid cell size.")
 
             Dim g As New AsciiGrid With {.CellSize = cs}
@@ -75,9 +73,8 @@ Namespace ESRI.ArcGIS.ConversionTools
                     If Not filled(row, c) Then g.Values(row, c) = g.NoData
                 Next
             Next
-            g.Save(OutputFile(outPath, ".asc", gp.OverwriteOutput))
-            Return outPath
-        End Function
+            g.Save(OutputFile(gp, out_rasterdataset, ".asc"))
+        End Sub
     End Class
 
     ' One polygon (union of its cell squares) per 4-connected region of equal values; field grid_code.
@@ -94,16 +91,11 @@ Namespace ESRI.ArcGIS.ConversionTools
             End Get
         End Property
 
-        Private Function Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) As String Implements IGPToolRun.Run
-            Dim outPath = gp.ResolvePath(out_polygon_features)
-            Dim rf = Text(raster_field)
-            If rf <> "" AndAlso Not rf.Equals("Value", StringComparison.OrdinalIgnoreCase) Then Throw New ArgumentException("Field " & rf & " does not exist in the raster.")
+        Private Sub Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) Implements IGPToolRun.Run
+            RequireOption(raster_field, "Value")
             Dim g = LoadGrid(gp.ResolvePath(in_raster))
             Dim f As New NG.GeometryFactory()
-            Dim o As New TsvTable
-            o.Fields.Add(New TsvField("OBJECTID", "OID"))
-            o.Fields.Add(New TsvField("Shape", "Polygon"))
-            o.Fields.Add(New TsvField("grid_code", "Integer"))
+            Dim o = NewTable(New TsvField("Shape", "Polygon"), New TsvField("grid_code", "Integer"))
             Dim seen(g.NRows - 1, g.NCols - 1) As Boolean
             Dim cs = g.CellSize
             For r = 0 To g.NRows - 1
@@ -144,9 +136,8 @@ Namespace ESRI.ArcGIS.ConversionTools
                     o.Rows.Add(New Object() {o.Rows.Count + 1, poly, CInt(v)})
                 Next
             Next
-            o.Save(OutputFile(outPath, ".tsv", gp.OverwriteOutput))
-            Return outPath
-        End Function
+            o.Save(OutputFile(gp, out_polygon_features, ".tsv"))
+        End Sub
     End Class
 
 End Namespace
@@ -168,10 +159,8 @@ Namespace ESRI.ArcGIS.SpatialAnalystTools
             End Get
         End Property
 
-        Private Function Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) As String Implements IGPToolRun.Run
-            Dim outPath = gp.ResolvePath(out_table)
-            Dim zf = Text(zone_field)
-            If zf <> "" AndAlso Not zf.Equals("Value", StringComparison.OrdinalIgnoreCase) Then Throw New ArgumentException("Field " & zf & " does not exist in the zone raster.")
+        Private Sub Run(gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor) Implements IGPToolRun.Run
+            RequireOption(zone_field, "Value")
             Dim z = LoadGrid(gp.ResolvePath(in_zone_data))
             Dim v = LoadGrid(gp.ResolvePath(in_value_raster))
             Dim stats As New SortedDictionary(Of Integer, Double())   ' zone -> {count, sum}
@@ -190,18 +179,12 @@ Namespace ESRI.ArcGIS.SpatialAnalystTools
                     st(0) += 1 : st(1) += val
                 Next
             Next
-            Dim o As New TsvTable
-            o.Fields.Add(New TsvField("OBJECTID", "OID"))
-            o.Fields.Add(New TsvField("VALUE", "Integer"))
-            o.Fields.Add(New TsvField("COUNT", "Integer"))
-            o.Fields.Add(New TsvField("MEAN", "Double"))
-            o.Fields.Add(New TsvField("SUM", "Double"))
+            Dim o = NewTable(New TsvField("VALUE", "Integer"), New TsvField("COUNT", "Integer"), New TsvField("MEAN", "Double"), New TsvField("SUM", "Double"))
             For Each kv In stats
                 o.Rows.Add(New Object() {o.Rows.Count + 1, kv.Key, CInt(kv.Value(0)), kv.Value(1) / kv.Value(0), kv.Value(1)})
             Next
-            o.Save(OutputFile(outPath, ".tsv", gp.OverwriteOutput))
-            Return outPath
-        End Function
+            o.Save(OutputFile(gp, out_table, ".tsv"))
+        End Sub
     End Class
 
     ' Only its parameters are kept; the stand-in cannot run it.
