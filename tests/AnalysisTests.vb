@@ -5,7 +5,7 @@ Imports nsSellanoDst
 
 ''' <summary>
 ''' Job 11 (Run the analysis) and the preprocessing and rendering it rests on (issues 5 and 6), on the
-''' sample geodatabase. Expected values are the hand-worked ones of notes/sample-expected.md.
+''' sample geodatabase. Expected values are worked out by hand from the sample.
 ''' </summary>
 Public Class AnalysisTests
 

@@ -6,8 +6,8 @@ Imports ESRI.ArcGIS.Geometry
 Imports nsSellanoDst
 
 ''' <summary>
-''' Jobs 4-10 and 12 of JOBS.md, driven through frm00Main's buttons, lists, text boxes and grids on the
-''' stand-in ArcMap, with a copy of the sample geodatabase (expected values from notes/sample-expected.md).
+''' Jobs 4-10 and 12 (job 5 runs the handler of job 4), driven through frm00Main's buttons, lists, text boxes
+''' and grids on the stand-in ArcMap, with a copy of the sample geodatabase (see README.md).
 ''' </summary>
 Public Class FormTests
 
@@ -99,7 +99,7 @@ Public Class FormTests
             Assert.Equal(strExpected, objIndicator.DefaultFeaturePathInfo.FullPath())
         Next
 
-        ' One group layer per category, in category order, holding its auto-load layers (sample-expected.md section 8).
+        ' One group layer per category, in category order, holding its auto-load layers.
         Assert.Equal({"General Data", "Flooding", "Watershed Health", "Water Quality"},
                      Enumerable.Range(0, Host.Map.LayerCount).Select(Function(i) Host.Map.Layer(i).Name).ToArray())
         Assert.Equal({"Project_Area_FINAL", "Total_streams", "Watersheds_ERRI_Small_2009"}, GroupMembers("General Data").Select(Function(l) l.Name).ToArray())
@@ -182,19 +182,6 @@ Public Class FormTests
         Assert.Contains("One or more files in the geodatabase are set to read-only and must be changed to read-write prior to continuing.", objTexts.Single())
         Assert.Empty(Control(Of ComboBox)(frm, "cboDefaultWeighting").Items)
         Assert.Equal(0, Host.Map.LayerCount)
-        frm.Close()
-    End Sub
-
-    <Fact>
-    Public Sub Job5_LoadDefaultDataLoadsTheLayers()
-        Dim frm As frm00Main = ShowForm()
-        Dim strGdb As String = SampleCopy()
-        AnswerBrowse(strGdb)
-        Control(Of Button)(frm, "btnLoadDefaultLayers").PerformClick()
-        AssertAnswered()
-
-        Assert.Equal(2, Control(Of ComboBox)(frm, "cboDefaultWeighting").Items.Count)
-        Assert.Equal({3, 4, 5, 5}, {"General Data", "Flooding", "Watershed Health", "Water Quality"}.Select(Function(g) GroupMembers(g).Count).ToArray())
         frm.Close()
     End Sub
 

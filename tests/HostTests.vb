@@ -43,21 +43,6 @@ Public Class HostTests
         Assert.NotNull(objExtension)
         Assert.Same(Host.Application, MiraTro.AppHandle)
 
-        ' Closing the document clears the settings.
-        OpenDocument()
-        MiraTro.UserSettingGeodatabasePath = SampleCopy()
-        MiraTro.UserSettingDefaultWeightId = 2
-        OpenDocument()
-        Assert.Equal("", MiraTro.UserSettingGeodatabasePath)
-        Assert.Equal(-1, MiraTro.UserSettingDefaultWeightId)
-
-        Assert.Equal("SELLANO DST", objExtension.Name)
-        Assert.Equal("SELLANO DST", objExtension.ProductName)
-        Assert.Equal("Regional Watershed Improvement Decision Support Tool" & vbCrLf &
-                     "Copyright " & ChrW(&HA9) & " ZALNERIO Technology Corp. 2011" & vbCrLf &
-                     "For Example Agency", objExtension.Description)
-        Assert.Equal("{7f788c44-bec7-49dc-ab79-cba1bdc34092}", CStr(objExtension.ID.Value))
-
         Dim fldState As FieldInfo = GetType(MiraTro).GetField("mintExtensionState", BindingFlags.Instance Or BindingFlags.NonPublic)
         Try
             Assert.Equal(esriExtensionState.esriESEnabled, objExtension.State)

@@ -3,7 +3,7 @@ Imports System.Text
 
 Namespace ESRI.ArcGIS.Geodatabase
 
-    ' A geodatabase folder (see STANDIN.md): .tsv tables and feature classes, .asc rasters, .domain domains.
+    ' A geodatabase folder (see README.md): .tsv tables and feature classes, .asc rasters, .domain domains.
     Public Class TsvWorkspace
         Implements IWorkspace, IWorkspace2, IFeatureWorkspace, IRasterWorkspaceEx, IWorkspaceDomains2
 
