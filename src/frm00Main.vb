@@ -286,14 +286,24 @@ Partial Public Class frm00Main
     ''' a cell value cannot be formatted or parsed.
     ''' </summary>
     Private Sub dgrdFlooding_DataError(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewDataErrorEventArgs) Handles dgrdFlooding.DataError
-
+        DataGridDataError(sender, e)
     End Sub
 
     Private Sub dgrdWaterQuality_DataError(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewDataErrorEventArgs) Handles dgrdWaterQuality.DataError
-
+        DataGridDataError(sender, e)
     End Sub
     Private Sub dgrdWatershedHealth_DataError(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewDataErrorEventArgs) Handles dgrdWatershedHealth.DataError
+        DataGridDataError(sender, e)
+    End Sub
 
+    ''' <summary>
+    ''' A grid that parses an edited weight before CellValidating (Mono's) fails on text that is no
+    ''' number: it is refused with CellValidating's message, and the user stays in the cell.
+    ''' </summary>
+    Private Sub DataGridDataError(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewDataErrorEventArgs)
+        If e.ColumnIndex = 3 AndAlso (e.Context And DataGridViewDataErrorContexts.Commit) <> 0 Then
+            MsgBox("Value must be numeric.", MsgBoxStyle.Exclamation, MiraTro.ApplicationTitle)
+        End If
     End Sub
 
     Private Sub dgrdFlooding_EditingControlShowing(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewEditingControlShowingEventArgs) Handles dgrdFlooding.EditingControlShowing
@@ -371,14 +381,34 @@ Partial Public Class frm00Main
 
 
     Private Sub dgrdFlooding_CellValueChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgrdFlooding.CellValueChanged
-
+        DataGridCellValueChanged(sender, e)
     End Sub
 
     Private Sub dgrdWaterQuality_CellValueChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgrdWaterQuality.CellValueChanged
-
+        DataGridCellValueChanged(sender, e)
     End Sub
     Private Sub dgrdWatershedHealth_CellValueChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgrdWatershedHealth.CellValueChanged
+        DataGridCellValueChanged(sender, e)
+    End Sub
 
+    ''' <summary>
+    ''' A value the user commits. A grid that stores it only after CellValidated (Mono's) has the
+    ''' total worked out again here; one that stores a drop-down's shown name rather than its value
+    ''' has the name turned back into the layer's FullPathDelimited.
+    ''' </summary>
+    Private Sub DataGridCellValueChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
+        Dim grdX As DataGridView = CType(sender, DataGridView)
+
+        If grdX.IsCurrentCellInEditMode Then
+            If e.ColumnIndex = 5 Then
+                Dim objItem As frm00Main.clsComboLayerItem = CType(CType(grdX.EditingControl, ComboBox).SelectedItem, frm00Main.clsComboLayerItem)
+                If objItem IsNot Nothing AndAlso objItem.Name.Equals(grdX.CurrentCell.Value) Then
+                    grdX.CurrentCell.Value = objItem.FullPathDelimited
+                End If
+            Else
+                DataGridCellValidated(sender, e)
+            End If
+        End If
     End Sub
 
     Private Sub dgrdFlooding_CellValidating(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellValidatingEventArgs) Handles dgrdFlooding.CellValidating
@@ -406,7 +436,7 @@ Partial Public Class frm00Main
                     MsgBox("Value must be numeric.", MsgBoxStyle.Exclamation, MiraTro.ApplicationTitle)
                     e.Cancel = True
 
-                ElseIf e.FormattedValue.IndexOf("-") > -1 Then
+                ElseIf e.FormattedValue.ToString().IndexOf("-") > -1 Then
                     MsgBox("Value must be a positive value.", MsgBoxStyle.Exclamation, MiraTro.ApplicationTitle)
                     e.Cancel = True
                 End If

@@ -60,17 +60,17 @@ Public Class FormTests
         Return cbo.Items.Cast(Of Object).Select(Function(o) o.ToString()).OrderBy(Function(s) s, StringComparer.Ordinal).ToArray()
     End Function
 
-    ''' <summary>Types strText into the Weight cell of an indicator's row and leaves it: the grid's CellValidating
-    ''' event, then the value stored and CellValidated when accepted. Returns whether it was accepted.</summary>
+    ''' <summary>Types strText into the Weight cell of an indicator's row and leaves it, as a user does: the cell
+    ''' made current, edited through its editing control, the edit ended. A refused value is given up with Escape
+    ''' (CancelEdit). Returns whether it was accepted.</summary>
     Private Shared Function EnterGridWeight(grd As DataGridView, intIndicatorId As Integer, strText As String) As Boolean
-        Dim intRow As Integer = RowOf(grd, intIndicatorId)
-        Dim e As DataGridViewCellValidatingEventArgs = CType(Activator.CreateInstance(GetType(DataGridViewCellValidatingEventArgs),
-            BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public, Nothing, New Object() {3, intRow, strText}, Nothing), DataGridViewCellValidatingEventArgs)
-        CallPrivate(grd, "OnCellValidating", e)
-        If e.Cancel Then Return False
-        grd(3, intRow).Value = strText
-        CallPrivate(grd, "OnCellValidated", New DataGridViewCellEventArgs(3, intRow))
-        Return True
+        grd.CurrentCell = grd(3, RowOf(grd, intIndicatorId))
+        Assert.True(grd.BeginEdit(True))
+        grd.EditingControl.Text = strText
+        If grd.EndEdit() Then Return True
+        grd.CancelEdit()
+        grd.EndEdit()
+        Return False
     End Function
 
 #End Region
@@ -368,8 +368,8 @@ Public Class FormTests
         cbo = BeginLayerEdit(grd, 201)
         Assert.Equal({"NFIP_Insurance_Claims_2009", "Site_Specific_Issues_Flooding_Sample", "Water_Resources_2011_07_Degradation_83"}, ItemNames(cbo))
         cbo.SelectedIndex = cbo.FindStringExact("Site_Specific_Issues_Flooding_Sample")
+        Assert.True(grd.EndEdit())
         Assert.Equal(strGdb & "\Site_Specific_Issues_Flooding_Sample", grd(5, RowOf(grd, 201)).Value)
-        grd.EndEdit()
         frm.Close()
     End Sub
 
