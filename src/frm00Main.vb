@@ -399,7 +399,7 @@ Partial Public Class frm00Main
     Private Sub DataGridCellValueChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
         Dim grdX As DataGridView = CType(sender, DataGridView)
 
-        If grdX.IsCurrentCellInEditMode Then
+        If grdX.IsCurrentCellInEditMode AndAlso grdX.CurrentCell.ColumnIndex = e.ColumnIndex Then
             If e.ColumnIndex = 5 Then
                 Dim objItem As frm00Main.clsComboLayerItem = CType(CType(grdX.EditingControl, ComboBox).SelectedItem, frm00Main.clsComboLayerItem)
                 If objItem IsNot Nothing AndAlso objItem.Name.Equals(grdX.CurrentCell.Value) Then
