@@ -314,7 +314,7 @@ Public Class clsIndicator
                 AddNewItemToDictionary(objIndicators, intCategory, int06PercentofWatershedwithTreeCover, True, 1, 7, "Percent Tree Cover", "Watershed_Health_TreeCover", "TREECVR")
                 AddNewItemToDictionary(objIndicators, intCategory, int07PercentWithCriticalHabitat, True, 1, 7, "Critical Habitat Quality", "Watershed_Health_Critical_Habitat_cressg", "CRITHBT")
                 AddNewItemToDictionary(objIndicators, intCategory, int08PercentOfStreamMilesWithHighValueDesignation, True, 2, 3, "Percent of Stream Miles that are HQ/EV", "HighValueStreams_DesignatedUse2010", "HGHVAL", {"MAP_SYMBOL"})
-                AddNewItemToDictionary(objIndicators, intCategory, int09SiteSpecificWatershedHealthIssuesPerSquareMile, True, 2, 1, "Site Specific Watershed Health Issues per Square Mile", "Site_Specific_Issues_WaterQuality_Sample", "HLTHISS", {"importance"})
+                AddNewItemToDictionary(objIndicators, intCategory, int09SiteSpecificWatershedHealthIssuesPerSquareMile, True, 2, 1, "Site Specific Watershed Health Issues per Square Mile", "Site_Specific_Issues_Watershed_Health_Sample", "HLTHISS", {"importance"})
                 AddNewItemToDictionary(objIndicators, intCategory, int10PercentageOfTotalAreaConvertedToImperviousCover, True, 1, 7, "Percent Increase in Impervious Cover", "Watershed_Health_ImperviousChange2001_2006", "IMPCHGE")
                 AddNewItemToDictionary(objIndicators, intCategory, int13ActiveDamsPerSquareMile, True, 2, 1, "Active Dams per Square Mile", "ActiveDams", "ACTVDAM")
 
@@ -338,7 +338,7 @@ Public Class clsIndicator
                 AddNewItemToDictionary(objIndicators, intCategory, int05PercentofStreamMileswithTMDL, True, 2, 3, "Percent of Stream Miles with TMDL", "TMDL_Streams", "TMDL")
                 AddNewItemToDictionary(objIndicators, intCategory, int06LegacyDamsPerSquareMile, True, 2, 1, "Legacy Dams per Square Mile", "Legacy_Dams", "LEGADAM")
                 AddNewItemToDictionary(objIndicators, intCategory, int07PercentofWatershedwithSSOs, True, 2, 4, "Sanitary Sewer Overflows per  Square Mile", "SSOs_Municipality", "PCT_SSO", {"SUM_COUNT"})
-                AddNewItemToDictionary(objIndicators, intCategory, int08SiteSpecificWaterQualityIssues, True, 2, 1, "Site Specific Water Quality Issues per Square Mile", "Site_Specific_Issues_Watershed_Health_Sample", "WQISSUE", {"importance"})
+                AddNewItemToDictionary(objIndicators, intCategory, int08SiteSpecificWaterQualityIssues, True, 2, 1, "Site Specific Water Quality Issues per Square Mile", "Site_Specific_Issues_WaterQuality_Sample", "WQISSUE", {"importance"})
                 AddNewItemToDictionary(objIndicators, intCategory, int09AgriculturalConsiderations1, True, 2, 4, "Percent Agricultural Land", "Agriculture_DVRPC_Lancast_LU", "PCTAGL", {"LU_Type"})
                 AddNewItemToDictionary(objIndicators, intCategory, int11WaterDegradationSources, True, 2, 1, "Water Degradation Sources per Square Mile", "Water_Resources_2011_07_Degradation_83", "WTRDGRD", {"TYPE"})
 

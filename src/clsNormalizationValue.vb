@@ -29,44 +29,46 @@ Public Class clsNormalizationValue
 
         mobjNormalizationValues = New Dictionary(Of Integer, SortedList(Of Double, Double))
 
-        objIEnumDatasets = objIWorkspace.Datasets(ESRI.ArcGIS.Geodatabase.esriDatasetType.esriDTTable)
-        If objIEnumDatasets IsNot Nothing Then
-            Call objIEnumDatasets.Reset()
-            objIDataset = objIEnumDatasets.Next()
-            Do Until objIDataset Is Nothing
-                ' The name match ignores case. Only the first matching table is read, because Exit
-                ' Do ends the scan.
-                If String.Compare(objIDataset.Name, "Normalization", True) = 0 Then
-                    objITable = objIDataset
-                    intIndicatorIdOrdinal = objITable.Fields.FindField("IndicatorId")
-                    intLowerLimitOrdinal = objITable.Fields.FindField("LowerLimit")
-                    intScoreOrdinal = objITable.Fields.FindField("Score")
-                    ' A Nothing filter returns every row.
-                    objICursor = objITable.Search(Nothing, False)
-
-                    objIRow = objICursor.NextRow()
-                    Do Until objIRow Is Nothing
-                        ' CInt and CDbl throw on a null cell, so every row needs all three values.
-                        intIndicatorIdSource = CInt(objIRow.Value(intIndicatorIdOrdinal))
-                        dblLowerLimit = CDbl(objIRow.Value(intLowerLimitOrdinal))
-                        dblScore = CDbl(objIRow.Value(intScoreOrdinal))
-                        If Not mobjNormalizationValues.ContainsKey(intIndicatorIdSource) Then mobjNormalizationValues.Add(intIndicatorIdSource, New SortedList(Of Double, Double))
-                        ' When two rows share a lower limit for the same indicator, the row read
-                        ' first wins.
-                        If Not mobjNormalizationValues.Item(intIndicatorIdSource).ContainsKey(dblLowerLimit) Then mobjNormalizationValues.Item(intIndicatorIdSource).Add(dblLowerLimit, dblScore)
-                        objIRow = objICursor.NextRow()
-                    Loop
-                    Exit Do
-                End If
+        Try
+            objIEnumDatasets = objIWorkspace.Datasets(ESRI.ArcGIS.Geodatabase.esriDatasetType.esriDTTable)
+            If objIEnumDatasets IsNot Nothing Then
+                Call objIEnumDatasets.Reset()
                 objIDataset = objIEnumDatasets.Next()
-            Loop
-        End If
+                Do Until objIDataset Is Nothing
+                    ' The name match ignores case. Only the first matching table is read, because Exit
+                    ' Do ends the scan.
+                    If String.Compare(objIDataset.Name, "Normalization", True) = 0 Then
+                        objITable = objIDataset
+                        intIndicatorIdOrdinal = objITable.Fields.FindField("IndicatorId")
+                        intLowerLimitOrdinal = objITable.Fields.FindField("LowerLimit")
+                        intScoreOrdinal = objITable.Fields.FindField("Score")
+                        ' A Nothing filter returns every row.
+                        objICursor = objITable.Search(Nothing, False)
 
-        clsGeneral.ReleaseComObject(objIDataset)
-        clsGeneral.ReleaseComObject(objIEnumDatasets)
-        clsGeneral.ReleaseComObject(objITable)
-        clsGeneral.ReleaseComObject(objICursor)
-        clsGeneral.ReleaseComObject(objIRow)
+                        objIRow = objICursor.NextRow()
+                        Do Until objIRow Is Nothing
+                            ' CInt and CDbl throw on a null cell, so every row needs all three values.
+                            intIndicatorIdSource = CInt(objIRow.Value(intIndicatorIdOrdinal))
+                            dblLowerLimit = CDbl(objIRow.Value(intLowerLimitOrdinal))
+                            dblScore = CDbl(objIRow.Value(intScoreOrdinal))
+                            If Not mobjNormalizationValues.ContainsKey(intIndicatorIdSource) Then mobjNormalizationValues.Add(intIndicatorIdSource, New SortedList(Of Double, Double))
+                            ' When two rows share a lower limit for the same indicator, the row read
+                            ' first wins.
+                            If Not mobjNormalizationValues.Item(intIndicatorIdSource).ContainsKey(dblLowerLimit) Then mobjNormalizationValues.Item(intIndicatorIdSource).Add(dblLowerLimit, dblScore)
+                            objIRow = objICursor.NextRow()
+                        Loop
+                        Exit Do
+                    End If
+                    objIDataset = objIEnumDatasets.Next()
+                Loop
+            End If
+        Finally
+            clsGeneral.ReleaseComObject(objIDataset)
+            clsGeneral.ReleaseComObject(objIEnumDatasets)
+            clsGeneral.ReleaseComObject(objITable)
+            clsGeneral.ReleaseComObject(objICursor)
+            clsGeneral.ReleaseComObject(objIRow)
+        End Try
     End Sub
 
 

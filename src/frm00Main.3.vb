@@ -381,6 +381,8 @@ ExitFunction:
             WriteLogMsgDetail(True, "    Date Load:  " & objFcInfo1.FullPathDefaultWorkspace(aoIWorkspace))
             System.Windows.Forms.Application.DoEvents()
 
+            Call clsGeneral.ReleaseComObject(objFeatureCursor)
+            Call clsGeneral.ReleaseComObject(objFClass)
             objFClass = GetFeatureClassNew(aoIWorkspace, objFcInfo1, objErrors)
             objFeatureCursor = objFClass.Search(Nothing, True)
 
@@ -515,6 +517,8 @@ ExitFunction:
             WriteLogMsgDetail(True, "    Date Load:  " & objFcInfo1.FullPathDefaultWorkspace(aoIWorkspace))
             System.Windows.Forms.Application.DoEvents()
 
+            Call clsGeneral.ReleaseComObject(objFeatureCursor)
+            Call clsGeneral.ReleaseComObject(objFClass)
             objFClass = GetFeatureClassNew(aoIWorkspace, objFcInfo1, objErrors)
             objFeatureCursor = objFClass.Search(Nothing, True)
 

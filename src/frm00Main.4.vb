@@ -101,6 +101,8 @@ Partial Public Class frm00Main
         lblProgress.Text = "Data Load:  " & objFcInfoWatershedWorkingIntersect.FeatureNameNoSuffix
         WriteLogMsgDetail(True, "    Date Load:  " & objFcInfoWatershedWorkingIntersect.FullPathDefaultWorkspace(aoIWorkspace))
         System.Windows.Forms.Application.DoEvents()
+        clsGeneral.ReleaseComObject(objFeatureCursor)
+        clsGeneral.ReleaseComObject(objFeatureClass)
         objFeatureClass = GetFeatureClassNew(aoIWorkspace, objFcInfoWatershedWorkingIntersect, objErrors)
         objFeatureCursor = objFeatureClass.Search(Nothing, True)
         objFeature = objFeatureCursor.NextFeature()
@@ -123,6 +125,8 @@ Partial Public Class frm00Main
         lblProgress.Text = "Data Load:  " & objFcInfoWatershedWorkingIntersectTable.FeatureNameNoSuffix
         WriteLogMsgDetail(True, "    Date Load:  " & objFcInfoWatershedWorkingIntersectTable.FullPathDefaultWorkspace(aoIWorkspace))
         System.Windows.Forms.Application.DoEvents()
+        clsGeneral.ReleaseComObject(objFeatureCursor)
+        clsGeneral.ReleaseComObject(objFeatureClass)
         objFeatureClass = GetFeatureClassNew(aoIWorkspace, objFcInfoWatershedWorkingIntersectTable, objErrors)
         objFeatureCursor = objFeatureClass.Search(Nothing, True)
         objFeature = objFeatureCursor.NextFeature()
@@ -292,7 +296,7 @@ Cleanup:
 		WriteLogMsgDetail(True, "PreprocessCalculateLinearVal1VsTotal")
 		WriteLogMsgDetail(True, "        Watershed Working Layer = " & objFcInfoWatershedWorking.FullPathDefaultWorkspace(aoIWorkspace))
 		WriteLogMsgDetail(True, "        Target Layer = " & objFcInfoTarget.FullPathDefaultWorkspace(aoIWorkspace))
-		WriteLogMsgDetail(True, "        ValueList = " & strValues.ToString())
+		WriteLogMsgDetail(True, "        ValueList = " & String.Join(", ", strValues))
 		WriteLogMsgDetail(True, "        CategoryId = " & intCategoryId)
 		WriteLogMsgDetail(True, "        IndicatorId = " & intIndicatorId)
 		blnReturn = False
@@ -334,6 +338,8 @@ Cleanup:
         lblProgress.Text = "Data Load:  " & objFcIntersect.FeatureNameNoSuffix
         WriteLogMsgDetail(True, "    Date Load:  " & objFcIntersect.FullPathDefaultWorkspace(aoIWorkspace))
         System.Windows.Forms.Application.DoEvents()
+        clsGeneral.ReleaseComObject(objFeatureCursor)
+        clsGeneral.ReleaseComObject(objFeatureClass)
         objFeatureClass = GetFeatureClassNew(aoIWorkspace, objFcIntersect, objErrors)
         objFeatureCursor = objFeatureClass.Search(Nothing, True)
         objFeature = objFeatureCursor.NextFeature()
@@ -377,6 +383,8 @@ Cleanup:
 
         'clean up
 Cleanup:
+        clsGeneral.ReleaseComObject(objFeatureCursor)
+        clsGeneral.ReleaseComObject(objFeatureClass)
         ArcToolboxDataManagementDelete(aoIWorkspace, objFcIntersect, esriDatasetType.esriDTFeatureClass)
 
 		PreprocessCalculateLinearVal1VsTotal = blnReturn
@@ -451,6 +459,8 @@ Cleanup:
 		lblProgress.Text = "Data Load:  " & objFcIntersect.FeatureNameNoSuffix
 		WriteLogMsgDetail(True, "    Date Load:  " & objFcIntersect.FullPathDefaultWorkspace(aoIWorkspace))
 		System.Windows.Forms.Application.DoEvents()
+		clsGeneral.ReleaseComObject(objFeatureCursor)
+		clsGeneral.ReleaseComObject(objFeatureClass)
 		objFeatureClass = GetFeatureClassNew(aoIWorkspace, objFcIntersect, objErrors)
 		objFeatureCursor = objFeatureClass.Search(Nothing, True)
 		objFeature = objFeatureCursor.NextFeature()
@@ -495,6 +505,8 @@ Cleanup:
         'clean up
 Cleanup:
 
+        clsGeneral.ReleaseComObject(objFeatureCursor)
+        clsGeneral.ReleaseComObject(objFeatureClass)
         ArcToolboxDataManagementDelete(aoIWorkspace, objFcIntersect, esriDatasetType.esriDTFeatureClass)
 
 		PreprocessCalculateLinearVal1VsVal2 = blnReturn

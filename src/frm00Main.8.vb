@@ -134,7 +134,7 @@ Partial Public Class frm00Main
                 ' Every missing field is gathered into one error per feature class instead of one
                 ' error per field.
                 For Each strField In objIndicator.Fields
-                    If objFc.FindField(strField) <= 0 Then
+                    If objFc.FindField(strField) < 0 Then
                         If blnFirst Then
                             strError = objFcInfo.FeatureNameNoSuffix & ":  Missing fields - " & strField
                             blnFirst = False
@@ -244,6 +244,8 @@ Partial Public Class frm00Main
                     txtCategoryWeightingFactorWatershedHealth1.Text = objWeights.Item(3).ToString("N1")
                 End If
 
+                ReleaseComObject(objCursor)
+                ReleaseComObject(objTable)
                 objWeights = New Dictionary(Of Integer, Double)
                 objTable = clsDbFunctions.FindTableName(objWorkspace, "IndicatorWeighting", False)
                 If Not objTable Is Nothing Then
@@ -473,7 +475,7 @@ Partial Public Class frm00Main
         objFcWatershed = GetFeatureClassNew(aoIWorkspace, objFcInfoWatershedIn, objErrors)
         ' create an object id field
         If mblnCancel _
-            Or Not CreateField(objFcWatershed, "ObjectId_", 1, objErrors) _
+            OrElse Not CreateField(objFcWatershed, "ObjectId_", 1, objErrors) _
             OrElse Not Me.ArcToolboxDataManagementToolsCalculateField(aoIWorkspace, objFcInfoWatershedIn, "ObjectId_", "[" & objFcWatershed.OIDFieldName & "]", objErrors) Then
             ' On cancel or failure the result is Nothing, because objFc is assigned only after the
             ' clip succeeds.
@@ -496,10 +498,10 @@ Done:
 
     Private Function FormatTimeSpan(ByRef objTimeSpan As TimeSpan) As String
         Dim strReturn As String
-        If objTimeSpan.Hours > 0 Then
+        If objTimeSpan.TotalHours >= 1 Then
             ' TotalHours is floored so whole days fold into the hour count, e.g. 26h 5m 3s gives
             ' "26:05:03 hours".
-            strReturn = String.Format("{0:0}:{1:00}:{2:00}", Math.Floor(objTimeSpan.TotalHours), objTimeSpan.Minutes, objTimeSpan.Seconds) & " hour" & IIf(objTimeSpan.Hours = 1, "", "s")
+            strReturn = String.Format("{0:0}:{1:00}:{2:00}", Math.Floor(objTimeSpan.TotalHours), objTimeSpan.Minutes, objTimeSpan.Seconds) & " hour" & IIf(Math.Floor(objTimeSpan.TotalHours) = 1, "", "s")
         ElseIf objTimeSpan.Minutes > 0 Then
             ' The format indices choose which argument to print, so the unused TotalHours is
             ' skipped. For example, 2m 5s gives "2:05 minutes".
@@ -520,7 +522,7 @@ Done:
         objCon.in_false_raster_or_constant = strOriginal
         objCon.in_true_raster_or_constant = 0
         objCon.out_raster = strTemp
-        objCon.where_clause = strOriginal & " > 0"
+        objCon.where_clause = "VALUE > 0"
         blnReturn = Me.ArcToolboxRunGeoProcessor(aoIWorkspace, objCon, objErrors, False)
         If Not blnReturn Then Me.PrependError(objErrors, 2, "Error running spatial analysis Con tool on " & strOriginal)
         Return blnReturn
