@@ -406,8 +406,8 @@ Public Class MiraTro
     End Sub
 
     ''' <summary>
-    ''' Each handler is attached once per process. A second call replaces marMxDocument but adds
-    ''' no handler while the delegate fields are set.
+    ''' Each handler is attached once, until RemoveEvents detaches it. A second call replaces
+    ''' marMxDocument but adds no handler while the delegate fields are set.
     ''' </summary>
     Public Shared Sub SetupEvents(ByRef AArcMapApplication As IApplication)
         ' Get the document events from the document 
@@ -437,12 +437,15 @@ Public Class MiraTro
         Try
             If Not (mfnOnOpenDocument Is Nothing) Then
                 RemoveHandler marMxDocument.OpenDocument, mfnOnOpenDocument
+                mfnOnOpenDocument = Nothing
             End If
             If Not (mfnOnNewDocument Is Nothing) Then
                 RemoveHandler marMxDocument.NewDocument, mfnOnNewDocument
+                mfnOnNewDocument = Nothing
             End If
             If Not (mfnOnCloseDocument Is Nothing) Then
                 RemoveHandler marMxDocument.CloseDocument, mfnOnCloseDocument
+                mfnOnCloseDocument = Nothing
             End If
 
         Catch ex As Exception

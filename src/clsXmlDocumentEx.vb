@@ -227,16 +227,19 @@ Public Class clsXmlDocumentEx
       Dim objXmlReader As XmlReader
       objXmlReader = XmlReader.Create(strPathXml, objSettings)
 
-      ' Reading every node is what drives validation, with each problem arriving through
-      ' ValidationEvent.
-      While (objXmlReader.Read())
-      End While
-
-      'Close The Reader
       Try
-        ' A failure while closing is ignored, so the collected errors are still returned.
-        objXmlReader.Close()
-      Catch ex As Exception
+        ' Reading every node is what drives validation, with each problem arriving through
+        ' ValidationEvent.
+        While (objXmlReader.Read())
+        End While
+
+      Finally
+        'Close The Reader, also when reading throws
+        Try
+          ' A failure while closing is ignored, so the collected errors are still returned.
+          objXmlReader.Close()
+        Catch ex As Exception
+        End Try
       End Try
 
     Catch ex As Exception
