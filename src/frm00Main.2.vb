@@ -38,6 +38,9 @@ Partial Public Class frm00Main
         '---Populate the comboboxes with active feature layers---
         objComboLayers = GetLayers()
         Call cboFeatureLayerAnalysisArea.Items.Clear()
+        For Each objComboLayerItem As clsComboLayerItem In objComboLayers.Values
+            If objComboLayerItem.GeometryType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon Then cboFeatureLayerAnalysisArea.Items.Add(objComboLayerItem)
+        Next
 
         mobjCategories = clsCategory.GetCategories()
         Call cboDefaultWeighting.Items.Clear()
@@ -82,12 +85,12 @@ Partial Public Class frm00Main
             End If
             Call clsComboLayerItem.SetComboItem(1, 101, cboFeatureLayerAnalysisArea)
 
-            ' When no combo item matches, an item built from the default path is added and the
+            ' When no combo item matches, an item built from the saved path is added and the
             ' selection is retried, but only if the setting is populated.
             If cboFeatureLayerAnalysisArea.SelectedIndex = -1 Then
                 objIndicatorSetting = MiraTro.GetUserIndicatorSetting(1, 101)
                 If objIndicatorSetting.FeaturePathInfo.IsPopulated Then
-                    Call cboFeatureLayerAnalysisArea.Items.Add(New clsComboLayerItem(objIndicator.DefaultFeaturePathInfo, 2, 4))
+                    Call cboFeatureLayerAnalysisArea.Items.Add(New clsComboLayerItem(objIndicatorSetting.FeaturePathInfo, 2, 4))
                     Call clsComboLayerItem.SetComboItem(1, 101, cboFeatureLayerAnalysisArea)
                 Else
                     Call clsComboLayerItem.SetComboItem(1, 101, cboFeatureLayerAnalysisArea)
@@ -205,53 +208,51 @@ Partial Public Class frm00Main
 
                     strField = objIndicator.FieldName & "UN"
                     intType = 3
-                    ' Or evaluates both operands, so CreateField still runs when mblnCancel is
-                    ' already True.
-                    If mblnCancel = True Or CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
+                    If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
                     ' FindField returns -1 if the field name is not present, and that value would
                     ' be stored as the ordinal.
                     objIndicator.FieldOrdinalA = aoIFeatureClassWatershedWorking.FindField(strField)
 
                     strField = objIndicator.FieldName & "WD"
                     intType = 3
-                    If mblnCancel = True Or CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
+                    If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
                     objIndicator.FieldOrdinalB = aoIFeatureClassWatershedWorking.FindField(strField)
 
                     strField = objIndicator.FieldName & "WA"
                     intType = 3
-                    If mblnCancel = True Or CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
+                    If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
                     objIndicator.FieldOrdinalC = aoIFeatureClassWatershedWorking.FindField(strField)
 
                     strField = objIndicator.FieldName & "RS"
                     intType = 3
-                    If mblnCancel = True Or CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
+                    If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
                     objIndicator.FieldOrdinalD = aoIFeatureClassWatershedWorking.FindField(strField)
                 Next
 
                 strField = mobjCategories.Item(intCategoryId).FieldName & "WD"
                 intType = 3
-                If mblnCancel = True Or CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
+                If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
                 mobjCategories.Item(intCategoryId).FieldOrdinalB = aoIFeatureClassWatershedWorking.FindField(strField)
 
                 strField = mobjCategories.Item(intCategoryId).FieldName & "WA"
                 intType = 3
-                If mblnCancel = True Or CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
+                If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
                 mobjCategories.Item(intCategoryId).FieldOrdinalC = aoIFeatureClassWatershedWorking.FindField(strField)
 
                 strField = mobjCategories.Item(intCategoryId).FieldName & "RS"
                 intType = 3
-                If mblnCancel = True Or CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
+                If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
                 mobjCategories.Item(intCategoryId).FieldOrdinalD = aoIFeatureClassWatershedWorking.FindField(strField)
             End If
         Next
 
         strField = "DstResult"
         intType = 3
-        If mblnCancel = True Or CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
+        If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
 
         strField = "DstDate"
         intType = 4
-        If mblnCancel = True Or CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
+        If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
 
         AddCalculatedFields = True
 
@@ -435,8 +436,8 @@ Finish:
                             ' skipped or not.
                             Call System.Windows.Forms.Application.DoEvents()
                             If pbProgress.Value + 1 <= pbProgress.Maximum Then pbProgress.Value += 1
-                            ' A cancel jumps straight to Finish, skipping the remaining rows.
-                            If mblnCancel Then GoTo Finish
+                            ' A cancel skips the remaining rows and goes straight to the raster clean-up.
+                            If mblnCancel Then GoTo RasterCleanUp
 
                         Next
 
@@ -444,6 +445,7 @@ Finish:
                 Next
 
                 PreProcessData = True
+RasterCleanUp:
                 ' The temporary raster exists only if a conversion succeeded, so deletion depends
                 ' on blnRasterFound.
                 If blnRasterFound Then

@@ -437,6 +437,7 @@ Partial Public Class frm00Main
 
             End If
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, Me.Text)
         End Try
 
         ' The cleanup and re-enabling below run whether the dialog or the loading succeeds, fails
@@ -478,6 +479,8 @@ Partial Public Class frm00Main
             objILayer = objIMap.Layer(0)
             objIMap.DeleteLayer(objILayer)
         Loop
+        ' One step per category group and one per auto-loaded layer.
+        intNumberOfLayers = mobjCategories.Values.Sum(Function(objCategory) 1 + objCategory.Indicators.Values.Where(Function(objX) objX.AutoLoad).Count())
         pbProgress.Value = 0
         pbProgress.Maximum = intNumberOfLayers
         pbProgress.Visible = True
@@ -506,8 +509,8 @@ Partial Public Class frm00Main
                     AddIndicatorLayer(aoIWorkspace, objIMap, objIGroupLayer, objIndicator, objErrors)
                     ApplyDefaultRendering(aoIWorkspace, objIndicator)
                     ' Cancelling is checked only after a whole layer has been added and rendered.
-                    ' The jump skips the remaining layers but still refreshes the view and
-                    ' releases the objects.
+                    ' The jump skips the remaining layers but still hides the progress, refreshes
+                    ' the view and releases the objects.
                     If mblnCancel Then
                         GoTo LayersLoaded
                     End If
@@ -549,16 +552,17 @@ Partial Public Class frm00Main
                 Next
             End If
         Next
+LayersLoaded:
         pbProgress.Visible = False
         lblProgress.Visible = False
-LayersLoaded:
         MiraTro.GetIMxDocument.UpdateContents()
         MiraTro.GetIMxDocument.ActiveView.Refresh()
-        ' The view zooms to indicator 102's layer only when that indicator has a default path.
+        ' The view zooms to indicator 102's layer only when that indicator has a default path
+        ' and its layer is in the map.
         objIndicator = clsIndicator.GetIndicator(mobjCategories, 102)
         If objIndicator.DefaultFeaturePathInfo.IsPopulated Then
             objILayer = FindFeatureLayer(objIndicator.DefaultFeaturePathInfo)
-            MiraTro.GetIMxDocument.ActiveView.Extent = objILayer.AreaOfInterest
+            If objILayer IsNot Nothing Then MiraTro.GetIMxDocument.ActiveView.Extent = objILayer.AreaOfInterest
         End If
         ' These release the workspace and factory that belong to the caller.
         clsGeneral.ReleaseComObject(CObj(aoIWorkspaceFactory))
@@ -677,8 +681,8 @@ LayersLoaded:
 
         objISimpleRenderer.Symbol = objISimpleFillSymbol
         ' The layer's renderer is replaced outright, so any symbology set before this call is
-        ' lost.
-        objIGeoFeatureLayer.Renderer = objISimpleRenderer
+        ' lost. A layer that is not in the map, e.g. one that failed to load, is passed over.
+        If objIGeoFeatureLayer IsNot Nothing Then objIGeoFeatureLayer.Renderer = objISimpleRenderer
         clsGeneral.ReleaseComObject(CObj(objIFeatureLayer))
         clsGeneral.ReleaseComObject(CObj(objISimpleRenderer))
         clsGeneral.ReleaseComObject(CObj(objISimpleFillSymbol))
@@ -718,7 +722,7 @@ LayersLoaded:
         objISimpleRenderer = New SimpleRenderer()
 
         objISimpleRenderer.Symbol = objILineSymbol
-        objIGeoFeatureLayer.Renderer = objISimpleRenderer
+        If objIGeoFeatureLayer IsNot Nothing Then objIGeoFeatureLayer.Renderer = objISimpleRenderer
         clsGeneral.ReleaseComObject(CObj(objIFeatureLayer))
         clsGeneral.ReleaseComObject(CObj(objISimpleRenderer))
         clsGeneral.ReleaseComObject(CObj(objILineSymbol))

@@ -251,6 +251,8 @@ Partial Public Class frm00Main
                 MiraTro.GetFocusMap.AddLayer(objFeatureLayer)
             End If
         End If
+        ' GetFeatureClassNew has listed why the feature class could not be opened.
+        If objFeatureLayer Is Nothing Then Exit Sub
 
         objTable = CType(objFeatureLayer.FeatureClass, ITable)
         objHistogramTable = New BasicTableHistogram
@@ -290,9 +292,11 @@ Partial Public Class frm00Main
         objGeoFeatureLayer.Renderer = CType(objRenderer, IFeatureRenderer)
 
         With MiraTro.GetIMxDocument
-            ' This zooms to the layer of indicator 102 in category 1, not to the result layer.
-            ' mobjCategories must hold key 1, and that category must hold indicator 102.
-            MiraTro.GetIMxDocument.ActiveView.Extent = CType(FindFeatureLayer(mobjCategories(1).Indicators(102).DefaultFeaturePathInfo), ILayer).AreaOfInterest
+            ' This zooms to the layer of indicator 102 in category 1, not to the result layer, when
+            ' that layer is in the map. mobjCategories must hold key 1, and that category must hold
+            ' indicator 102.
+            Dim objProjectLayer As ILayer = FindFeatureLayer(mobjCategories(1).Indicators(102).DefaultFeaturePathInfo)
+            If objProjectLayer IsNot Nothing Then MiraTro.GetIMxDocument.ActiveView.Extent = objProjectLayer.AreaOfInterest
             ' Only this layer's geography is redrawn. UpdateContents refreshes the table of
             ' contents for the new renderer.
             .ActiveView.PartialRefresh(esriViewDrawPhase.esriViewGeography, objFeatureLayer, Nothing)
@@ -408,6 +412,7 @@ Partial Public Class frm00Main
             Loop
 
             objFont = Nothing
+            objGraphics.Dispose()
         End If
 
         txtFile.Text = strFileNew

@@ -488,9 +488,10 @@ Partial Public Class frm00Main
         Dim lngCategoryId As Integer
         Dim lngIndicatorId As Integer
 
-        ' The add-layer button does nothing until a geodatabase has been chosen and its path is
-        ' held in txtGeodatabase.Tag. That path is the browse location passed below.
-        If e.ColumnIndex = 6 AndAlso Not txtGeodatabase.Tag Is Nothing AndAlso txtGeodatabase.Tag.ToString.Length > 0 Then
+        ' The add-layer button does nothing in the header and Total rows, nor until a geodatabase
+        ' has been chosen and its path is held in txtGeodatabase.Tag. That path is the browse
+        ' location passed below.
+        If e.ColumnIndex = 6 AndAlso e.RowIndex >= 0 AndAlso e.RowIndex < CType(sender, DataGridView).RowCount - 1 AndAlso Not txtGeodatabase.Tag Is Nothing AndAlso txtGeodatabase.Tag.ToString.Length > 0 Then
             'Add a layer
             grdX = CType(sender, DataGridView)
             ' The ids come from the current cell's row, and the dialog title comes from
@@ -539,6 +540,7 @@ Partial Public Class frm00Main
             im.MakeTransparent(im.GetPixel(0, 0))
             ' Draw the image in the cell.  
             e.Graphics.DrawImage(im, e.CellBounds.Left + 2, e.CellBounds.Top + 2)
+            im.Dispose()
             ' Handled stops the grid from painting the cell again over the image.
             e.Handled = True
         End If

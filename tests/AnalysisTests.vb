@@ -221,6 +221,16 @@ Public Class AnalysisTests
         Assert.Equal(1.0, objRenderer.MinimumBreak)
         Assert.Equal({2.0, 4.0, 11.0, 21.0, 35.46}, Enumerable.Range(0, 5).Select(Function(i) objRenderer.get_Break(i)))
         Assert.Equal({"1.00 - 2.00", "2.00 - 4.00", "4.00 - 11.00", "11.00 - 21.00", "21.00 - 35.46"}, Enumerable.Range(0, 5).Select(Function(i) objRenderer.get_Label(i)))
+
+        ' A results feature class that cannot be opened is listed, not drawn.
+        objErrors = Activator.CreateInstance(GetType(List(Of )).MakeGenericType(GetType(frm00Main).GetNestedType("clsErrorMsg", Reflection.BindingFlags.NonPublic)))
+        CallPrivate(frm, "RenderAnalysisLayer", clsDbFunctions.GetFileWorkspace(strGdb), New clsFeaturePathInfo(strGdb & "\MISSING"), objErrors)
+        Assert.Contains("MISSING", Messages(objErrors).Single())
+
+        ' Drawn also when the project area's layer (in the General Data group) has left the map.
+        Host.Map.DeleteLayer(Enumerable.Range(0, Host.Map.LayerCount).Select(Function(i) Host.Map.Layer(i)).First(Function(l) l.Name = "General Data"))
+        CallPrivate(frm, "RenderAnalysisLayer", clsDbFunctions.GetFileWorkspace(strGdb), New clsFeaturePathInfo(strGdb & "\BREAKS"), objErrors)
+        Assert.Equal(5, ResultsRenderer("BREAKS").BreakCount)
         frm.Close()
     End Sub
 

@@ -168,6 +168,32 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub Job4_LoadingErrorsAreShown()
+        ' A default dataset that the geodatabase lacks: listed, and the rest still loads.
+        Dim frm As frm00Main = ShowForm()
+        Dim strGdb As String = SampleCopy()
+        File.AppendAllText(Path.Combine(strGdb, "DefaultFeatureClassGeneral.tsv"), "5" & vbTab & "105" & vbTab & "PA_Counties" & vbLf)
+        Dim objTexts As New List(Of String)
+        AnswerBrowse(strGdb)
+        AnswerResult(objTexts)
+        Control(Of Button)(frm, "btnGeodatabase").PerformClick()
+        AssertAnswered()
+        Assert.Contains("County:  Layer " & strGdb & "\PA_Counties not loaded", objTexts.Single())
+        Assert.Equal("Equal Weighting", Control(Of ComboBox)(frm, "cboDefaultWeighting").Text)
+
+        ' A table that cannot be read: its error is shown.
+        strGdb = SampleCopy()
+        File.AppendAllText(Path.Combine(strGdb, "DefaultFeatureClassIndicator.tsv"), "15" & vbTab & "x" & vbTab & "Total_streams" & vbLf)
+        objTexts.Clear()
+        AnswerBrowse(strGdb)
+        AnswerMessage(objTexts)
+        Control(Of Button)(frm, "btnGeodatabase").PerformClick()
+        AssertAnswered()
+        Assert.Single(objTexts)
+        frm.Close()
+    End Sub
+
+    <Fact>
     Public Sub Job4_ReadOnlyFileRefusesTheGeodatabase()
         Dim frm As frm00Main = ShowForm()
         Dim strGdb As String = SampleCopy()
@@ -214,6 +240,15 @@ Public Class FormTests
         Assert.Equal(2, cboArea.Items.Count)
         Assert.Equal("Census_2010_Blocks", cboArea.Text)
         Assert.Equal(4, GroupMembers("General Data").Count)
+        frm.Close()
+
+        ' The chosen area comes back on the next opening, also where the geodatabase names no default area.
+        Dim strFile As String = Path.Combine(strGdb, "DefaultFeatureClassGeneral.tsv")
+        File.WriteAllLines(strFile, File.ReadAllLines(strFile).Where(Function(l) Not l.Contains(vbTab & "101" & vbTab)))
+        frm = New frm00Main
+        frm.Show()
+        Application.DoEvents()
+        Assert.Equal("Census_2010_Blocks", Control(Of ComboBox)(frm, "cboFeatureLayerAnalysisArea").Text)
         frm.Close()
     End Sub
 
@@ -395,6 +430,11 @@ Public Class FormTests
         Dim objAdded As ILayer = GroupMembers("Flooding").Last()
         Assert.Equal("Census_2010_Blocks", objAdded.Name)
         Assert.False(objAdded.Visible)
+
+        ' The Total row has no add-layer button: a click there opens nothing.
+        grd.CurrentCell = grd(6, grd.RowCount - 1)
+        CallPrivate(grd, "OnCellClick", New DataGridViewCellEventArgs(6, grd.RowCount - 1))
+        Assert.Equal(strPath, grd(5, intRow).Value)
         frm.Close()
     End Sub
 

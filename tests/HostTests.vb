@@ -109,6 +109,19 @@ Public Class HostTests
         Assert.Equal(strGdb, strTag)
         Assert.Equal({"Custom Weighting", "Equal Weighting"}, objWeightings) ' the list is sorted
         Assert.Equal("Custom Weighting", strWeighting)
+
+        ' With no saved geodatabase the analysis areas are the map's polygon layers.
+        MiraTro.UserSettingGeodatabasePath = ""
+        Host.Map.AddLayer(New FeatureLayer With {.FeatureClass = objWorkspace.OpenFeatureClass("Total_streams")})
+        objAreas.Clear()
+        Answer(Function(f) TypeOf f Is frm00Main,
+               Sub(f)
+                   objAreas.AddRange(Control(Of ComboBox)(f, "cboFeatureLayerAnalysisArea").Items.Cast(Of Object)().Select(Function(o) FullPathOf(o)))
+                   f.Close()
+               End Sub)
+        Host.ClickCommand("SELLANO DST")
+        AssertAnswered()
+        Assert.Equal({strGdb & "\Soils_ErodableLand"}, objAreas)
     End Sub
 
     <Fact>
