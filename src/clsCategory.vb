@@ -11,9 +11,9 @@ Public Class clsCategory
     Private mblnVisible As Boolean
     Private mobjIndicators As Dictionary(Of Integer, clsIndicator)
 
-    Public Property FieldOrdinalB() As Integer
-    Public Property FieldOrdinalC() As Integer
-    Public Property FieldOrdinalD() As Integer
+    Public Property FieldOrdinalWD() As Integer
+    Public Property FieldOrdinalWA() As Integer
+    Public Property FieldOrdinalRS() As Integer
 
     ''' <summary>
     ''' Names the category's group layer and its dialogs.

@@ -18,7 +18,7 @@ Public Class clsGeneral
     ''' Releases every reference to a COM object at once, as ReleaseComObject passes over Nothing and
     ''' objects that are not COM objects.
     ''' </summary>
-    Public Shared Sub ReleaseComObject1(ByVal objX As Object)
+    Public Shared Sub FinalReleaseComObject(ByVal objX As Object)
         If objX IsNot Nothing AndAlso Marshal.IsComObject(objX) Then Marshal.FinalReleaseComObject(objX)
     End Sub
 

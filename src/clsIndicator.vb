@@ -22,10 +22,10 @@ Public Class clsIndicator
     Private mobjFeaturePathInfo As clsFeaturePathInfo
 
     Private mstrFieldName As String
-    Private mintFieldOrdinalA As Integer
-    Private mintFieldOrdinalB As Integer
-    Private mintFieldOrdinalC As Integer
-    Private mintFieldOrdinalD As Integer
+    Private mintFieldOrdinalUN As Integer
+    Private mintFieldOrdinalWD As Integer
+    Private mintFieldOrdinalWA As Integer
+    Private mintFieldOrdinalRS As Integer
     Private mstrFields() As String
     Private mobjTimeSpan As TimeSpan
     Private mdblMaxValue As Double
@@ -66,36 +66,36 @@ Public Class clsIndicator
     ''' <summary>
     ''' The four ordinals are only stored here; nothing in this class reads or fills them.
     ''' </summary>
-    Public Property FieldOrdinalA() As Integer
+    Public Property FieldOrdinalUN() As Integer
         Get
-            Return mintFieldOrdinalA
+            Return mintFieldOrdinalUN
         End Get
         Set(ByVal value As Integer)
-            mintFieldOrdinalA = value
+            mintFieldOrdinalUN = value
         End Set
     End Property
-    Public Property FieldOrdinalB() As Integer
+    Public Property FieldOrdinalWD() As Integer
         Get
-            Return mintFieldOrdinalB
+            Return mintFieldOrdinalWD
         End Get
         Set(ByVal value As Integer)
-            mintFieldOrdinalB = value
+            mintFieldOrdinalWD = value
         End Set
     End Property
-    Public Property FieldOrdinalC() As Integer
+    Public Property FieldOrdinalWA() As Integer
         Get
-            Return mintFieldOrdinalC
+            Return mintFieldOrdinalWA
         End Get
         Set(ByVal value As Integer)
-            mintFieldOrdinalC = value
+            mintFieldOrdinalWA = value
         End Set
     End Property
-    Public Property FieldOrdinalD() As Integer
+    Public Property FieldOrdinalRS() As Integer
         Get
-            Return mintFieldOrdinalD
+            Return mintFieldOrdinalRS
         End Get
         Set(ByVal value As Integer)
-            mintFieldOrdinalD = value
+            mintFieldOrdinalRS = value
         End Set
     End Property
     Public ReadOnly Property AutoLoad() As Boolean

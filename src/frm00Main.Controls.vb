@@ -40,9 +40,9 @@ Partial Class frm00Main
     Friend WithEvents tblMain As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents tblSponsorLogos As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents txtCategoryWeightingFactorFlooding As System.Windows.Forms.TextBox
-    Friend WithEvents txtCategoryWeightingFactorFlooding1 As System.Windows.Forms.TextBox
+    Friend WithEvents txtCategoryWeightingFactorFloodingDefault As System.Windows.Forms.TextBox
     Friend WithEvents txtCategoryWeightingFactorWaterQuality As System.Windows.Forms.TextBox
-    Friend WithEvents txtCategoryWeightingFactorWaterQuality1 As System.Windows.Forms.TextBox
+    Friend WithEvents txtCategoryWeightingFactorWaterQualityDefault As System.Windows.Forms.TextBox
     Friend WithEvents txtCategoryWeightingFactorWatershedHealth As System.Windows.Forms.TextBox
-    Friend WithEvents txtCategoryWeightingFactorWatershedHealth1 As System.Windows.Forms.TextBox
+    Friend WithEvents txtCategoryWeightingFactorWatershedHealthDefault As System.Windows.Forms.TextBox
 End Class

@@ -49,13 +49,13 @@ Partial Class frm00Main
         Me.lblCategoryWeightingFactors = New System.Windows.Forms.Label()
         Me.lblCategoryWeightingFactorFlooding = New System.Windows.Forms.Label()
         Me.txtCategoryWeightingFactorFlooding = New System.Windows.Forms.TextBox()
-        Me.txtCategoryWeightingFactorFlooding1 = New System.Windows.Forms.TextBox()
+        Me.txtCategoryWeightingFactorFloodingDefault = New System.Windows.Forms.TextBox()
         Me.lblCategoryWeightingFactorWatershedHealth = New System.Windows.Forms.Label()
         Me.txtCategoryWeightingFactorWatershedHealth = New System.Windows.Forms.TextBox()
-        Me.txtCategoryWeightingFactorWatershedHealth1 = New System.Windows.Forms.TextBox()
+        Me.txtCategoryWeightingFactorWatershedHealthDefault = New System.Windows.Forms.TextBox()
         Me.lblCategoryWeightingFactorWaterQuality = New System.Windows.Forms.Label()
         Me.txtCategoryWeightingFactorWaterQuality = New System.Windows.Forms.TextBox()
-        Me.txtCategoryWeightingFactorWaterQuality1 = New System.Windows.Forms.TextBox()
+        Me.txtCategoryWeightingFactorWaterQualityDefault = New System.Windows.Forms.TextBox()
         Me.lblTotalUnderscore = New System.Windows.Forms.Label()
         Me.lblCategoryWeightingFactorTotal = New System.Windows.Forms.Label()
         Me.txtCategoryWeightingFactorTotal = New System.Windows.Forms.TextBox()
@@ -317,13 +317,13 @@ Partial Class frm00Main
         Me.tblData.Controls.Add(Me.lblCategoryWeightingFactors, 0, 4)
         Me.tblData.Controls.Add(Me.lblCategoryWeightingFactorFlooding, 1, 4)
         Me.tblData.Controls.Add(Me.txtCategoryWeightingFactorFlooding, 2, 4)
-        Me.tblData.Controls.Add(Me.txtCategoryWeightingFactorFlooding1, 3, 4)
+        Me.tblData.Controls.Add(Me.txtCategoryWeightingFactorFloodingDefault, 3, 4)
         Me.tblData.Controls.Add(Me.lblCategoryWeightingFactorWatershedHealth, 1, 5)
         Me.tblData.Controls.Add(Me.txtCategoryWeightingFactorWatershedHealth, 2, 5)
-        Me.tblData.Controls.Add(Me.txtCategoryWeightingFactorWatershedHealth1, 3, 5)
+        Me.tblData.Controls.Add(Me.txtCategoryWeightingFactorWatershedHealthDefault, 3, 5)
         Me.tblData.Controls.Add(Me.lblCategoryWeightingFactorWaterQuality, 1, 6)
         Me.tblData.Controls.Add(Me.txtCategoryWeightingFactorWaterQuality, 2, 6)
-        Me.tblData.Controls.Add(Me.txtCategoryWeightingFactorWaterQuality1, 3, 6)
+        Me.tblData.Controls.Add(Me.txtCategoryWeightingFactorWaterQualityDefault, 3, 6)
         Me.tblData.Controls.Add(Me.lblTotalUnderscore, 1, 7)
         Me.tblData.Controls.Add(Me.lblCategoryWeightingFactorTotal, 1, 8)
         Me.tblData.Controls.Add(Me.txtCategoryWeightingFactorTotal, 2, 8)
@@ -468,19 +468,19 @@ Partial Class frm00Main
         Me.txtCategoryWeightingFactorFlooding.Text = "0"
         Me.txtCategoryWeightingFactorFlooding.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         '
-        'txtCategoryWeightingFactorFlooding1
+        'txtCategoryWeightingFactorFloodingDefault
         '
-        Me.txtCategoryWeightingFactorFlooding1.Location = New System.Drawing.Point(309, 103)
-        Me.txtCategoryWeightingFactorFlooding1.MaximumSize = New System.Drawing.Size(43, 20)
-        Me.txtCategoryWeightingFactorFlooding1.MaxLength = 5
-        Me.txtCategoryWeightingFactorFlooding1.MinimumSize = New System.Drawing.Size(43, 20)
-        Me.txtCategoryWeightingFactorFlooding1.Name = "txtCategoryWeightingFactorFlooding1"
-        Me.txtCategoryWeightingFactorFlooding1.ReadOnly = True
-        Me.txtCategoryWeightingFactorFlooding1.Size = New System.Drawing.Size(43, 20)
-        Me.txtCategoryWeightingFactorFlooding1.TabIndex = 14
-        Me.txtCategoryWeightingFactorFlooding1.TabStop = False
-        Me.txtCategoryWeightingFactorFlooding1.Text = "0"
-        Me.txtCategoryWeightingFactorFlooding1.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
+        Me.txtCategoryWeightingFactorFloodingDefault.Location = New System.Drawing.Point(309, 103)
+        Me.txtCategoryWeightingFactorFloodingDefault.MaximumSize = New System.Drawing.Size(43, 20)
+        Me.txtCategoryWeightingFactorFloodingDefault.MaxLength = 5
+        Me.txtCategoryWeightingFactorFloodingDefault.MinimumSize = New System.Drawing.Size(43, 20)
+        Me.txtCategoryWeightingFactorFloodingDefault.Name = "txtCategoryWeightingFactorFloodingDefault"
+        Me.txtCategoryWeightingFactorFloodingDefault.ReadOnly = True
+        Me.txtCategoryWeightingFactorFloodingDefault.Size = New System.Drawing.Size(43, 20)
+        Me.txtCategoryWeightingFactorFloodingDefault.TabIndex = 14
+        Me.txtCategoryWeightingFactorFloodingDefault.TabStop = False
+        Me.txtCategoryWeightingFactorFloodingDefault.Text = "0"
+        Me.txtCategoryWeightingFactorFloodingDefault.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         '
         'lblCategoryWeightingFactorWatershedHealth
         '
@@ -504,19 +504,19 @@ Partial Class frm00Main
         Me.txtCategoryWeightingFactorWatershedHealth.Text = "0"
         Me.txtCategoryWeightingFactorWatershedHealth.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         '
-        'txtCategoryWeightingFactorWatershedHealth1
+        'txtCategoryWeightingFactorWatershedHealthDefault
         '
-        Me.txtCategoryWeightingFactorWatershedHealth1.Location = New System.Drawing.Point(309, 128)
-        Me.txtCategoryWeightingFactorWatershedHealth1.MaximumSize = New System.Drawing.Size(43, 20)
-        Me.txtCategoryWeightingFactorWatershedHealth1.MaxLength = 5
-        Me.txtCategoryWeightingFactorWatershedHealth1.MinimumSize = New System.Drawing.Size(43, 20)
-        Me.txtCategoryWeightingFactorWatershedHealth1.Name = "txtCategoryWeightingFactorWatershedHealth1"
-        Me.txtCategoryWeightingFactorWatershedHealth1.ReadOnly = True
-        Me.txtCategoryWeightingFactorWatershedHealth1.Size = New System.Drawing.Size(43, 20)
-        Me.txtCategoryWeightingFactorWatershedHealth1.TabIndex = 17
-        Me.txtCategoryWeightingFactorWatershedHealth1.TabStop = False
-        Me.txtCategoryWeightingFactorWatershedHealth1.Text = "0"
-        Me.txtCategoryWeightingFactorWatershedHealth1.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
+        Me.txtCategoryWeightingFactorWatershedHealthDefault.Location = New System.Drawing.Point(309, 128)
+        Me.txtCategoryWeightingFactorWatershedHealthDefault.MaximumSize = New System.Drawing.Size(43, 20)
+        Me.txtCategoryWeightingFactorWatershedHealthDefault.MaxLength = 5
+        Me.txtCategoryWeightingFactorWatershedHealthDefault.MinimumSize = New System.Drawing.Size(43, 20)
+        Me.txtCategoryWeightingFactorWatershedHealthDefault.Name = "txtCategoryWeightingFactorWatershedHealthDefault"
+        Me.txtCategoryWeightingFactorWatershedHealthDefault.ReadOnly = True
+        Me.txtCategoryWeightingFactorWatershedHealthDefault.Size = New System.Drawing.Size(43, 20)
+        Me.txtCategoryWeightingFactorWatershedHealthDefault.TabIndex = 17
+        Me.txtCategoryWeightingFactorWatershedHealthDefault.TabStop = False
+        Me.txtCategoryWeightingFactorWatershedHealthDefault.Text = "0"
+        Me.txtCategoryWeightingFactorWatershedHealthDefault.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         '
         'lblCategoryWeightingFactorWaterQuality
         '
@@ -540,19 +540,19 @@ Partial Class frm00Main
         Me.txtCategoryWeightingFactorWaterQuality.Text = "0"
         Me.txtCategoryWeightingFactorWaterQuality.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         '
-        'txtCategoryWeightingFactorWaterQuality1
+        'txtCategoryWeightingFactorWaterQualityDefault
         '
-        Me.txtCategoryWeightingFactorWaterQuality1.Location = New System.Drawing.Point(309, 153)
-        Me.txtCategoryWeightingFactorWaterQuality1.MaximumSize = New System.Drawing.Size(43, 20)
-        Me.txtCategoryWeightingFactorWaterQuality1.MaxLength = 5
-        Me.txtCategoryWeightingFactorWaterQuality1.MinimumSize = New System.Drawing.Size(43, 20)
-        Me.txtCategoryWeightingFactorWaterQuality1.Name = "txtCategoryWeightingFactorWaterQuality1"
-        Me.txtCategoryWeightingFactorWaterQuality1.ReadOnly = True
-        Me.txtCategoryWeightingFactorWaterQuality1.Size = New System.Drawing.Size(43, 20)
-        Me.txtCategoryWeightingFactorWaterQuality1.TabIndex = 20
-        Me.txtCategoryWeightingFactorWaterQuality1.TabStop = False
-        Me.txtCategoryWeightingFactorWaterQuality1.Text = "0"
-        Me.txtCategoryWeightingFactorWaterQuality1.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
+        Me.txtCategoryWeightingFactorWaterQualityDefault.Location = New System.Drawing.Point(309, 153)
+        Me.txtCategoryWeightingFactorWaterQualityDefault.MaximumSize = New System.Drawing.Size(43, 20)
+        Me.txtCategoryWeightingFactorWaterQualityDefault.MaxLength = 5
+        Me.txtCategoryWeightingFactorWaterQualityDefault.MinimumSize = New System.Drawing.Size(43, 20)
+        Me.txtCategoryWeightingFactorWaterQualityDefault.Name = "txtCategoryWeightingFactorWaterQualityDefault"
+        Me.txtCategoryWeightingFactorWaterQualityDefault.ReadOnly = True
+        Me.txtCategoryWeightingFactorWaterQualityDefault.Size = New System.Drawing.Size(43, 20)
+        Me.txtCategoryWeightingFactorWaterQualityDefault.TabIndex = 20
+        Me.txtCategoryWeightingFactorWaterQualityDefault.TabStop = False
+        Me.txtCategoryWeightingFactorWaterQualityDefault.Text = "0"
+        Me.txtCategoryWeightingFactorWaterQualityDefault.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         '
         'lblTotalUnderscore
         '

@@ -198,7 +198,7 @@ Partial Public Class frm00Main
     Return blnSuccess
   End Function
 
-  Private Function ArcToolboxConvertWatershedWorkingToRasterA(ByRef aoIWorkspace As IWorkspace, ByRef objFcInfoWatershedWorking As clsFeaturePathInfo, _
+  Private Function ArcToolboxConvertWatershedWorkingToRaster(ByRef aoIWorkspace As IWorkspace, ByRef objFcInfoWatershedWorking As clsFeaturePathInfo, _
                                                               ByRef strOidField As String, _
                                                               ByRef objFcInfoRasterRef As clsFeaturePathInfo,
                                                               ByRef objFcInfoAnalysisRasterOut As clsFeaturePathInfo, _
@@ -271,7 +271,7 @@ Partial Public Class frm00Main
     Return blnSuccess
   End Function
 
-  Private Function ArcToolboxpatialAnalystToolsZonalStatisticsAsTable(ByRef aoIWorkspace As IWorkspace, _
+  Private Function ArcToolboxSpatialAnalystToolsZonalStatisticsAsTable(ByRef aoIWorkspace As IWorkspace, _
                                                                       ByRef objFcInfoZone As clsFeaturePathInfo, _
                                                                       ByRef objFcInfoIn As clsFeaturePathInfo, _
                                                                       ByRef objFcInfoOut As clsFeaturePathInfo, _
@@ -290,7 +290,7 @@ Partial Public Class frm00Main
     aoZonalStatistic = New ZonalStatisticsAsTable
     aoZonalStatistic.in_zone_data = objFcInfoZone.FullPathDefaultWorkspace(aoIWorkspace)
     ' "Value" is the cell value field of an integer raster; for a raster made by
-    ' ArcToolboxConvertWatershedWorkingToRasterA those values are the watershed OIDs.
+    ' ArcToolboxConvertWatershedWorkingToRaster those values are the watershed OIDs.
     aoZonalStatistic.zone_field = "Value"
     aoZonalStatistic.in_value_raster = objFcInfoIn.FullPathDefaultWorkspace(aoIWorkspace)
     aoZonalStatistic.out_table = objFcInfoOut.FullPathDefaultWorkspace(aoIWorkspace)
@@ -340,7 +340,7 @@ Partial Public Class frm00Main
     If blnFullRelease Then
       ' aoIGPResult is still Nothing here when Execute threw. The raster conversions and zonal
       ' statistics pass True to get this full release.
-      clsGeneral.ReleaseComObject1(CObj(aoIGPResult)) 'force a full release associated with geoprocessing on occasion
+      clsGeneral.FinalReleaseComObject(CObj(aoIGPResult)) 'force a full release associated with geoprocessing on occasion
     Else
       clsGeneral.ReleaseComObject(CObj(aoIGPResult))
     End If
@@ -461,7 +461,7 @@ Partial Public Class frm00Main
             'get indicator weight
             dblIndWeight = MiraTro.GetUserIndicatorSetting(intCategoryId, intIndicatorId).DefaultWeight
             ' Column 3 holds a percentage, so 25 becomes 0.25 for scoring and is written back as
-            ' 25.0 through FieldOrdinalC.
+            ' 25.0 through FieldOrdinalWA.
             dblValue = CDbl(aobjDatagridview(3, intIndex).Value) / 100
             ' Rows with a zero or negative percentage add nothing to either score, and their four
             ' indicator fields keep whatever the feature already held.
@@ -488,15 +488,15 @@ Partial Public Class frm00Main
               dblOverall = dblOverall + (dblIndValueNormalized * dblIndWeightUsed * dblValue)
 
               'save values for specified FIELDNAME_INDICATOR_xx_x
-              intStoreIndex = mobjCategories.Item(intCategoryId).Indicators.Item(intIndicatorId).FieldOrdinalA
+              intStoreIndex = mobjCategories.Item(intCategoryId).Indicators.Item(intIndicatorId).FieldOrdinalUN
               aoFeatureWatershedWorking.Value(intStoreIndex) = dblIndValue
-              intStoreIndex = mobjCategories.Item(intCategoryId).Indicators.Item(intIndicatorId).FieldOrdinalB
-              ' The weight is rounded to one decimal, while FieldOrdinalA above keeps the
+              intStoreIndex = mobjCategories.Item(intCategoryId).Indicators.Item(intIndicatorId).FieldOrdinalWD
+              ' The weight is rounded to one decimal, while FieldOrdinalUN above keeps the
               ' unrounded indicator value.
               aoFeatureWatershedWorking.Value(intStoreIndex) = Math.Round(dblIndWeight, 1)
-              intStoreIndex = mobjCategories.Item(intCategoryId).Indicators.Item(intIndicatorId).FieldOrdinalC
+              intStoreIndex = mobjCategories.Item(intCategoryId).Indicators.Item(intIndicatorId).FieldOrdinalWA
               aoFeatureWatershedWorking.Value(intStoreIndex) = Math.Round(dblValue * 100, 1)
-              intStoreIndex = mobjCategories.Item(intCategoryId).Indicators.Item(intIndicatorId).FieldOrdinalD
+              intStoreIndex = mobjCategories.Item(intCategoryId).Indicators.Item(intIndicatorId).FieldOrdinalRS
               ' Math.Round defaults to banker's rounding, so a normalized 72.5 is stored as 72 and
               ' 73.5 as 74.
               aoFeatureWatershedWorking.Value(intStoreIndex) = Math.Round(dblIndValueNormalized, 0)
@@ -504,12 +504,12 @@ Partial Public Class frm00Main
           End If
         Next
         'save FIELDNAME_CAT_xx_x
-        intStoreIndex = mobjCategories.Item(intCategoryId).FieldOrdinalB
+        intStoreIndex = mobjCategories.Item(intCategoryId).FieldOrdinalWD
         aoFeatureWatershedWorking.Value(intStoreIndex) = Math.Round(dblCatWeight, 1)
-        intStoreIndex = mobjCategories.Item(intCategoryId).FieldOrdinalC
+        intStoreIndex = mobjCategories.Item(intCategoryId).FieldOrdinalWA
         ' dblIndWeightUsed is stored as a percentage, so 0.456 becomes 45.6.
         aoFeatureWatershedWorking.Value(intStoreIndex) = Math.Round(dblIndWeightUsed * 100, 1)
-        intStoreIndex = mobjCategories.Item(intCategoryId).FieldOrdinalD
+        intStoreIndex = mobjCategories.Item(intCategoryId).FieldOrdinalRS
         aoFeatureWatershedWorking.Value(intStoreIndex) = Math.Round(dblCatScoreWeighted, 1)
       Next
 

@@ -673,11 +673,11 @@ CleanUp:
         '           dblValue - value to convert
         'returns: dblValue converted to sq miles
 
-        ConvertToSqMilesFeatureClass = ConvertToSqMiles1(aoIFeatureClass.Fields.Field(aoIFeatureClass.Fields.FindField(aoIFeatureClass.ShapeFieldName)).GeometryDef.SpatialReference, dblValue)
+        ConvertToSqMilesFeatureClass = ConvertToSqMilesSpatialReference(aoIFeatureClass.Fields.Field(aoIFeatureClass.Fields.FindField(aoIFeatureClass.ShapeFieldName)).GeometryDef.SpatialReference, dblValue)
 
     End Function
 
-    Private Function ConvertToSqMiles1(ByRef aoISpatialReference As ISpatialReference, ByRef dblValue As Double) As Double
+    Private Function ConvertToSqMilesSpatialReference(ByRef aoISpatialReference As ISpatialReference, ByRef dblValue As Double) As Double
 
         'returns converted value
 
@@ -693,7 +693,7 @@ CleanUp:
         ' Area grows with the square of length, so the factor is applied squared. With a factor of
         ' 0.3048, 1,000,000 square units become about 10,763,910 square feet, and dividing by
         ' 27,878,400 (5280 squared) gives about 0.386 square miles.
-        dblConversionFactor = GetConversionFactorToFeet1(aoISpatialReference)
+        dblConversionFactor = GetConversionFactorToFeetSpatialReference(aoISpatialReference)
 
         'convert value to square feet
         dblReturn = dblValue / (dblConversionFactor * dblConversionFactor)
@@ -701,7 +701,7 @@ CleanUp:
         'convert square feet to square miles (5280 squared)
         dblReturn /= 27878400.0#
 
-        ConvertToSqMiles1 = dblReturn
+        ConvertToSqMilesSpatialReference = dblReturn
 
     End Function
 
@@ -734,17 +734,17 @@ CleanUp:
         ' Uses the spatial reference of the shape field, so values must be in the units of the
         ' feature class geometry.
         pSpatRef = aoIFeatureClass.Fields.Field(aoIFeatureClass.Fields.FindField(aoIFeatureClass.ShapeFieldName)).GeometryDef.SpatialReference
-        GetConversionFactorToFeetFeatureClass = GetConversionFactorToFeet1(pSpatRef)
+        GetConversionFactorToFeetFeatureClass = GetConversionFactorToFeetSpatialReference(pSpatRef)
 
     End Function
 
-    Private Function GetConversionFactorToFeet1(ByRef aoISpatialReference As ISpatialReference) As Double
+    Private Function GetConversionFactorToFeetSpatialReference(ByRef aoISpatialReference As ISpatialReference) As Double
 
         'description: returns the number of source units in one foot, from the linear unit of the spatial reference
         'arguments: aoISpatialReference - spatial reference of the value to be converted
         'returns: 0.3048 for metres; dividing a value by it gives feet
 
-        GetConversionFactorToFeet1 = 0.3048 / CType(aoISpatialReference, IProjectedCoordinateSystem).CoordinateUnit.MetersPerUnit
+        GetConversionFactorToFeetSpatialReference = 0.3048 / CType(aoISpatialReference, IProjectedCoordinateSystem).CoordinateUnit.MetersPerUnit
 
     End Function
 

@@ -211,38 +211,38 @@ Partial Public Class frm00Main
                     If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
                     ' FindField returns -1 if the field name is not present, and that value would
                     ' be stored as the ordinal.
-                    objIndicator.FieldOrdinalA = aoIFeatureClassWatershedWorking.FindField(strField)
+                    objIndicator.FieldOrdinalUN = aoIFeatureClassWatershedWorking.FindField(strField)
 
                     strField = objIndicator.FieldName & "WD"
                     intType = 3
                     If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
-                    objIndicator.FieldOrdinalB = aoIFeatureClassWatershedWorking.FindField(strField)
+                    objIndicator.FieldOrdinalWD = aoIFeatureClassWatershedWorking.FindField(strField)
 
                     strField = objIndicator.FieldName & "WA"
                     intType = 3
                     If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
-                    objIndicator.FieldOrdinalC = aoIFeatureClassWatershedWorking.FindField(strField)
+                    objIndicator.FieldOrdinalWA = aoIFeatureClassWatershedWorking.FindField(strField)
 
                     strField = objIndicator.FieldName & "RS"
                     intType = 3
                     If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
-                    objIndicator.FieldOrdinalD = aoIFeatureClassWatershedWorking.FindField(strField)
+                    objIndicator.FieldOrdinalRS = aoIFeatureClassWatershedWorking.FindField(strField)
                 Next
 
                 strField = mobjCategories.Item(intCategoryId).FieldName & "WD"
                 intType = 3
                 If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
-                mobjCategories.Item(intCategoryId).FieldOrdinalB = aoIFeatureClassWatershedWorking.FindField(strField)
+                mobjCategories.Item(intCategoryId).FieldOrdinalWD = aoIFeatureClassWatershedWorking.FindField(strField)
 
                 strField = mobjCategories.Item(intCategoryId).FieldName & "WA"
                 intType = 3
                 If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
-                mobjCategories.Item(intCategoryId).FieldOrdinalC = aoIFeatureClassWatershedWorking.FindField(strField)
+                mobjCategories.Item(intCategoryId).FieldOrdinalWA = aoIFeatureClassWatershedWorking.FindField(strField)
 
                 strField = mobjCategories.Item(intCategoryId).FieldName & "RS"
                 intType = 3
                 If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
-                mobjCategories.Item(intCategoryId).FieldOrdinalD = aoIFeatureClassWatershedWorking.FindField(strField)
+                mobjCategories.Item(intCategoryId).FieldOrdinalRS = aoIFeatureClassWatershedWorking.FindField(strField)
             End If
         Next
 
@@ -338,7 +338,7 @@ Finish:
                                     '---Determine the layers---
                                     objWorking = New clsFeaturePathInfo(aoIWorkspace.PathName, CType(cboFeatureLayerAnalysisArea.SelectedItem, clsComboLayerItem).Name & "_R")
 
-                                    If ArcToolboxConvertWatershedWorkingToRasterA(aoIWorkspace,
+                                    If ArcToolboxConvertWatershedWorkingToRaster(aoIWorkspace,
                                                                                   objFcInfoWatershedWorking, strWatershedWorkingOidFieldName,
                                                                                   objInput, objWorking,
                                                                                   objErrors) Then
@@ -352,12 +352,12 @@ Finish:
                                         blnSuccess = True
 
                                     Case 201, 206, 313, 406
-                                        blnSuccess = PreprocessPointCountItemNew(aoIWorkspace, intCategoryId, intIndicatorId,
+                                        blnSuccess = PreprocessPointCountItem(aoIWorkspace, intCategoryId, intIndicatorId,
                                                                               objFcInfoWatershedWorking, objInput, "",
                                                                               "Join_Count", Nothing, objErrors)
 
                                     Case 411
-                                        blnSuccess = PreprocessPointCountItemNew(aoIWorkspace, intCategoryId, intIndicatorId,
+                                        blnSuccess = PreprocessPointCountItem(aoIWorkspace, intCategoryId, intIndicatorId,
                                                                               objFcInfoWatershedWorking, objInput, objIndicator.Fields(0) & " = 'DEGRADATION' OR " & objIndicator.Fields(0) & " = 'PROTECTION'",
                                                                               "Join_Count", Nothing, objErrors)
 
@@ -380,7 +380,7 @@ Finish:
                                         '---Determine the field map---
                                         GPFieldMap = GetSumFieldMapping(aoIWorkspace, objFcInfoWatershedWorking, objInput, objIndicator.Fields(0))
 
-                                        blnSuccess = PreprocessPointCountItemNew(aoIWorkspace, intCategoryId, intIndicatorId,
+                                        blnSuccess = PreprocessPointCountItem(aoIWorkspace, intCategoryId, intIndicatorId,
                                                                               objFcInfoWatershedWorking, objInput, "",
                                                                               objIndicator.Fields(0), GPFieldMap, objErrors)
 

@@ -60,7 +60,7 @@ Partial Public Class frm00Main
             objFcInfoZ = New clsFeaturePathInfo(aoIWorkspace.PathName, objFcInfoTargetRaster.FeatureNameNoSuffix & "_Z")
             ' Zones come from the watershed working raster. The table named after the target
             ' raster plus "_Z" is temporary and is deleted once its values are loaded.
-            If ArcToolboxpatialAnalystToolsZonalStatisticsAsTable(aoIWorkspace, objFcInfoWatershedWorkingRaster, objFcInfoTargetRaster, objFcInfoZ, objErrors) Then
+            If ArcToolboxSpatialAnalystToolsZonalStatisticsAsTable(aoIWorkspace, objFcInfoWatershedWorkingRaster, objFcInfoTargetRaster, objFcInfoZ, objErrors) Then
 
                 ' Rows are keyed by the zone VALUE field, and the statistic column named MEAN or
                 ' SUM holds the result.
@@ -78,10 +78,10 @@ Partial Public Class frm00Main
 
 
     ''' <summary>
-    ''' Loads per-watershed point results made by GeneratePointCountNew, filtered by strWhere and
+    ''' Loads per-watershed point results made by GeneratePointCount, filtered by strWhere and
     ''' aggregated by the given field mapping, into the given category and indicator.
     ''' </summary>
-    Private Function PreprocessPointCountItemNew(ByRef aoIWorkspace As IWorkspace, _
+    Private Function PreprocessPointCountItem(ByRef aoIWorkspace As IWorkspace, _
                                               ByVal intCategoryId As Integer, _
                                               ByVal intIndicatorId As Integer, _
                                               ByVal objFcInfoWatershedWorking As clsFeaturePathInfo, _
@@ -105,7 +105,7 @@ Partial Public Class frm00Main
         objFcInfoZ = New clsFeaturePathInfo(aoIWorkspace.PathName, objFcInfoWatershedWorking.FeatureNameNoSuffix & "_Z")
 
 
-        If Not GeneratePointCountNew(aoIWorkspace, objFcInfoWatershedWorking, objFcInfoPointLayer, objFcInfoZ, strWhere, aoGPFieldMappingClass, objErrors) Then
+        If Not GeneratePointCount(aoIWorkspace, objFcInfoWatershedWorking, objFcInfoPointLayer, objFcInfoZ, strWhere, aoGPFieldMappingClass, objErrors) Then
 
         Else
 
@@ -245,7 +245,7 @@ Partial Public Class frm00Main
         lblProgress.Text = "Data Load:  " & objFcInfoJoin.FeatureNameNoSuffix
         WriteLogMsgDetail(True, "    Date Load:  " & objFcInfoJoin.FeatureNameNoSuffix)
 
-        objFClass = GetFeatureClassNew(aoIWorkspace, objFcInfoS2, objErrors)
+        objFClass = GetFeatureClass(aoIWorkspace, objFcInfoS2, objErrors)
 
         ' Relies on the intersect output holding the target feature's id at field position 2,
         ' right after the object id and shape. Swapping the intersect inputs or changing which
@@ -339,7 +339,7 @@ ExitFunction:
         Dim objFeatureCursor As IFeatureCursor
         Dim objFeature As IFeature
         Dim intField As Integer
-        objFClass = GetFeatureClassNew(aoIWorkspace, objFcInfoTarget, objErrors)
+        objFClass = GetFeatureClass(aoIWorkspace, objFcInfoTarget, objErrors)
         objFeatureCursor = objFClass.Search(Nothing, True)
         objFeature = objFeatureCursor.NextFeature
         ' strField must exist in the target layer, and its values are read as doubles.
@@ -383,7 +383,7 @@ ExitFunction:
 
             Call clsGeneral.ReleaseComObject(objFeatureCursor)
             Call clsGeneral.ReleaseComObject(objFClass)
-            objFClass = GetFeatureClassNew(aoIWorkspace, objFcInfo1, objErrors)
+            objFClass = GetFeatureClass(aoIWorkspace, objFcInfo1, objErrors)
             objFeatureCursor = objFClass.Search(Nothing, True)
 
             Dim dblValue1 As Double
@@ -477,7 +477,7 @@ ExitFunction:
         Dim objFeatureCursor As IFeatureCursor
         Dim objFeature As IFeature
         Dim intField As Integer
-        objFClass = GetFeatureClassNew(aoIWorkspace, objFcInfoTarget, objErrors)
+        objFClass = GetFeatureClass(aoIWorkspace, objFcInfoTarget, objErrors)
         objFeatureCursor = objFClass.Search(Nothing, True)
         objFeature = objFeatureCursor.NextFeature
         intField = objFClass.Fields.FindField(strField)
@@ -519,7 +519,7 @@ ExitFunction:
 
             Call clsGeneral.ReleaseComObject(objFeatureCursor)
             Call clsGeneral.ReleaseComObject(objFClass)
-            objFClass = GetFeatureClassNew(aoIWorkspace, objFcInfo1, objErrors)
+            objFClass = GetFeatureClass(aoIWorkspace, objFcInfo1, objErrors)
             objFeatureCursor = objFClass.Search(Nothing, True)
 
             Dim dblValue1 As Double

@@ -75,7 +75,7 @@ Partial Public Class frm00Main
 		lblProgress.Text = "Data Load:  " & objFcInfoIntersect.FeatureNameNoSuffix
 		WriteLogMsgDetail(True, "    Date Load:  " & objFcInfoIntersect.FullPathDefaultWorkspace(aoIWorkspace))
 		System.Windows.Forms.Application.DoEvents()
-		objFeatureClass = GetFeatureClassNew(aoIWorkspace, objFcInfoIntersect, objErrors)
+		objFeatureClass = GetFeatureClass(aoIWorkspace, objFcInfoIntersect, objErrors)
 		objFeatureCursor = objFeatureClass.Search(Nothing, True)
 		objFeature = objFeatureCursor.NextFeature()
         Dim dicFwaToVaa As New Dictionary(Of Integer, Double)
@@ -103,7 +103,7 @@ Partial Public Class frm00Main
         System.Windows.Forms.Application.DoEvents()
         clsGeneral.ReleaseComObject(objFeatureCursor)
         clsGeneral.ReleaseComObject(objFeatureClass)
-        objFeatureClass = GetFeatureClassNew(aoIWorkspace, objFcInfoWatershedWorkingIntersect, objErrors)
+        objFeatureClass = GetFeatureClass(aoIWorkspace, objFcInfoWatershedWorkingIntersect, objErrors)
         objFeatureCursor = objFeatureClass.Search(Nothing, True)
         objFeature = objFeatureCursor.NextFeature()
         Dim dicResults As New Dictionary(Of Integer, Double)
@@ -127,7 +127,7 @@ Partial Public Class frm00Main
         System.Windows.Forms.Application.DoEvents()
         clsGeneral.ReleaseComObject(objFeatureCursor)
         clsGeneral.ReleaseComObject(objFeatureClass)
-        objFeatureClass = GetFeatureClassNew(aoIWorkspace, objFcInfoWatershedWorkingIntersectTable, objErrors)
+        objFeatureClass = GetFeatureClass(aoIWorkspace, objFcInfoWatershedWorkingIntersectTable, objErrors)
         objFeatureCursor = objFeatureClass.Search(Nothing, True)
         objFeature = objFeatureCursor.NextFeature()
         dicComid = New Dictionary(Of Integer, List(Of MeasureValue))
@@ -224,7 +224,7 @@ Cleanup:
         lblProgress.Text = "Data Load:  " & objFcIntersect.FeatureNameNoSuffix
         WriteLogMsgDetail(True, "    Date Load:  " & objFcIntersect.FullPathDefaultWorkspace(aoIWorkspace))
         System.Windows.Forms.Application.DoEvents()
-        objFeatureClass = GetFeatureClassNew(aoIWorkspace, objFcIntersect, objErrors)
+        objFeatureClass = GetFeatureClass(aoIWorkspace, objFcIntersect, objErrors)
         objFeatureCursor = objFeatureClass.Search(Nothing, True)
         objFeature = objFeatureCursor.NextFeature()
         dicIntersectValues = New Dictionary(Of Integer, Double)
@@ -316,7 +316,7 @@ Cleanup:
         lblProgress.Text = "Data Load:  " & objFcInfoTarget.FeatureNameNoSuffix
         WriteLogMsgDetail(True, "    Date Load:  " & objFcInfoTarget.FullPathDefaultWorkspace(aoIWorkspace))
         System.Windows.Forms.Application.DoEvents()
-        objFeatureClass = GetFeatureClassNew(aoIWorkspace, objFcInfoTarget, objErrors)
+        objFeatureClass = GetFeatureClass(aoIWorkspace, objFcInfoTarget, objErrors)
 
         ' Matching OIDs are collected from the original layer because the intersect output keeps
         ' only FIDs, not strField.
@@ -340,7 +340,7 @@ Cleanup:
         System.Windows.Forms.Application.DoEvents()
         clsGeneral.ReleaseComObject(objFeatureCursor)
         clsGeneral.ReleaseComObject(objFeatureClass)
-        objFeatureClass = GetFeatureClassNew(aoIWorkspace, objFcIntersect, objErrors)
+        objFeatureClass = GetFeatureClass(aoIWorkspace, objFcIntersect, objErrors)
         objFeatureCursor = objFeatureClass.Search(Nothing, True)
         objFeature = objFeatureCursor.NextFeature()
         dicIntersectValuesTotal = New Dictionary(Of Integer, Double)
@@ -430,7 +430,7 @@ Cleanup:
 		System.Windows.Forms.Application.DoEvents()
 
 		blnReturn = False
-		objFeatureClass = GetFeatureClassNew(aoIWorkspace, objFcInfoTarget, objErrors)
+		objFeatureClass = GetFeatureClass(aoIWorkspace, objFcInfoTarget, objErrors)
 		objFeatureCursor = objFeatureClass.Search(Nothing, True)
 		objFeature = objFeatureCursor.NextFeature()
         ' Keyed by target OID: full length and both field values, read before intersecting since
@@ -461,7 +461,7 @@ Cleanup:
 		System.Windows.Forms.Application.DoEvents()
 		clsGeneral.ReleaseComObject(objFeatureCursor)
 		clsGeneral.ReleaseComObject(objFeatureClass)
-		objFeatureClass = GetFeatureClassNew(aoIWorkspace, objFcIntersect, objErrors)
+		objFeatureClass = GetFeatureClass(aoIWorkspace, objFcIntersect, objErrors)
 		objFeatureCursor = objFeatureClass.Search(Nothing, True)
 		objFeature = objFeatureCursor.NextFeature()
 		dicResults = New Dictionary(Of Integer, MeasureValue)

@@ -239,7 +239,7 @@ Partial Public Class frm00Main
             objFcInfoWatershed = CType(cboFeatureLayerAnalysisArea.SelectedItem, clsComboLayerItem).FcInfoFeature
             aoIFeatureClassWatershedWorking = GetWorkingWatershedFeatureClass(aoIWorkspace, objFcInfoWatershed, objFcInfoWatershedWorking, mobjCategories, objErrors)
             If aoIFeatureClassWatershedWorking IsNot Nothing AndAlso Not mblnCancel Then
-                aoIFeatureClassWatershed = GetFeatureClassNew(aoIWorkspace, objFcInfoWatershed, objErrors)
+                aoIFeatureClassWatershed = GetFeatureClass(aoIWorkspace, objFcInfoWatershed, objErrors)
                 intFieldOid = aoIFeatureClassWatershedWorking.FindField("ObjectId_")
                 If PreProcessData(aoIWorkspace, aoIFeatureClassWatershedWorking, 0, aoIFeatureClassWatershedWorking.OIDFieldName, objFcInfoWatershedWorking, _
                                   aoIFeatureClassWatershed, intFieldOid, objErrors) AndAlso Not mblnCancel Then

@@ -243,7 +243,7 @@ Partial Public Class frm00Main
         ' focus map as a new layer, named by its alias.
         objFeatureLayer = FindFeatureLayer(objFcInfoWatershedWorking)
         If objFeatureLayer Is Nothing Then
-            objFeatureClass = GetFeatureClassNew(aoIWorkspace, objFcInfoWatershedWorking, objErrors)
+            objFeatureClass = GetFeatureClass(aoIWorkspace, objFcInfoWatershedWorking, objErrors)
             If objFeatureClass IsNot Nothing Then
                 objFeatureLayer = New FeatureLayer
                 objFeatureLayer.FeatureClass = objFeatureClass
@@ -251,7 +251,7 @@ Partial Public Class frm00Main
                 MiraTro.GetFocusMap.AddLayer(objFeatureLayer)
             End If
         End If
-        ' GetFeatureClassNew has listed why the feature class could not be opened.
+        ' GetFeatureClass has listed why the feature class could not be opened.
         If objFeatureLayer Is Nothing Then Exit Sub
 
         objTable = CType(objFeatureLayer.FeatureClass, ITable)
@@ -597,7 +597,7 @@ Partial Public Class frm00Main
                 objErrors.Add(New clsErrorMsg(1, "Default " & objIndicator.IndicatorName & " is not defined in table DefaultFeatureClassGeneral"))
                 blnResult = False
             Else
-                objFeatureClass = GetFeatureClassNew(aoIWorkspace, New clsFeaturePathInfo(aoIWorkspace.PathName, objRow.Value(intField).ToString), objErrors)
+                objFeatureClass = GetFeatureClass(aoIWorkspace, New clsFeaturePathInfo(aoIWorkspace.PathName, objRow.Value(intField).ToString), objErrors)
                 If objFeatureClass Is Nothing Then
                     objErrors.Add(New clsErrorMsg(1, "Feature class " & objRow.Value(intField).ToString & " defined for " & objIndicator.IndicatorName & " does not exist in the database"))
                     blnResult = False

@@ -123,7 +123,7 @@ Partial Public Class frm00Main
     End Function
 
     Private Sub CheckFeatureClass(ByRef aoIWorkspace As IWorkspace, ByRef objErrors As List(Of clsErrorMsg), ByRef objIndicator As clsIndicator, ByRef objFcInfo As clsFeaturePathInfo)
-        Dim objFc As IFeatureClass = GetFeatureClassNew(aoIWorkspace, objFcInfo, objErrors)
+        Dim objFc As IFeatureClass = GetFeatureClass(aoIWorkspace, objFcInfo, objErrors)
         If objFc Is Nothing Then
             AddError(objErrors, 1, objFcInfo.FeatureNameNoSuffix & ":  Feature class not found in geodatabase")
         Else
@@ -171,13 +171,13 @@ Partial Public Class frm00Main
             ' They still need to be able to be changed by the user
             txtCategoryWeightingFactorFlooding.Text = dblWeight.ToString("N1")
             MiraTro.SetDefaultCategoryWeight(2, dblWeight)
-            txtCategoryWeightingFactorFlooding1.Text = txtCategoryWeightingFactorFlooding.Text
+            txtCategoryWeightingFactorFloodingDefault.Text = txtCategoryWeightingFactorFlooding.Text
             txtCategoryWeightingFactorWatershedHealth.Text = dblWeight.ToString("N1")
             MiraTro.SetDefaultCategoryWeight(3, dblWeight)
-            txtCategoryWeightingFactorWatershedHealth1.Text = txtCategoryWeightingFactorWatershedHealth.Text
+            txtCategoryWeightingFactorWatershedHealthDefault.Text = txtCategoryWeightingFactorWatershedHealth.Text
             txtCategoryWeightingFactorWaterQuality.Text = (100 - dblWeight * 2).ToString("N1")
             MiraTro.SetDefaultCategoryWeight(4, 100 - dblWeight * 2)
-            txtCategoryWeightingFactorWaterQuality1.Text = txtCategoryWeightingFactorWaterQuality.Text
+            txtCategoryWeightingFactorWaterQualityDefault.Text = txtCategoryWeightingFactorWaterQuality.Text
             For Each grdX In mobjGrids
                 ' The last grid row is the totals row, so RowCount - 1 is the indicator count. For
                 ' example, 3 indicators give 33.3 each, and the last indicator gets 100 - 33.3 * 2
@@ -233,15 +233,15 @@ Partial Public Class frm00Main
                 End If
                 If objWeights.ContainsKey(2) Then
                     txtCategoryWeightingFactorFlooding.Text = objWeights.Item(2).ToString("N1")
-                    txtCategoryWeightingFactorFlooding1.Text = objWeights.Item(2).ToString("N1")
+                    txtCategoryWeightingFactorFloodingDefault.Text = objWeights.Item(2).ToString("N1")
                 End If
                 If objWeights.ContainsKey(4) Then
                     txtCategoryWeightingFactorWaterQuality.Text = objWeights.Item(4).ToString("N1")
-                    txtCategoryWeightingFactorWaterQuality1.Text = objWeights.Item(4).ToString("N1")
+                    txtCategoryWeightingFactorWaterQualityDefault.Text = objWeights.Item(4).ToString("N1")
                 End If
                 If objWeights.ContainsKey(3) Then
                     txtCategoryWeightingFactorWatershedHealth.Text = objWeights.Item(3).ToString("N1")
-                    txtCategoryWeightingFactorWatershedHealth1.Text = objWeights.Item(3).ToString("N1")
+                    txtCategoryWeightingFactorWatershedHealthDefault.Text = objWeights.Item(3).ToString("N1")
                 End If
 
                 ReleaseComObject(objCursor)
@@ -295,19 +295,19 @@ Partial Public Class frm00Main
     Private Sub CalculateCategoryOverallTotal()
         Dim dblValue As Double = 0
         With txtCategoryWeightingFactorFlooding
-            ' The "1" text box holds the loaded default. The live value turns bold when its
+            ' The Default text box holds the loaded default. The live value turns bold when its
             ' trimmed text differs. This is a text comparison, so "33.3" and "33.30" count as
             ' different.
-            .Font = New Font(.Font, IIf(String.Compare(txtCategoryWeightingFactorFlooding1.Text.Trim, txtCategoryWeightingFactorFlooding.Text.Trim) = 0, FontStyle.Regular, FontStyle.Bold))
+            .Font = New Font(.Font, IIf(String.Compare(txtCategoryWeightingFactorFloodingDefault.Text.Trim, txtCategoryWeightingFactorFlooding.Text.Trim) = 0, FontStyle.Regular, FontStyle.Bold))
             ' Non-numeric text adds nothing to the total, so a blank box counts as 0.
             If IsNumeric(.Text) Then dblValue += CDbl(.Text)
         End With
         With txtCategoryWeightingFactorWaterQuality
-            .Font = New Font(.Font, IIf(String.Compare(txtCategoryWeightingFactorWaterQuality1.Text.Trim, txtCategoryWeightingFactorWaterQuality.Text.Trim) = 0, FontStyle.Regular, FontStyle.Bold))
+            .Font = New Font(.Font, IIf(String.Compare(txtCategoryWeightingFactorWaterQualityDefault.Text.Trim, txtCategoryWeightingFactorWaterQuality.Text.Trim) = 0, FontStyle.Regular, FontStyle.Bold))
             If IsNumeric(.Text) Then dblValue += CDbl(.Text)
         End With
         With txtCategoryWeightingFactorWatershedHealth
-            .Font = New Font(.Font, IIf(String.Compare(txtCategoryWeightingFactorWatershedHealth1.Text.Trim, txtCategoryWeightingFactorWatershedHealth.Text.Trim) = 0, FontStyle.Regular, FontStyle.Bold))
+            .Font = New Font(.Font, IIf(String.Compare(txtCategoryWeightingFactorWatershedHealthDefault.Text.Trim, txtCategoryWeightingFactorWatershedHealth.Text.Trim) = 0, FontStyle.Regular, FontStyle.Bold))
             If IsNumeric(.Text) Then dblValue += CDbl(.Text)
         End With
         txtCategoryWeightingFactorTotal.Text = dblValue.ToString("N1")
@@ -364,11 +364,11 @@ Partial Public Class frm00Main
 
     Public Sub PopulateDefaultFeatureClasses(ByRef aoIWorkspace As IWorkspace)
         ' The general table is read first, so the indicator table overrides it for any shared id.
-        Me.PopulateDefaultFeatureClasses1(aoIWorkspace, "DefaultFeatureClassGeneral", "GeneralDataId")
-        Me.PopulateDefaultFeatureClasses1(aoIWorkspace, "DefaultFeatureClassIndicator", "IndicatorId")
+        Me.PopulateDefaultFeatureClassesFromTable(aoIWorkspace, "DefaultFeatureClassGeneral", "GeneralDataId")
+        Me.PopulateDefaultFeatureClassesFromTable(aoIWorkspace, "DefaultFeatureClassIndicator", "IndicatorId")
     End Sub
 
-    Public Sub PopulateDefaultFeatureClasses1(ByRef aoIWorkspace As IWorkspace, ByRef strTable As String, ByRef strFieldId As String)
+    Public Sub PopulateDefaultFeatureClassesFromTable(ByRef aoIWorkspace As IWorkspace, ByRef strTable As String, ByRef strFieldId As String)
         Dim objTable As ITable = clsDbFunctions.FindTableName(aoIWorkspace, strTable, False)
         Dim objCursor As ICursor = Nothing
         Dim objRow As IRow = Nothing
@@ -472,7 +472,7 @@ Partial Public Class frm00Main
         Dim objFcWatershed As IFeatureClass = Nothing
 
         ' create the working watershed
-        objFcWatershed = GetFeatureClassNew(aoIWorkspace, objFcInfoWatershedIn, objErrors)
+        objFcWatershed = GetFeatureClass(aoIWorkspace, objFcInfoWatershedIn, objErrors)
         ' create an object id field
         If mblnCancel _
             OrElse Not CreateField(objFcWatershed, "ObjectId_", 1, objErrors) _
@@ -488,7 +488,7 @@ Partial Public Class frm00Main
         If Not Me.ArcToolboxAnalysisClip(aoIWorkspace, objFcInfoWatershedIn, mobjCategories.Item(1).Indicators.Item(102).DefaultFeaturePathInfo, objFcInfoWatershedOut, objErrors) Then GoTo Done
         If pbProgress.Value + 1 <= pbProgress.Maximum Then pbProgress.Value += 1
 
-        objFc = GetFeatureClassNew(aoIWorkspace, objFcInfoWatershedOut, objErrors)
+        objFc = GetFeatureClass(aoIWorkspace, objFcInfoWatershedOut, objErrors)
         ' create the fields
         AddCalculatedFields(objIndicators, objFc, objErrors)
 Done:
@@ -529,7 +529,7 @@ Done:
     End Function
 
     ' this will reduce disk usage but could significantly increase processing time
-    Private Function GeneratePointCountNew(ByRef aoIWorkspace As IWorkspace, ByRef objFcInfoTarget As clsFeaturePathInfo, ByRef objFcInfoJoin As clsFeaturePathInfo, ByRef objFcInfoOut As clsFeaturePathInfo, ByRef strWhere As String, ByRef objFieldMap As GPFieldMappingClass, ByRef objErrors As List(Of clsErrorMsg)) As Boolean
+    Private Function GeneratePointCount(ByRef aoIWorkspace As IWorkspace, ByRef objFcInfoTarget As clsFeaturePathInfo, ByRef objFcInfoJoin As clsFeaturePathInfo, ByRef objFcInfoOut As clsFeaturePathInfo, ByRef strWhere As String, ByRef objFieldMap As GPFieldMappingClass, ByRef objErrors As List(Of clsErrorMsg)) As Boolean
         Dim objFcInfoSelect As clsFeaturePathInfo
         ' With a where clause, matching features go into a temporary "<name>_1" class in the
         ' workspace, and that class is joined instead of the source.
@@ -542,7 +542,7 @@ Done:
         lblProgress.Text = "Spatial Join:  " & objFcInfoJoin.FeatureNameNoSuffix
         ' Lets the label repaint before the spatial join blocks the UI thread.
         Application.DoEvents()
-        GeneratePointCountNew = ArcToolboxAnalysisToolsSpatialJoin(aoIWorkspace, objFcInfoTarget, objFcInfoSelect, objFcInfoOut, objFieldMap, objErrors)
+        GeneratePointCount = ArcToolboxAnalysisToolsSpatialJoin(aoIWorkspace, objFcInfoTarget, objFcInfoSelect, objFcInfoOut, objFieldMap, objErrors)
         ' The temporary class is deleted only when one was made. With no where clause the source
         ' itself was joined and must not be deleted.
         If strWhere.Length > 0 Then Me.ArcToolboxDataManagementDelete(aoIWorkspace, objFcInfoSelect, esriDatasetType.esriDTFeatureClass)

@@ -186,7 +186,7 @@ Partial Public Class frm00Main
         Dim pFeatureLayer As IFeatureLayer = Nothing
         Dim pFeatureClass As IFeatureClass
 
-        pFeatureClass = GetFeatureClassNew(aoIWorkspace, objFeaturePathInfo, objErrors)
+        pFeatureClass = GetFeatureClass(aoIWorkspace, objFeaturePathInfo, objErrors)
         ' The layer is returned as Nothing whenever the feature class could not be opened. The
         ' reason is already recorded in objErrors.
         If Not pFeatureClass Is Nothing Then
@@ -198,7 +198,7 @@ Partial Public Class frm00Main
 
     End Function
 
-    Private Function GetFeatureClassNew(ByRef aoIWorkspace As IWorkspace, _
+    Private Function GetFeatureClass(ByRef aoIWorkspace As IWorkspace, _
                                         ByRef objFeaturePathInfo As clsFeaturePathInfo, _
                                         ByRef objErrors As List(Of clsErrorMsg)) _
                                         As IFeatureClass
@@ -539,7 +539,7 @@ Partial Public Class frm00Main
         Public Const Col01IndicatorId As Integer = 1
         Public Const Col02IndicatorName As Integer = 2
         Public Const Col03Weight As Integer = 3
-        Public Const Col04Weight1 As Integer = 4
+        Public Const Col04DefaultWeight As Integer = 4
         Public Const Col05Layer As Integer = 5
         Public Const Col06AddLayer As Integer = 6
     End Class

@@ -116,11 +116,11 @@ Partial Public Class frm00Main
         End With
 
         'Name column
-        Dim objColumn3IndicatorName As DataGridViewTextBoxColumn = New DataGridViewTextBoxColumn
-        With objColumn3IndicatorName
+        Dim objColumn2IndicatorName As DataGridViewTextBoxColumn = New DataGridViewTextBoxColumn
+        With objColumn2IndicatorName
             .AutoSizeMode = DataGridViewAutoSizeColumnMode.AllCells
             .HeaderText = "Indicator"
-            .Name = "objColumn3IndicatorName"
+            .Name = "objColumn2IndicatorName"
             .ReadOnly = True
             .SortMode = DataGridViewColumnSortMode.NotSortable
             'Header Cell Style
@@ -135,11 +135,11 @@ Partial Public Class frm00Main
         End With
 
         'Weight
-        Dim objColumn4Weight As DataGridViewTextBoxColumn = New DataGridViewTextBoxColumn
-        With objColumn4Weight
+        Dim objColumn3Weight As DataGridViewTextBoxColumn = New DataGridViewTextBoxColumn
+        With objColumn3Weight
             .AutoSizeMode = DataGridViewAutoSizeColumnMode.AllCells
             .HeaderText = "Weight"
-            .Name = "objColumn4Weight"
+            .Name = "objColumn3Weight"
             .SortMode = DataGridViewColumnSortMode.NotSortable
             .MinimumWidth = 50
             'Header Cell Style
@@ -160,11 +160,11 @@ Partial Public Class frm00Main
         End With
 
         'Default Weight
-        Dim objColumn4Weight1 As DataGridViewTextBoxColumn = New DataGridViewTextBoxColumn
-        With objColumn4Weight1
+        Dim objColumn4DefaultWeight As DataGridViewTextBoxColumn = New DataGridViewTextBoxColumn
+        With objColumn4DefaultWeight
             .AutoSizeMode = DataGridViewAutoSizeColumnMode.AllCells
             .HeaderText = "Default" & vbCrLf & "Weight"
-            .Name = "objColumn4Weight1"
+            .Name = "objColumn4DefaultWeight"
             .SortMode = DataGridViewColumnSortMode.NotSortable
             .MinimumWidth = 50
             ' Default weights are for reference only and cannot be edited.
@@ -218,8 +218,8 @@ Partial Public Class frm00Main
         With objDataGridView.Columns
             ' This order fixes the column indexes used everywhere else in the form. Inserting or
             ' reordering a column here means updating every numeric index in the grid handlers.
-            .AddRange(objColumn0CategoryId, objColumn1IndicatorId, objColumn3IndicatorName, _
-                       objColumn4Weight, objColumn4Weight1, objColumn5Layer, objColumn6AddLayer)
+            .AddRange(objColumn0CategoryId, objColumn1IndicatorId, objColumn2IndicatorName, _
+                       objColumn3Weight, objColumn4DefaultWeight, objColumn5Layer, objColumn6AddLayer)
         End With
         ' This has to run after AddRange, because it looks up the combo column by index 5.
         DataGridViewSetupComboBoxColumn(objLayers, objDataGridView)

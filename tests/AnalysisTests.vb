@@ -261,7 +261,7 @@ Public Class AnalysisTests
         objErrors = objArgs(4)
         Assert.NotNull(objWorking)
         objArgs = {objWs, objFcInfoIn, objErrors}
-        Dim objWatershed As IFeatureClass = CType(CallPrivate(frm, "GetFeatureClassNew", objArgs), IFeatureClass)
+        Dim objWatershed As IFeatureClass = CType(CallPrivate(frm, "GetFeatureClass", objArgs), IFeatureClass)
         objArgs = {objWs, objWorking, 0, objWorking.OIDFieldName, objFcInfoOut, objWatershed, objWorking.FindField("ObjectId_"), objErrors}
         Dim blnResult As Boolean = CBool(CallPrivate(frm, "PreProcessData", objArgs))
         objErrors = objArgs(7)
