@@ -1,5 +1,6 @@
 Option Explicit On
 Imports System.Collections.Generic
+Imports ESRI.ArcGIS.Geometry
 
 ''' <summary>
 ''' One catalog entry: its fixed description (source layer, field names, layer and geometry codes)
@@ -211,136 +212,57 @@ Public Class clsIndicator
     Public Shared Function GetIndicators(ByRef intCategory As Integer) As Dictionary(Of Integer, clsIndicator)
         Dim objIndicators As New Dictionary(Of Integer, clsIndicator)
 
-        Dim int01Watershed As Integer
-        Dim int02ProjectArea As Integer
-        Dim int03Population As Integer
-        Dim int04Streams As Integer
-        Dim int05CountyBoundaries As Integer
-        Dim int06RoadsLocal As Integer
-        Dim int07RoadsState As Integer
-
-        Dim int01NfipClaimsperSquareMile As Integer
-        Dim int02FemaRiskDeciles As Integer
-        Dim int03AverageAnnualizedFloodLoss As Integer
-        Dim int04PopulationinFloodplain As Integer
-        Dim int05ErosionPotential As Integer
-        Dim int06RepetitiveLossPropertiesperSquareMile As Integer
-        Dim int07SiteSpecificFloodingIssuesPerSqMile As Integer
-
-        Dim int01percentImpervious As Integer
-        Dim int02PopulationDensity As Integer
-        Dim int03PercentofWatershedasWetlands As Integer
-        Dim int04PercentAsHydricSoils As Integer
-        Dim int05PercentofStreamMileswithRiparianBuffer As Integer
-        Dim int06PercentofWatershedwithTreeCover As Integer
-        Dim int07PercentWithCriticalHabitat As Integer
-        Dim int08PercentOfStreamMilesWithHighValueDesignation As Integer
-        Dim int09SiteSpecificWatershedHealthIssuesPerSquareMile As Integer
-        Dim int10PercentageOfTotalAreaConvertedToImperviousCover As Integer
-        Dim int13ActiveDamsPerSquareMile As Integer
-
-        Dim int01EstimatedSedimentLoading As Integer
-        Dim int02EstimatedNitrogenLoading As Integer
-        Dim int03EstimatedPhosphorousLoading As Integer
-        Dim int04PercentofStreamMilesImpaired As Integer
-        Dim int05PercentofStreamMileswithTMDL As Integer
-        Dim int06LegacyDamsPerSquareMile As Integer
-        Dim int07PercentofWatershedwithSSOs As Integer
-        Dim int08SiteSpecificWaterQualityIssues As Integer
-        Dim int09AgriculturalConsiderations1 As Integer
-        Dim int11WaterDegradationSources As Integer
-
-        ' These locals only carry the ids. They must match the constants in the nested Indicators
-        ' classes, or lookups by constant will miss.
         Select Case intCategory
 
             Case 1 '01Other
-                int01Watershed = 101
-                int02ProjectArea = 102
-                int03Population = 103
-                int04Streams = 104
-                int05CountyBoundaries = 105
-                int06RoadsLocal = 106
-                int07RoadsState = 107
-
                 ' When the optional arguments are left out, the field name is "" and the field
                 ' list is Nothing. Entry 103 therefore has a field list but no field name.
-                AddNewItemToDictionary(objIndicators, intCategory, int01Watershed, False, 2, 4, "Analysis Area", "Watersheds_ERRI_Small_2009")
-                AddNewItemToDictionary(objIndicators, intCategory, int02ProjectArea, True, 2, 4, "Project Area", "Project_Area_FINAL")
-                AddNewItemToDictionary(objIndicators, intCategory, int03Population, False, 2, 4, "Population", "Census_2010_Blocks", , {"POPULATION"})
-                AddNewItemToDictionary(objIndicators, intCategory, int04Streams, True, 2, 3, "Stream", "Total_streams")
-                AddNewItemToDictionary(objIndicators, intCategory, int05CountyBoundaries, True, 2, 4, "County", "PA_Counties")
-                AddNewItemToDictionary(objIndicators, intCategory, int06RoadsLocal, True, 2, 3, "Local Road", "PA_Roads_Local")
-                AddNewItemToDictionary(objIndicators, intCategory, int07RoadsState, True, 2, 3, "State Road", "PA_Roads_State")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category01Other.Type01Watershed, False, enuLayerType.Feature, esriGeometryType.esriGeometryPolygon, "Analysis Area", "Watersheds_ERRI_Small_2009")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category01Other.Type02ProjectArea, True, enuLayerType.Feature, esriGeometryType.esriGeometryPolygon, "Project Area", "Project_Area_FINAL")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category01Other.Type03Population, False, enuLayerType.Feature, esriGeometryType.esriGeometryPolygon, "Population", "Census_2010_Blocks", , {"POPULATION"})
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category01Other.Type04Streams, True, enuLayerType.Feature, esriGeometryType.esriGeometryPolyline, "Stream", "Total_streams")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category01Other.Type05CountyBoundaries, True, enuLayerType.Feature, esriGeometryType.esriGeometryPolygon, "County", "PA_Counties")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category01Other.Type06RoadsLocal, True, enuLayerType.Feature, esriGeometryType.esriGeometryPolyline, "Local Road", "PA_Roads_Local")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category01Other.Type07RoadsState, True, enuLayerType.Feature, esriGeometryType.esriGeometryPolyline, "State Road", "PA_Roads_State")
 
             Case 2 '02Flooding
-                int01NfipClaimsperSquareMile = 201
-                int02FemaRiskDeciles = 202
-                int03AverageAnnualizedFloodLoss = 203
-                int04PopulationinFloodplain = 204
-                int05ErosionPotential = 205
-                int06RepetitiveLossPropertiesperSquareMile = 206
-                int07SiteSpecificFloodingIssuesPerSqMile = 207
-
-                AddNewItemToDictionary(objIndicators, intCategory, int01NfipClaimsperSquareMile, True, 2, 1, "NFIP Claims per Square Mile", "NFIP_Insurance_Claims_2009", "NFIP")
-                AddNewItemToDictionary(objIndicators, intCategory, int02FemaRiskDeciles, True, 2, 4, "FEMA Risk Deciles", "FEMA_Flood_Risk_CensusBlockGroup_Deciles", "RISK", {"DENRISKDEC"})
-                AddNewItemToDictionary(objIndicators, intCategory, int03AverageAnnualizedFloodLoss, True, 2, 4, "Average Annualized Flood Loss per Square Mile", "HAZUS_Total_Annualized_Loss", "ALL", {"TotalLoss"})
-                AddNewItemToDictionary(objIndicators, intCategory, int04PopulationinFloodplain, True, 2, 4, "Percent Population in Floodplain", "Population_in_FEMA_Floodplain_AreaWeighted", "POPFP", {"AREA_POP"})
-                AddNewItemToDictionary(objIndicators, intCategory, int05ErosionPotential, True, 2, 4, "Percent Highly Erodible Land", "Soils_ErodableLand", "EROSION", {"muwathelcl"})
-                AddNewItemToDictionary(objIndicators, intCategory, int06RepetitiveLossPropertiesperSquareMile, True, 2, 1, "Repetitive Loss Properties per Square Mile", "NFIP_RepetativeLoss_2009", "REPLOSS")
-                AddNewItemToDictionary(objIndicators, intCategory, int07SiteSpecificFloodingIssuesPerSqMile, True, 2, 1, "Site Specific Flood Issues per Square Mile", "Site_Specific_Issues_Flooding_Sample", "FLDISS", {"Importance"})
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category02Flooding.Type01NfipClaimsperSquareMile, True, enuLayerType.Feature, esriGeometryType.esriGeometryPoint, "NFIP Claims per Square Mile", "NFIP_Insurance_Claims_2009", "NFIP")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category02Flooding.Type02FemaRiskDeciles, True, enuLayerType.Feature, esriGeometryType.esriGeometryPolygon, "FEMA Risk Deciles", "FEMA_Flood_Risk_CensusBlockGroup_Deciles", "RISK", {"DENRISKDEC"})
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category02Flooding.Type03AverageAnnualizedFloodLoss, True, enuLayerType.Feature, esriGeometryType.esriGeometryPolygon, "Average Annualized Flood Loss per Square Mile", "HAZUS_Total_Annualized_Loss", "ALL", {"TotalLoss"})
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category02Flooding.Type04PopulationinFloodplain, True, enuLayerType.Feature, esriGeometryType.esriGeometryPolygon, "Percent Population in Floodplain", "Population_in_FEMA_Floodplain_AreaWeighted", "POPFP", {"AREA_POP"})
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category02Flooding.Type05ErosionPotential, True, enuLayerType.Feature, esriGeometryType.esriGeometryPolygon, "Percent Highly Erodible Land", "Soils_ErodableLand", "EROSION", {"muwathelcl"})
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category02Flooding.Type06RepetitiveLossPropertiesperSquareMile, True, enuLayerType.Feature, esriGeometryType.esriGeometryPoint, "Repetitive Loss Properties per Square Mile", "NFIP_RepetativeLoss_2009", "REPLOSS")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category02Flooding.Type07SiteSpecificFloodingIssuesPerSqMile, True, enuLayerType.Feature, esriGeometryType.esriGeometryPoint, "Site Specific Flood Issues per Square Mile", "Site_Specific_Issues_Flooding_Sample", "FLDISS", {"Importance"})
 
             Case 3 '03WatershedHealth
-                int01percentImpervious = 301
-                int02PopulationDensity = 302
-                int03PercentofWatershedasWetlands = 303
-                int04PercentAsHydricSoils = 304
-                int05PercentofStreamMileswithRiparianBuffer = 305
-                int06PercentofWatershedwithTreeCover = 306
-                int07PercentWithCriticalHabitat = 307
-                int08PercentOfStreamMilesWithHighValueDesignation = 308
-                int09SiteSpecificWatershedHealthIssuesPerSquareMile = 309
-                int10PercentageOfTotalAreaConvertedToImperviousCover = 310
-
                 ' Ids 311 and 312 are not defined. Gaps are harmless because lookups go by
                 ' dictionary key, not position.
-                int13ActiveDamsPerSquareMile = 313
 
-                AddNewItemToDictionary(objIndicators, intCategory, int01percentImpervious, True, 1, 7, "Percent Impervious", "Watershed_Health_Impervious20006", "PCTIMP")
-                AddNewItemToDictionary(objIndicators, intCategory, int02PopulationDensity, True, 2, 4, "Population Density", "Census_2010_Blocks", "POPDENS", {"POPULATION"})
-                AddNewItemToDictionary(objIndicators, intCategory, int03PercentofWatershedasWetlands, True, 2, 4, "Percent Wetlands", "NationalWetlandIndex", "PCTWTLD")
-                AddNewItemToDictionary(objIndicators, intCategory, int04PercentAsHydricSoils, True, 2, 4, "Percent Hydric Soils", "Soils", "PCTHYDC", {"hydricrati"})
-                AddNewItemToDictionary(objIndicators, intCategory, int05PercentofStreamMileswithRiparianBuffer, True, 1, 7, "Riparian Buffer Quality", "Watershed_Health_RiparianBuffer_rblcrank", "RIPBUF")
-                AddNewItemToDictionary(objIndicators, intCategory, int06PercentofWatershedwithTreeCover, True, 1, 7, "Percent Tree Cover", "Watershed_Health_TreeCover", "TREECVR")
-                AddNewItemToDictionary(objIndicators, intCategory, int07PercentWithCriticalHabitat, True, 1, 7, "Critical Habitat Quality", "Watershed_Health_Critical_Habitat_cressg", "CRITHBT")
-                AddNewItemToDictionary(objIndicators, intCategory, int08PercentOfStreamMilesWithHighValueDesignation, True, 2, 3, "Percent of Stream Miles that are HQ/EV", "HighValueStreams_DesignatedUse2010", "HGHVAL", {"MAP_SYMBOL"})
-                AddNewItemToDictionary(objIndicators, intCategory, int09SiteSpecificWatershedHealthIssuesPerSquareMile, True, 2, 1, "Site Specific Watershed Health Issues per Square Mile", "Site_Specific_Issues_Watershed_Health_Sample", "HLTHISS", {"importance"})
-                AddNewItemToDictionary(objIndicators, intCategory, int10PercentageOfTotalAreaConvertedToImperviousCover, True, 1, 7, "Percent Increase in Impervious Cover", "Watershed_Health_ImperviousChange2001_2006", "IMPCHGE")
-                AddNewItemToDictionary(objIndicators, intCategory, int13ActiveDamsPerSquareMile, True, 2, 1, "Active Dams per Square Mile", "ActiveDams", "ACTVDAM")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category03WatershedHealth.Type01PercentImpervious, True, 1, esriGeometryType.esriGeometryAny, "Percent Impervious", "Watershed_Health_Impervious20006", "PCTIMP")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category03WatershedHealth.Type02PopulationDensity, True, enuLayerType.Feature, esriGeometryType.esriGeometryPolygon, "Population Density", "Census_2010_Blocks", "POPDENS", {"POPULATION"})
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category03WatershedHealth.Type03PercentofWatershedasWetlands, True, enuLayerType.Feature, esriGeometryType.esriGeometryPolygon, "Percent Wetlands", "NationalWetlandIndex", "PCTWTLD")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category03WatershedHealth.Type04PercentAsHydricSoils, True, enuLayerType.Feature, esriGeometryType.esriGeometryPolygon, "Percent Hydric Soils", "Soils", "PCTHYDC", {"hydricrati"})
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category03WatershedHealth.Type05PercentofStreamMileswithRiparianBuffer, True, 1, esriGeometryType.esriGeometryAny, "Riparian Buffer Quality", "Watershed_Health_RiparianBuffer_rblcrank", "RIPBUF")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category03WatershedHealth.Type06PercentofWatershedwithTreeCover, True, 1, esriGeometryType.esriGeometryAny, "Percent Tree Cover", "Watershed_Health_TreeCover", "TREECVR")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category03WatershedHealth.Type07PercentWithCriticalHabitat, True, 1, esriGeometryType.esriGeometryAny, "Critical Habitat Quality", "Watershed_Health_Critical_Habitat_cressg", "CRITHBT")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category03WatershedHealth.Type08PercentOfStreamMilesWithHighValueDesignation, True, enuLayerType.Feature, esriGeometryType.esriGeometryPolyline, "Percent of Stream Miles that are HQ/EV", "HighValueStreams_DesignatedUse2010", "HGHVAL", {"MAP_SYMBOL"})
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category03WatershedHealth.Type09SiteSpecificWatershedHealthIssuesPerSquareMile, True, enuLayerType.Feature, esriGeometryType.esriGeometryPoint, "Site Specific Watershed Health Issues per Square Mile", "Site_Specific_Issues_Watershed_Health_Sample", "HLTHISS", {"importance"})
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category03WatershedHealth.Type10PercentageOfTotalAreaConvertedToImperviousCover, True, 1, esriGeometryType.esriGeometryAny, "Percent Increase in Impervious Cover", "Watershed_Health_ImperviousChange2001_2006", "IMPCHGE")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category03WatershedHealth.Type13ActiveDamsPerSquareMile, True, enuLayerType.Feature, esriGeometryType.esriGeometryPoint, "Active Dams per Square Mile", "ActiveDams", "ACTVDAM")
 
             Case 4 '04WaterQuality
-                int01EstimatedSedimentLoading = 401
-                int02EstimatedNitrogenLoading = 402
-                int03EstimatedPhosphorousLoading = 403
-                int04PercentofStreamMilesImpaired = 404
-                int05PercentofStreamMileswithTMDL = 405
-                int06LegacyDamsPerSquareMile = 406
-                int07PercentofWatershedwithSSOs = 407
-                int08SiteSpecificWaterQualityIssues = 408
-                int09AgriculturalConsiderations1 = 409
                 ' Id 410 is not defined here or in Category04WaterQuality.
-                int11WaterDegradationSources = 411
 
-                AddNewItemToDictionary(objIndicators, intCategory, int01EstimatedSedimentLoading, True, 1, 7, "Estimated Annual Sediment Load per Square Mile", "WaterQuality_Sediment_tonsyr", "SDMENT")
-                AddNewItemToDictionary(objIndicators, intCategory, int02EstimatedNitrogenLoading, True, 1, 7, "Estimated Annual Nitrogen Load per Square Mile", "WaterQuality_Annual_tn", "NITRGN")
-                AddNewItemToDictionary(objIndicators, intCategory, int03EstimatedPhosphorousLoading, True, 1, 7, "Estimated Annual Phosphorous Load per Square Mile", "WaterQuality_Annual_tp", "PHOSPH")
-                AddNewItemToDictionary(objIndicators, intCategory, int04PercentofStreamMilesImpaired, True, 2, 3, "Percent of Stream Miles Impaired", "Total_streams", "IMPRED", {"Nonatt_mi", "Attain_mi"})
-                AddNewItemToDictionary(objIndicators, intCategory, int05PercentofStreamMileswithTMDL, True, 2, 3, "Percent of Stream Miles with TMDL", "TMDL_Streams", "TMDL")
-                AddNewItemToDictionary(objIndicators, intCategory, int06LegacyDamsPerSquareMile, True, 2, 1, "Legacy Dams per Square Mile", "Legacy_Dams", "LEGADAM")
-                AddNewItemToDictionary(objIndicators, intCategory, int07PercentofWatershedwithSSOs, True, 2, 4, "Sanitary Sewer Overflows per  Square Mile", "SSOs_Municipality", "PCT_SSO", {"SUM_COUNT"})
-                AddNewItemToDictionary(objIndicators, intCategory, int08SiteSpecificWaterQualityIssues, True, 2, 1, "Site Specific Water Quality Issues per Square Mile", "Site_Specific_Issues_WaterQuality_Sample", "WQISSUE", {"importance"})
-                AddNewItemToDictionary(objIndicators, intCategory, int09AgriculturalConsiderations1, True, 2, 4, "Percent Agricultural Land", "Agriculture_DVRPC_Lancast_LU", "PCTAGL", {"LU_Type"})
-                AddNewItemToDictionary(objIndicators, intCategory, int11WaterDegradationSources, True, 2, 1, "Water Degradation Sources per Square Mile", "Water_Resources_2011_07_Degradation_83", "WTRDGRD", {"TYPE"})
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category04WaterQuality.Type01EstimatedSedimentLoading, True, 1, esriGeometryType.esriGeometryAny, "Estimated Annual Sediment Load per Square Mile", "WaterQuality_Sediment_tonsyr", "SDMENT")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category04WaterQuality.Type02EstimatedNitrogenLoading, True, 1, esriGeometryType.esriGeometryAny, "Estimated Annual Nitrogen Load per Square Mile", "WaterQuality_Annual_tn", "NITRGN")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category04WaterQuality.Type03EstimatedPhosphorousLoading, True, 1, esriGeometryType.esriGeometryAny, "Estimated Annual Phosphorous Load per Square Mile", "WaterQuality_Annual_tp", "PHOSPH")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category04WaterQuality.Type04PercentofStreamMilesImpaired, True, enuLayerType.Feature, esriGeometryType.esriGeometryPolyline, "Percent of Stream Miles Impaired", "Total_streams", "IMPRED", {"Nonatt_mi", "Attain_mi"})
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category04WaterQuality.Type05PercentofStreamMileswithTMDL, True, enuLayerType.Feature, esriGeometryType.esriGeometryPolyline, "Percent of Stream Miles with TMDL", "TMDL_Streams", "TMDL")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category04WaterQuality.Type06LegacyDamsPerSquareMile, True, enuLayerType.Feature, esriGeometryType.esriGeometryPoint, "Legacy Dams per Square Mile", "Legacy_Dams", "LEGADAM")
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category04WaterQuality.Type07PercentofWatershedwithSSOs, True, enuLayerType.Feature, esriGeometryType.esriGeometryPolygon, "Sanitary Sewer Overflows per  Square Mile", "SSOs_Municipality", "PCT_SSO", {"SUM_COUNT"})
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category04WaterQuality.Type08SiteSpecificWaterQualityIssues, True, enuLayerType.Feature, esriGeometryType.esriGeometryPoint, "Site Specific Water Quality Issues per Square Mile", "Site_Specific_Issues_WaterQuality_Sample", "WQISSUE", {"importance"})
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category04WaterQuality.Type09AgriculturalConsiderations, True, enuLayerType.Feature, esriGeometryType.esriGeometryPolygon, "Percent Agricultural Land", "Agriculture_DVRPC_Lancast_LU", "PCTAGL", {"LU_Type"})
+                AddNewItemToDictionary(objIndicators, intCategory, Indicators.Category04WaterQuality.Type11WaterDegradationSources, True, enuLayerType.Feature, esriGeometryType.esriGeometryPoint, "Water Degradation Sources per Square Mile", "Water_Resources_2011_07_Degradation_83", "WTRDGRD", {"TYPE"})
 
         End Select
 
@@ -363,13 +285,13 @@ Public Class clsIndicator
     Public Shared Function GetIndicator(ByRef objCategories As Dictionary(Of Integer, clsCategory), ByRef intIndicatorId As Integer) As clsIndicator
         Dim objIndicator As clsIndicator = Nothing
         Dim intCategoryId As Integer = -1
-        If intIndicatorId > 100 And intIndicatorId < 199 Then
+        If intIndicatorId > Indicators.Category01Other.Type00Min And intIndicatorId < Indicators.Category01Other.Type99Max Then
             intCategoryId = 1
-        ElseIf intIndicatorId > 200 And intIndicatorId < 299 Then
+        ElseIf intIndicatorId > Indicators.Category02Flooding.Type00Min And intIndicatorId < Indicators.Category02Flooding.Type99Max Then
             intCategoryId = 2
-        ElseIf intIndicatorId > 300 And intIndicatorId < 399 Then
+        ElseIf intIndicatorId > Indicators.Category03WatershedHealth.Type00Min And intIndicatorId < Indicators.Category03WatershedHealth.Type99Max Then
             intCategoryId = 3
-        ElseIf intIndicatorId > 400 And intIndicatorId < 499 Then
+        ElseIf intIndicatorId > Indicators.Category04WaterQuality.Type00Min And intIndicatorId < Indicators.Category04WaterQuality.Type99Max Then
             intCategoryId = 4
         End If
         ' AndAlso makes sure the Item calls run only after their ContainsKey checks succeed.
@@ -471,7 +393,7 @@ Public Class clsIndicator
             Public Const Type06LegacyDamsPerSquareMile As Integer = 406
             Public Const Type07PercentofWatershedwithSSOs As Integer = 407
             Public Const Type08SiteSpecificWaterQualityIssues As Integer = 408
-            Public Const Type09AgriculturalConsiderations1 As Integer = 409
+            Public Const Type09AgriculturalConsiderations As Integer = 409
             Public Const Type11WaterDegradationSources As Integer = 411
             Public Const Type99Max As Integer = 499
         End Class

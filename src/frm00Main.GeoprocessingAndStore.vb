@@ -417,7 +417,7 @@ Partial Public Class frm00Main
       dblWaterShedAreaAnalysis = ConvertToSqMilesFeatureClass(aoIFeatureClassWatershed, CType(aoFeatureWatershedWorking.Shape, IArea).Area)
 
       'get population in watershed and population density
-      dblPopulation = mobjCategories.Item(1).Indicators.Item(103).GetDataValue(aoFeatureWatershedWorking.OID)
+      dblPopulation = mobjCategories.Item(1).Indicators.Item(clsIndicator.Indicators.Category01Other.Type03Population).GetDataValue(aoFeatureWatershedWorking.OID)
 
       WriteLogMsgDetail(True, "        Processing Watershed " & intRow.ToString & " of " & intFeaturesToBeProcessed.ToString)
       WriteLogMsgDetail(True, "                         OID = " & aoFeatureWatershedWorking.OID.ToString & _
@@ -432,11 +432,11 @@ Partial Public Class frm00Main
 
       'identify category rows
       For Each aobjDatagridview In mobjGrids
-        intCategoryId = CInt(aobjDatagridview(0, 0).Value)
+        intCategoryId = CInt(aobjDatagridview(DatagridColumns.Col00CategoryId, 0).Value)
         ' The loop stops one row short of RowCount, so the grid's last row is never read; the
         ' scoring loop below uses the same bound.
         For intIndex = 0 To aobjDatagridview.RowCount - 2
-          If DatagridCellValueDouble(aobjDatagridview, intIndex, 3) > 0 Then intIndicatorId = CInt(aobjDatagridview(1, intIndex).Value)
+          If DatagridCellValueDouble(aobjDatagridview, intIndex, DatagridColumns.Col03Weight) > 0 Then intIndicatorId = CInt(aobjDatagridview(DatagridColumns.Col01IndicatorId, intIndex).Value)
         Next
       Next
 
@@ -445,7 +445,7 @@ Partial Public Class frm00Main
 
         'initialize
         dblCatScoreWeighted = 0
-        intCategoryId = CInt(aobjDatagridview(0, 0).Value)
+        intCategoryId = CInt(aobjDatagridview(DatagridColumns.Col00CategoryId, 0).Value)
 
         'get weight category and assign to watershed
         dblCatWeight = MiraTro.GetUserCategorySetting(intCategoryId).DefaultWeight
@@ -457,21 +457,21 @@ Partial Public Class frm00Main
           ' When GetIndicatorCategoryWeight returns zero or less, no indicator row is read, but
           ' the category fields below are still written, with a score of 0.
           If dblIndWeightUsed > 0 Then
-            intIndicatorId = CInt(aobjDatagridview(1, intIndex).Value)
+            intIndicatorId = CInt(aobjDatagridview(DatagridColumns.Col01IndicatorId, intIndex).Value)
             'get indicator weight
             dblIndWeight = MiraTro.GetUserIndicatorSetting(intCategoryId, intIndicatorId).DefaultWeight
             ' Column 3 holds a percentage, so 25 becomes 0.25 for scoring and is written back as
             ' 25.0 through FieldOrdinalWA.
-            dblValue = CDbl(aobjDatagridview(3, intIndex).Value) / 100
+            dblValue = CDbl(aobjDatagridview(DatagridColumns.Col03Weight, intIndex).Value) / 100
             ' Rows with a zero or negative percentage add nothing to either score, and their four
             ' indicator fields keep whatever the feature already held.
             If dblValue > 0 Then
               WriteLogMsgDetail(True, "        Processing " & intIndicatorId.ToString & " " & _
-                                    aobjDatagridview(2, intIndex).Value.ToString)
+                                    aobjDatagridview(DatagridColumns.Col02IndicatorName, intIndex).Value.ToString)
 
               dblIndValue = GetIndicatorValue(aoIWorkspace, aoFeatureWatershedWorking.Shape, _
                                                 aoFeatureWatershedWorking.OID, aoFeatureWatershedAnalysis.OID, _
-                                                GetGridComboLayerItemByDelimitedValue(aobjDatagridview(5, intIndex).Value.ToString), _
+                                                GetGridComboLayerItemByDelimitedValue(aobjDatagridview(DatagridColumns.Col05Layer, intIndex).Value.ToString), _
                                                 intCategoryId, intIndicatorId, objNormalization, dblPopulation, _
                                                  dblWaterShedAreaAnalysis)
               dblIndValueNormalized = objNormalization.GetNormalizationValue(intIndicatorId, dblIndValue)

@@ -104,7 +104,7 @@ Partial Public Class frm00Main
             objPathInfo = New clsFeaturePathInfo(objFeatureClass)
 
             If Not objLayers.ContainsKey(objPathInfo.FullPath()) Then
-                objLayers.Add(objPathInfo.FullPath(), New clsComboLayerItem(objPathInfo, 2, objFeatureClass.ShapeType))
+                objLayers.Add(objPathInfo.FullPath(), New clsComboLayerItem(objPathInfo, clsIndicator.enuLayerType.Feature, objFeatureClass.ShapeType))
             End If
         End If
 
@@ -230,7 +230,7 @@ Partial Public Class frm00Main
 
             ' Layer type 2 means feature classes and 1 means rasters; any other value keeps the
             ' dialog's default filter and adds nothing.
-            If intLayerType = 2 Then
+            If intLayerType = clsIndicator.enuLayerType.Feature Then
                 .ObjectFilter = New GxFilterFeatureClasses
             ElseIf intLayerType = 1 Then
                 .ObjectFilter = New GxFilterRasterDatasets
@@ -250,7 +250,7 @@ Partial Public Class frm00Main
             pGxObject = pEnumGxObjects.Next
             pGxDataset = pGxObject
 
-            If intLayerType = 2 Then
+            If intLayerType = clsIndicator.enuLayerType.Feature Then
                 pFeatureClass = CType(pGxDataset.Dataset, IFeatureClass)
                 'make sure it is of the type requested
                 If blnRequireSameWorkSpace = True Then
@@ -267,8 +267,8 @@ Partial Public Class frm00Main
                     End If
                 End If
 
-                ' A requested type of 7 skips the shape-type check and accepts any feature class.
-                If ((Not eRequestedType = 7) AndAlso (Not pFeatureClass.ShapeType = eRequestedType)) Then
+                ' A requested type of esriGeometryAny skips the shape-type check and accepts any feature class.
+                If ((Not eRequestedType = esriGeometryType.esriGeometryAny) AndAlso (Not pFeatureClass.ShapeType = eRequestedType)) Then
                     'type mis-match
                     strProgIdLabel = "esriGeometry"
                     ' The message uses the enum name without its prefix, for example
@@ -312,9 +312,9 @@ Partial Public Class frm00Main
                     cboFeatureLayerAnalysisArea.Items.Add(objComboItem)
                 End If
                 'add the layer to all comboboxes
-                CType(dgrdFlooding.Columns(5), DataGridViewComboBoxColumn).Items.Add(objComboItem)
-                CType(dgrdWaterQuality.Columns(5), DataGridViewComboBoxColumn).Items.Add(objComboItem)
-                CType(dgrdWatershedHealth.Columns(5), DataGridViewComboBoxColumn).Items.Add(objComboItem)
+                CType(dgrdFlooding.Columns(DatagridColumns.Col05Layer), DataGridViewComboBoxColumn).Items.Add(objComboItem)
+                CType(dgrdWaterQuality.Columns(DatagridColumns.Col05Layer), DataGridViewComboBoxColumn).Items.Add(objComboItem)
+                CType(dgrdWatershedHealth.Columns(DatagridColumns.Col05Layer), DataGridViewComboBoxColumn).Items.Add(objComboItem)
 
             ElseIf intLayerType = 1 Then
 
@@ -352,9 +352,9 @@ Partial Public Class frm00Main
                 End With
 
                 'add the layer to all comboboxes
-                CType(dgrdFlooding.Columns(5), DataGridViewComboBoxColumn).Items.Add(objComboItem)
-                CType(dgrdWaterQuality.Columns(5), DataGridViewComboBoxColumn).Items.Add(objComboItem)
-                CType(dgrdWatershedHealth.Columns(5), DataGridViewComboBoxColumn).Items.Add(objComboItem)
+                CType(dgrdFlooding.Columns(DatagridColumns.Col05Layer), DataGridViewComboBoxColumn).Items.Add(objComboItem)
+                CType(dgrdWaterQuality.Columns(DatagridColumns.Col05Layer), DataGridViewComboBoxColumn).Items.Add(objComboItem)
+                CType(dgrdWatershedHealth.Columns(DatagridColumns.Col05Layer), DataGridViewComboBoxColumn).Items.Add(objComboItem)
 
             End If
 
@@ -417,9 +417,9 @@ CleanUp:
         Dim dblTotalWaterQualityIndicatorWeight As Double
         ' The last row of each indicator grid holds the weight total in column 3, so every grid
         ' must have at least one row, or the index becomes -1.
-        dblTotalFloodingIndicatorWeight = TextToDouble(dgrdFlooding.Item(3, dgrdFlooding.RowCount - 1).Value.ToString)
-        dblTotalWatershedHealthIndicatorWeight = TextToDouble(dgrdWatershedHealth.Item(3, dgrdWatershedHealth.RowCount - 1).Value.ToString)
-        dblTotalWaterQualityIndicatorWeight = TextToDouble(dgrdWaterQuality.Item(3, dgrdWaterQuality.RowCount - 1).Value.ToString)
+        dblTotalFloodingIndicatorWeight = TextToDouble(dgrdFlooding.Item(DatagridColumns.Col03Weight, dgrdFlooding.RowCount - 1).Value.ToString)
+        dblTotalWatershedHealthIndicatorWeight = TextToDouble(dgrdWatershedHealth.Item(DatagridColumns.Col03Weight, dgrdWatershedHealth.RowCount - 1).Value.ToString)
+        dblTotalWaterQualityIndicatorWeight = TextToDouble(dgrdWaterQuality.Item(DatagridColumns.Col03Weight, dgrdWaterQuality.RowCount - 1).Value.ToString)
 
         ' The area list and the three grids stay disabled until the geodatabase tag holds a path.
         ' Run also needs an analysis area, a geodatabase, category weights totalling exactly 100,
@@ -490,7 +490,7 @@ CleanUp:
 
         ' Only the flooding grid's list is searched, so this relies on all three grid lists
         ' holding the same items; matching ignores case.
-        For Each objCbo In CType(dgrdFlooding.Columns(5), DataGridViewComboBoxColumn).Items
+        For Each objCbo In CType(dgrdFlooding.Columns(DatagridColumns.Col05Layer), DataGridViewComboBoxColumn).Items
             If String.Compare(strDelimitedValue, objCbo.FullPathDelimited, True) = 0 Then
                 objReturn = objCbo
                 Exit For
@@ -520,7 +520,7 @@ CleanUp:
 
         ' Column 0 holds the category id: 2 flooding, 4 water quality, 3 watershed health. Any
         ' other id gives a weight of 0.
-        intCategory = grdX.Item(0, intRow).Value
+        intCategory = grdX.Item(DatagridColumns.Col00CategoryId, intRow).Value
 
         Select Case intCategory
             Case 2 'flooding

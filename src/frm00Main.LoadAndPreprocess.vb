@@ -77,23 +77,23 @@ Partial Public Class frm00Main
             Call SetGeodatabasePath(MiraTro.UserSettingGeodatabasePath)
 
             '---Determine command button status---
-            objIndicator = clsIndicator.GetIndicator(mobjCategories, 101)
+            objIndicator = clsIndicator.GetIndicator(mobjCategories, clsIndicator.Indicators.Category01Other.Type01Watershed)
             ' A non-empty default path for indicator 101 overwrites the saved analysis area
             ' setting before the combo is matched.
             If objIndicator.DefaultFeaturePathInfo.FullPath.Length > 0 Then
-                Call MiraTro.SetUserIndicatorSetting(1, 101, objIndicator.DefaultFeaturePathInfo, -1)
+                Call MiraTro.SetUserIndicatorSetting(1, clsIndicator.Indicators.Category01Other.Type01Watershed, objIndicator.DefaultFeaturePathInfo, -1)
             End If
-            Call clsComboLayerItem.SetComboItem(1, 101, cboFeatureLayerAnalysisArea)
+            Call clsComboLayerItem.SetComboItem(1, clsIndicator.Indicators.Category01Other.Type01Watershed, cboFeatureLayerAnalysisArea)
 
             ' When no combo item matches, an item built from the saved path is added and the
             ' selection is retried, but only if the setting is populated.
             If cboFeatureLayerAnalysisArea.SelectedIndex = -1 Then
-                objIndicatorSetting = MiraTro.GetUserIndicatorSetting(1, 101)
+                objIndicatorSetting = MiraTro.GetUserIndicatorSetting(1, clsIndicator.Indicators.Category01Other.Type01Watershed)
                 If objIndicatorSetting.FeaturePathInfo.IsPopulated Then
-                    Call cboFeatureLayerAnalysisArea.Items.Add(New clsComboLayerItem(objIndicatorSetting.FeaturePathInfo, 2, 4))
-                    Call clsComboLayerItem.SetComboItem(1, 101, cboFeatureLayerAnalysisArea)
+                    Call cboFeatureLayerAnalysisArea.Items.Add(New clsComboLayerItem(objIndicatorSetting.FeaturePathInfo, clsIndicator.enuLayerType.Feature, ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon))
+                    Call clsComboLayerItem.SetComboItem(1, clsIndicator.Indicators.Category01Other.Type01Watershed, cboFeatureLayerAnalysisArea)
                 Else
-                    Call clsComboLayerItem.SetComboItem(1, 101, cboFeatureLayerAnalysisArea)
+                    Call clsComboLayerItem.SetComboItem(1, clsIndicator.Indicators.Category01Other.Type01Watershed, cboFeatureLayerAnalysisArea)
                 End If
             End If
 
@@ -128,17 +128,17 @@ Partial Public Class frm00Main
             '---Set the grids---
             For Each objDatagrid In mobjGrids
                 For intI = 0 To objDatagrid.RowCount - 2
-                    intCategoryId = CInt(objDatagrid.Item(0, intI).Value)
-                    intIndicatorId = CInt(objDatagrid.Item(1, intI).Value)
+                    intCategoryId = CInt(objDatagrid.Item(DatagridColumns.Col00CategoryId, intI).Value)
+                    intIndicatorId = CInt(objDatagrid.Item(DatagridColumns.Col01IndicatorId, intI).Value)
                     objIndicatorSetting = MiraTro.GetUserIndicatorSetting(intCategoryId, intIndicatorId)
                     ' An indicator with no populated path shows weight 0 and an empty path,
                     ' whatever weight was saved.
                     If objIndicatorSetting.FeaturePathInfo Is Nothing OrElse objIndicatorSetting.FeaturePathInfo.IsPopulated = False Then
-                        objDatagrid.Item(3, intI).Value = 0
-                        objDatagrid.Item(5, intI).Value = ""
+                        objDatagrid.Item(DatagridColumns.Col03Weight, intI).Value = 0
+                        objDatagrid.Item(DatagridColumns.Col05Layer, intI).Value = ""
                     Else
-                        objDatagrid.Item(3, intI).Value = objIndicatorSetting.Weight
-                        objDatagrid.Item(5, intI).Value = objIndicatorSetting.FeaturePathInfo.FullPath
+                        objDatagrid.Item(DatagridColumns.Col03Weight, intI).Value = objIndicatorSetting.Weight
+                        objDatagrid.Item(DatagridColumns.Col05Layer, intI).Value = objIndicatorSetting.FeaturePathInfo.FullPath
                     End If
                 Next
             Next
@@ -172,8 +172,8 @@ Partial Public Class frm00Main
             For intI = 0 To objDatagrid.RowCount - 2
                 ' Weight cells get an empty string rather than 0, unlike the unpopulated rows in
                 ' FormSettingsLoad.
-                objDatagrid.Item(3, intI).Value = ""
-                objDatagrid.Item(5, intI).Value = ""
+                objDatagrid.Item(DatagridColumns.Col03Weight, intI).Value = ""
+                objDatagrid.Item(DatagridColumns.Col05Layer, intI).Value = ""
             Next
         Next
 
@@ -207,51 +207,51 @@ Partial Public Class frm00Main
                     objIndicator = mobjCategories.Item(intCategoryId).Indicators.Item(intIndicatorId)
 
                     strField = objIndicator.FieldName & "UN"
-                    intType = 3
+                    intType = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeDouble
                     If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
                     ' FindField returns -1 if the field name is not present, and that value would
                     ' be stored as the ordinal.
                     objIndicator.FieldOrdinalUN = aoIFeatureClassWatershedWorking.FindField(strField)
 
                     strField = objIndicator.FieldName & "WD"
-                    intType = 3
+                    intType = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeDouble
                     If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
                     objIndicator.FieldOrdinalWD = aoIFeatureClassWatershedWorking.FindField(strField)
 
                     strField = objIndicator.FieldName & "WA"
-                    intType = 3
+                    intType = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeDouble
                     If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
                     objIndicator.FieldOrdinalWA = aoIFeatureClassWatershedWorking.FindField(strField)
 
                     strField = objIndicator.FieldName & "RS"
-                    intType = 3
+                    intType = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeDouble
                     If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
                     objIndicator.FieldOrdinalRS = aoIFeatureClassWatershedWorking.FindField(strField)
                 Next
 
                 strField = mobjCategories.Item(intCategoryId).FieldName & "WD"
-                intType = 3
+                intType = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeDouble
                 If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
                 mobjCategories.Item(intCategoryId).FieldOrdinalWD = aoIFeatureClassWatershedWorking.FindField(strField)
 
                 strField = mobjCategories.Item(intCategoryId).FieldName & "WA"
-                intType = 3
+                intType = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeDouble
                 If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
                 mobjCategories.Item(intCategoryId).FieldOrdinalWA = aoIFeatureClassWatershedWorking.FindField(strField)
 
                 strField = mobjCategories.Item(intCategoryId).FieldName & "RS"
-                intType = 3
+                intType = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeDouble
                 If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
                 mobjCategories.Item(intCategoryId).FieldOrdinalRS = aoIFeatureClassWatershedWorking.FindField(strField)
             End If
         Next
 
         strField = "DstResult"
-        intType = 3
+        intType = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeDouble
         If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
 
         strField = "DstDate"
-        intType = 4
+        intType = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeString
         If mblnCancel = True OrElse CreateField(aoIFeatureClassWatershedWorking, strField, intType, objErrors) = False Then GoTo Finish
 
         AddCalculatedFields = True
@@ -288,10 +288,10 @@ Finish:
 
         PreProcessData = False
 
-        objIndicator = clsIndicator.GetIndicator(mobjCategories, 103)
+        objIndicator = clsIndicator.GetIndicator(mobjCategories, clsIndicator.Indicators.Category01Other.Type03Population)
         ' A failure here skips 104 and every grid indicator, because all later work sits inside
         ' the Else branch.
-        PreProcessData = PreprocessCalculateWeightedPolygonValue(aoIWorkspace, objFcInfoWatershedWorking, objIndicator.DefaultFeaturePathInfo, objIndicator.Fields(0), 1, 103, objErrors1)
+        PreProcessData = PreprocessCalculateWeightedPolygonValue(aoIWorkspace, objFcInfoWatershedWorking, objIndicator.DefaultFeaturePathInfo, objIndicator.Fields(0), 1, clsIndicator.Indicators.Category01Other.Type03Population, objErrors1)
         If mblnCancel Then GoTo Finish
         If PreProcessData = False Then
             Call PrependError(objErrors1, 2, "Error processing " & objIndicator.DefaultFeaturePathInfo.FeatureNameNoSuffix)
@@ -300,8 +300,8 @@ Finish:
             ' is guarded.
             If pbProgress.Value + 1 <= pbProgress.Maximum Then pbProgress.Value += 1
 
-            objIndicator = clsIndicator.GetIndicator(mobjCategories, 104)
-            PreProcessData = PreprocessCalculateLinearLengthInFeet(aoIWorkspace, objFcInfoWatershedWorking, objIndicator.DefaultFeaturePathInfo, 1, 104, objErrors1)
+            objIndicator = clsIndicator.GetIndicator(mobjCategories, clsIndicator.Indicators.Category01Other.Type04Streams)
+            PreProcessData = PreprocessCalculateLinearLengthInFeet(aoIWorkspace, objFcInfoWatershedWorking, objIndicator.DefaultFeaturePathInfo, 1, clsIndicator.Indicators.Category01Other.Type04Streams, objErrors1)
             If mblnCancel Then GoTo Finish
             If PreProcessData = False Then
                 Call PrependError(objErrors1, 2, "Error processing " & objIndicator.DefaultFeaturePathInfo.FullPathDefaultWorkspace(aoIWorkspace))
@@ -323,11 +323,11 @@ Finish:
                         ' Column 0 holds the category id, 1 the indicator id, 3 the weight and 5
                         ' the feature path.
                         For intJ = 0 To objDatagrid.RowCount - 2
-                            If DatagridCellHasData(objDatagrid, intJ, 5) AndAlso DatagridCellValueDouble(objDatagrid, intJ, 3) > 0 Then
-                                intCategoryId = CInt(objDatagrid.Item(0, intJ).Value)
-                                intIndicatorId = CInt(objDatagrid.Item(1, intJ).Value)
+                            If DatagridCellHasData(objDatagrid, intJ, DatagridColumns.Col05Layer) AndAlso DatagridCellValueDouble(objDatagrid, intJ, DatagridColumns.Col03Weight) > 0 Then
+                                intCategoryId = CInt(objDatagrid.Item(DatagridColumns.Col00CategoryId, intJ).Value)
+                                intIndicatorId = CInt(objDatagrid.Item(DatagridColumns.Col01IndicatorId, intJ).Value)
                                 objIndicator = clsIndicator.GetIndicator(mobjCategories, intIndicatorId)
-                                objInput = New clsFeaturePathInfo(objDatagrid.Item(5, intJ).Value.ToString)
+                                objInput = New clsFeaturePathInfo(objDatagrid.Item(DatagridColumns.Col05Layer, intJ).Value.ToString)
 
                                 '---Process the layers---
                                 blnSuccess = False
@@ -348,34 +348,44 @@ Finish:
 
                                 Select Case intIndicatorId
                                     ' 302 is reported as successful without any processing.
-                                    Case 302
+                                    Case clsIndicator.Indicators.Category03WatershedHealth.Type02PopulationDensity
                                         blnSuccess = True
 
-                                    Case 201, 206, 313, 406
+                                    Case clsIndicator.Indicators.Category02Flooding.Type01NfipClaimsperSquareMile, _
+                                         clsIndicator.Indicators.Category02Flooding.Type06RepetitiveLossPropertiesperSquareMile, _
+                                         clsIndicator.Indicators.Category03WatershedHealth.Type13ActiveDamsPerSquareMile, _
+                                         clsIndicator.Indicators.Category04WaterQuality.Type06LegacyDamsPerSquareMile
                                         blnSuccess = PreprocessPointCountItem(aoIWorkspace, intCategoryId, intIndicatorId,
                                                                               objFcInfoWatershedWorking, objInput, "",
                                                                               "Join_Count", Nothing, objErrors)
 
-                                    Case 411
+                                    Case clsIndicator.Indicators.Category04WaterQuality.Type11WaterDegradationSources
                                         blnSuccess = PreprocessPointCountItem(aoIWorkspace, intCategoryId, intIndicatorId,
                                                                               objFcInfoWatershedWorking, objInput, objIndicator.Fields(0) & " = 'DEGRADATION' OR " & objIndicator.Fields(0) & " = 'PROTECTION'",
                                                                               "Join_Count", Nothing, objErrors)
 
-                                    Case 301, 306, 307, 310
+                                    Case clsIndicator.Indicators.Category03WatershedHealth.Type01PercentImpervious, _
+                                         clsIndicator.Indicators.Category03WatershedHealth.Type06PercentofWatershedwithTreeCover, _
+                                         clsIndicator.Indicators.Category03WatershedHealth.Type07PercentWithCriticalHabitat, _
+                                         clsIndicator.Indicators.Category03WatershedHealth.Type10PercentageOfTotalAreaConvertedToImperviousCover
 
                                         '---Process raster datasets---
                                         If blnRasterFound Then
                                             blnSuccess = PreprocessZonalItem(aoIWorkspace, intCategoryId, intIndicatorId, objWorking, objInput, RasterCalculationType.RasterCalculateAverageValue, objErrors)
                                         End If
 
-                                    Case 401, 402, 403
+                                    Case clsIndicator.Indicators.Category04WaterQuality.Type01EstimatedSedimentLoading, _
+                                         clsIndicator.Indicators.Category04WaterQuality.Type02EstimatedNitrogenLoading, _
+                                         clsIndicator.Indicators.Category04WaterQuality.Type03EstimatedPhosphorousLoading
 
                                         '---Process raster datasets---
                                         If blnRasterFound Then
                                             blnSuccess = PreprocessZonalItem(aoIWorkspace, intCategoryId, intIndicatorId, objWorking, objInput, RasterCalculationType.RasterCalculateSum, objErrors)
                                         End If
 
-                                    Case 207, 309, 408
+                                    Case clsIndicator.Indicators.Category02Flooding.Type07SiteSpecificFloodingIssuesPerSqMile, _
+                                         clsIndicator.Indicators.Category03WatershedHealth.Type09SiteSpecificWatershedHealthIssuesPerSquareMile, _
+                                         clsIndicator.Indicators.Category04WaterQuality.Type08SiteSpecificWaterQualityIssues
 
                                         '---Determine the field map---
                                         GPFieldMap = GetSumFieldMapping(aoIWorkspace, objFcInfoWatershedWorking, objInput, objIndicator.Fields(0))
@@ -384,35 +394,37 @@ Finish:
                                                                               objFcInfoWatershedWorking, objInput, "",
                                                                               objIndicator.Fields(0), GPFieldMap, objErrors)
 
-                                    Case 205
+                                    Case clsIndicator.Indicators.Category02Flooding.Type05ErosionPotential
                                         blnSuccess = PreprocessArea(aoIWorkspace, objFcInfoWatershedWorking, objInput, objIndicator.Fields(0) & " = 'Potentially highly erodible land' OR " & objIndicator.Fields(0) & " = 'Highly erodible land'", intCategoryId, intIndicatorId, objErrors)
 
-                                    Case 303
+                                    Case clsIndicator.Indicators.Category03WatershedHealth.Type03PercentofWatershedasWetlands
                                         blnSuccess = PreprocessArea(aoIWorkspace, objFcInfoWatershedWorking, objInput, "", intCategoryId, intIndicatorId, objErrors)
 
-                                    Case 304
+                                    Case clsIndicator.Indicators.Category03WatershedHealth.Type04PercentAsHydricSoils
                                         blnSuccess = PreprocessArea(aoIWorkspace, objFcInfoWatershedWorking, objInput, objIndicator.Fields(0) & " = 'Yes'", intCategoryId, intIndicatorId, objErrors)
 
-                                    Case 409
+                                    Case clsIndicator.Indicators.Category04WaterQuality.Type09AgriculturalConsiderations
                                         blnSuccess = PreprocessArea(aoIWorkspace, objFcInfoWatershedWorking, objInput, objIndicator.Fields(0) & " = '10000'", intCategoryId, intIndicatorId, objErrors)
 
-                                    Case 202, 203, 204
+                                    Case clsIndicator.Indicators.Category02Flooding.Type02FemaRiskDeciles, _
+                                         clsIndicator.Indicators.Category02Flooding.Type03AverageAnnualizedFloodLoss, _
+                                         clsIndicator.Indicators.Category02Flooding.Type04PopulationinFloodplain
 
                                         blnSuccess = PreprocessCalculateWeightedPolygonValue(aoIWorkspace, objFcInfoWatershedWorking, objInput, objIndicator.Fields(0), intCategoryId, intIndicatorId, objErrors)
 
-                                    Case 407
+                                    Case clsIndicator.Indicators.Category04WaterQuality.Type07PercentofWatershedwithSSOs
                                         blnSuccess = PreprocessCalculateWeightedPolygonValueSpecial(aoIWorkspace, objFcInfoWatershedWorking, objInput, objIndicator.Fields(0), intCategoryId, intIndicatorId, objErrors, intFieldOid)
 
-                                    Case 305
+                                    Case clsIndicator.Indicators.Category03WatershedHealth.Type05PercentofStreamMileswithRiparianBuffer
                                         blnSuccess = PreprocessRiparian(aoIWorkspace, objFcInfoWatershedWorking, objInput, objErrors)
 
-                                    Case 405
+                                    Case clsIndicator.Indicators.Category04WaterQuality.Type05PercentofStreamMileswithTMDL
                                         blnSuccess = PreprocessCalculateLinearLengthInFeet(aoIWorkspace, objFcInfoWatershedWorking, objInput, intCategoryId, intIndicatorId, objErrors)
 
-                                    Case 308
+                                    Case clsIndicator.Indicators.Category03WatershedHealth.Type08PercentOfStreamMilesWithHighValueDesignation
                                         blnSuccess = PreprocessCalculateLinearVal1VsTotal(aoIWorkspace, objFcInfoWatershedWorking, objInput, objIndicator.Fields(0), {"EV", "HQ"}, intCategoryId, intIndicatorId, objErrors)
 
-                                    Case 404
+                                    Case clsIndicator.Indicators.Category04WaterQuality.Type04PercentofStreamMilesImpaired
                                         blnSuccess = PreprocessCalculateLinearVal1VsVal2(aoIWorkspace, objFcInfoWatershedWorking, objInput, objIndicator.Fields(0), objIndicator.Fields(1), intCategoryId, intIndicatorId, objErrors)
 
                                 End Select

@@ -69,7 +69,7 @@ Partial Public Class frm00Main
         objFcInfoIntersect = New clsFeaturePathInfo(aoIWorkspace.PathName, objFcInfoInput.FeatureNameNoSuffix & "_2")
         ' Clips to the feature class of indicator 102 in category 1; mobjCategories must already
         ' hold that entry.
-        If Not ArcToolboxAnalysisClip(aoIWorkspace, objFcInfoDissolve, mobjCategories(1).Indicators(102).DefaultFeaturePathInfo, objFcInfoIntersect, objErrors) Then GoTo Cleanup
+        If Not ArcToolboxAnalysisClip(aoIWorkspace, objFcInfoDissolve, mobjCategories(1).Indicators(clsIndicator.Indicators.Category01Other.Type02ProjectArea).DefaultFeaturePathInfo, objFcInfoIntersect, objErrors) Then GoTo Cleanup
 
 		'DATA LOADS
 		lblProgress.Text = "Data Load:  " & objFcInfoIntersect.FeatureNameNoSuffix
@@ -94,7 +94,7 @@ Partial Public Class frm00Main
         objFcInfoWatershedWorkingIntersect = New clsFeaturePathInfo(aoIWorkspace.PathName, objFcInfoInput.FeatureNameNoSuffix & "_3")
         ' The clipped polygons are the first input, so their FID arrives at Value(2) in the
         ' output.
-        If Not ArcToolboxAnalysisIntersect(aoIWorkspace, objFcInfoIntersect, mobjCategories(1).Indicators(104).DefaultFeaturePathInfo, objFcInfoWatershedWorkingIntersect, objErrors) _
+        If Not ArcToolboxAnalysisIntersect(aoIWorkspace, objFcInfoIntersect, mobjCategories(1).Indicators(clsIndicator.Indicators.Category01Other.Type04Streams).DefaultFeaturePathInfo, objFcInfoWatershedWorkingIntersect, objErrors) _
             Then GoTo Cleanup
 
         'DATA LOADS
@@ -150,7 +150,7 @@ Partial Public Class frm00Main
             objFeature = objFeatureCursor.NextFeature()
         Loop
 
-        objIndicator = clsIndicator.GetIndicator(mobjCategories, 305)
+        objIndicator = clsIndicator.GetIndicator(mobjCategories, clsIndicator.Indicators.Category03WatershedHealth.Type05PercentofStreamMileswithRiparianBuffer)
         ' Length-weighted mean of the scores in each watershed, in the data's own length units.
         ' For pieces of 300 with score 2 and 100 with score 4: 300/400*2 + 100/400*4 = 2.5. If
         ' every piece has zero length, 0/0 gives NaN rather than an exception.

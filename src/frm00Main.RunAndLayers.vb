@@ -45,112 +45,112 @@ Partial Public Class frm00Main
         ' Any indicator id not listed below keeps the value 0, and that 0 is still recorded as a
         ' statistic.
         Select Case intIndicatorId
-            Case 201
+            Case clsIndicator.Indicators.Category02Flooding.Type01NfipClaimsperSquareMile
                 'Loss of WQ or WS Functions
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
                 ' Gives a density per square mile, e.g. 12 features over 4 sq mi gives 3. These
                 ' are Double divisions, so an area of 0 gives Infinity or NaN instead of throwing.
                 dblCalculatedValue = dblCalculatedValue / dblWatershedAreaInSqMiles
-            Case 202
+            Case clsIndicator.Indicators.Category02Flooding.Type02FemaRiskDeciles
                 'Alteration of WQ or WS Functions
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
-            Case 203
+            Case clsIndicator.Indicators.Category02Flooding.Type03AverageAnnualizedFloodLoss
                 'Dredge Disposal Sites in the Shoreline Zone
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
                 dblCalculatedValue = dblCalculatedValue / dblWatershedAreaInSqMiles
-            Case 204
+            Case clsIndicator.Indicators.Category02Flooding.Type04PopulationinFloodplain
                 'Permitted Toxic Discharges
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
                 ' Gives a rate per 100 people, e.g. 5 discharges / 2,000 people * 100 = 0.25.
                 dblCalculatedValue = dblCalculatedValue / dblPopulation * 100
-            Case 205
+            Case clsIndicator.Indicators.Category02Flooding.Type05ErosionPotential
                 'Brownfields--Superfund and State Sites
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid) / _
                                      DirectCast(aoIGeometryWatershed, IArea).Area * 100
-            Case 206
+            Case clsIndicator.Indicators.Category02Flooding.Type06RepetitiveLossPropertiesperSquareMile
                 'Loss of Industrial Facilities
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
                 dblCalculatedValue = dblCalculatedValue / dblWatershedAreaInSqMiles
-            Case 207
+            Case clsIndicator.Indicators.Category02Flooding.Type07SiteSpecificFloodingIssuesPerSqMile
                 'Loss of Coastal Recreation or Natural Areas
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
                 dblCalculatedValue = dblCalculatedValue / dblWatershedAreaInSqMiles
-            Case 301
+            Case clsIndicator.Indicators.Category03WatershedHealth.Type01PercentImpervious
                 'Alteration of Coastal Recreation and Natural Areas layer
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
-            Case 302
+            Case clsIndicator.Indicators.Category03WatershedHealth.Type02PopulationDensity
                 'Estimated Population Density
                 dblCalculatedValue = dblPopulation / dblWatershedAreaInSqMiles
-            Case 303
+            Case clsIndicator.Indicators.Category03WatershedHealth.Type03PercentofWatershedasWetlands
                 'Post-development Impervious Cover
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid) / DirectCast(aoIGeometryWatershed, IArea).Area * 100
-            Case 304
+            Case clsIndicator.Indicators.Category03WatershedHealth.Type04PercentAsHydricSoils
                 'Cumulative Pre-Alteration Wetlands Loss/Alteration
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid) / DirectCast(aoIGeometryWatershed, IArea).Area * 100
-            Case 305
+            Case clsIndicator.Indicators.Category03WatershedHealth.Type05PercentofStreamMileswithRiparianBuffer
                 'Endangered Species
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
-            Case 306
+            Case clsIndicator.Indicators.Category03WatershedHealth.Type06PercentofWatershedwithTreeCover
                 '303 D listed waterbodies
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
-            Case 307
+            Case clsIndicator.Indicators.Category03WatershedHealth.Type07PercentWithCriticalHabitat
                 'Dredging Windows Areas
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
-            Case 308
+            Case clsIndicator.Indicators.Category03WatershedHealth.Type08PercentOfStreamMilesWithHighValueDesignation
                 'Hazardous Coastal Barrier Areas
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid) * 100
-            Case 309
+            Case clsIndicator.Indicators.Category03WatershedHealth.Type09SiteSpecificWatershedHealthIssuesPerSquareMile
                 'Scenic Rivers or Coastal Shoreline Zone Uses
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
                 dblCalculatedValue = dblCalculatedValue / dblWatershedAreaInSqMiles
-            Case 310
+            Case clsIndicator.Indicators.Category03WatershedHealth.Type10PercentageOfTotalAreaConvertedToImperviousCover
                 'Critical Habitat for Federally Listed Species or Federally Designated Critical Habitat
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
-            Case 313
+            Case clsIndicator.Indicators.Category03WatershedHealth.Type13ActiveDamsPerSquareMile
                 'Likelihood of Invasive Species Establishment
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
                 dblCalculatedValue = dblCalculatedValue / dblWatershedAreaInSqMiles
-            Case 401
+            Case clsIndicator.Indicators.Category04WaterQuality.Type01EstimatedSedimentLoading
                 'Historic facilities in the Shoreline Zone
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
                 dblCalculatedValue = dblCalculatedValue / dblWatershedAreaInSqMiles
-            Case 402
+            Case clsIndicator.Indicators.Category04WaterQuality.Type02EstimatedNitrogenLoading
                 'Coastal Water Interface and Water Control Structures
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
                 dblCalculatedValue = dblCalculatedValue / dblWatershedAreaInSqMiles
-            Case 403
+            Case clsIndicator.Indicators.Category04WaterQuality.Type03EstimatedPhosphorousLoading
                 'Fills in the Shoreline Zone
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
                 dblCalculatedValue = dblCalculatedValue / dblWatershedAreaInSqMiles
-            Case 404
+            Case clsIndicator.Indicators.Category04WaterQuality.Type04PercentofStreamMilesImpaired
                 'Presence of Beach Management Structures
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid) * 100
-            Case 405
+            Case clsIndicator.Indicators.Category04WaterQuality.Type05PercentofStreamMileswithTMDL
                 'Percent Armoring along the Shoreline
                 dblCalculatedValue = 0
                 dblTotalHabitatAcres = objIndicator.GetDataValue(intWatershedWorkingOid)
-                dblWetlandAcres = mobjCategories(1).Indicators(104) _
+                dblWetlandAcres = mobjCategories(1).Indicators(clsIndicator.Indicators.Category01Other.Type04Streams) _
                                    .GetDataValue(intWatershedWorkingOid)
                 If (dblWetlandAcres <> 0) Then
                     dblCalculatedValue = (dblTotalHabitatAcres / dblWetlandAcres) * 100
                 End If
-            Case 406
+            Case clsIndicator.Indicators.Category04WaterQuality.Type06LegacyDamsPerSquareMile
                 'Density of Water Control Structures
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
                 dblCalculatedValue = dblCalculatedValue / dblWatershedAreaInSqMiles
-            Case 407
+            Case clsIndicator.Indicators.Category04WaterQuality.Type07PercentofWatershedwithSSOs
                 'Average Vulnerability Analysis
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
                 dblCalculatedValue = dblCalculatedValue / dblWatershedAreaInSqMiles
 
-            Case 408
+            Case clsIndicator.Indicators.Category04WaterQuality.Type08SiteSpecificWaterQualityIssues
                 'Density of non-cave subsurface drains
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
                 dblCalculatedValue = dblCalculatedValue / dblWatershedAreaInSqMiles
-            Case 409
+            Case clsIndicator.Indicators.Category04WaterQuality.Type09AgriculturalConsiderations
                 'Storage Capacity Analysis based on the Inverse 25-year Storm
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid) / DirectCast(aoIGeometryWatershed, IArea).Area * 100
-            Case 411
+            Case clsIndicator.Indicators.Category04WaterQuality.Type11WaterDegradationSources
                 'Wetlands density
                 dblCalculatedValue = objIndicator.GetDataValue(intWatershedWorkingOid)
                 dblCalculatedValue = dblCalculatedValue / dblWatershedAreaInSqMiles
@@ -289,7 +289,7 @@ Partial Public Class frm00Main
         Dim intCategoryId As Integer
 
         ' The analysis-area choice is stored as category 1, indicator 101.
-        SettingsSaveComboItem(1, 101, cboFeatureLayerAnalysisArea)
+        SettingsSaveComboItem(1, clsIndicator.Indicators.Category01Other.Type01Watershed, cboFeatureLayerAnalysisArea)
 
         ' -1 is stored when no default weighting is selected.
         MiraTro.UserSettingDefaultWeightId = -1
@@ -323,12 +323,12 @@ Partial Public Class frm00Main
             For intRow = 0 To dataGrid.RowCount - 2
                 ' Only rows with a table name in column 5 are saved. Column 0 holds the category,
                 ' column 1 the indicator and column 3 the weighting.
-                If DatagridCellHasData(dataGrid, intRow, 5) Then
-                    intCategoryId = CInt(dataGrid.Item(0, intRow).Value)
-                    intIndicatorOid = CInt(dataGrid.Item(1, intRow).Value)
-                    dblValue = CDbl(dataGrid.Item(3, intRow).Value)
+                If DatagridCellHasData(dataGrid, intRow, DatagridColumns.Col05Layer) Then
+                    intCategoryId = CInt(dataGrid.Item(DatagridColumns.Col00CategoryId, intRow).Value)
+                    intIndicatorOid = CInt(dataGrid.Item(DatagridColumns.Col01IndicatorId, intRow).Value)
+                    dblValue = CDbl(dataGrid.Item(DatagridColumns.Col03Weight, intRow).Value)
 
-                    strIndicatorTableName = dataGrid.Item(5, intRow).Value.ToString()
+                    strIndicatorTableName = dataGrid.Item(DatagridColumns.Col05Layer, intRow).Value.ToString()
 
                     'save
                     MiraTro.SetUserIndicatorSetting(intCategoryId, intIndicatorOid, dblValue, New clsFeaturePathInfo(strIndicatorTableName), intWatershedOid)
@@ -354,7 +354,7 @@ Partial Public Class frm00Main
 
         If (txtGeodatabase.Tag IsNot Nothing) AndAlso (txtGeodatabase.Tag.ToString.Length > 0) Then
             strFileGeodatabasePath = txtGeodatabase.Tag.ToString()
-            objChosenLayer = UserSelectFeatureClass("Select " + lblFeatureLayerAnalysisArea.Text + "Dataset", 2, esriGeometryType.esriGeometryPolygon, strFileGeodatabasePath, False, mobjCategories(1).CategoryName)
+            objChosenLayer = UserSelectFeatureClass("Select " + lblFeatureLayerAnalysisArea.Text + "Dataset", clsIndicator.enuLayerType.Feature, esriGeometryType.esriGeometryPolygon, strFileGeodatabasePath, False, mobjCategories(1).CategoryName)
             If (Not objChosenLayer Is Nothing) AndAlso (cboFeatureLayerAnalysisArea.Items.Count > 0) Then
                 For intIndex = 0 To cboFeatureLayerAnalysisArea.Items.Count - 1
                     If String.Compare(DirectCast(cboFeatureLayerAnalysisArea.Items.Item(intIndex), clsComboLayerItem).FullPathDelimited, objChosenLayer.FullPathDelimited, True) = 0 Then
@@ -502,7 +502,7 @@ Partial Public Class frm00Main
             ' Indicator 102 is loaded ahead of the other category 1 layers. The loop below skips
             ' it so it is not added twice.
             If intCategoryId = 1 Then
-                objIndicator = mobjCategories(intCategoryId).Indicators(102)
+                objIndicator = mobjCategories(intCategoryId).Indicators(clsIndicator.Indicators.Category01Other.Type02ProjectArea)
                 If objIndicator.AutoLoad And objIndicator.DefaultFeaturePathInfo.IsPopulated Then
                     lblProgress.Text = "Loading " & objIndicator.IndicatorName & " Layer"
                     lblProgress.Visible = True
@@ -522,9 +522,9 @@ Partial Public Class frm00Main
 
             ' Layers are loaded in the order of this geometry-type array. Indicators whose
             ' GeometryType is not in the array are never auto-loaded.
-            For Each intGeometryType In New Integer() {1, 3, 4, 7}
+            For Each intGeometryType In New Integer() {esriGeometryType.esriGeometryPoint, esriGeometryType.esriGeometryPolyline, esriGeometryType.esriGeometryPolygon, esriGeometryType.esriGeometryAny}
                 For Each intIndicatorId In mobjCategories(intCategoryId).Indicators.Keys
-                    If intIndicatorId <> 102 Then
+                    If intIndicatorId <> clsIndicator.Indicators.Category01Other.Type02ProjectArea Then
                         objIndicator = mobjCategories(intCategoryId).Indicators(intIndicatorId)
                         If objIndicator.GeometryType = intGeometryType AndAlso (objIndicator.AutoLoad And objIndicator.DefaultFeaturePathInfo.IsPopulated) Then
                             lblProgress.Text = "Loading " & objIndicator.IndicatorName & " Layer"
@@ -559,7 +559,7 @@ LayersLoaded:
         MiraTro.GetIMxDocument.ActiveView.Refresh()
         ' The view zooms to indicator 102's layer only when that indicator has a default path
         ' and its layer is in the map.
-        objIndicator = clsIndicator.GetIndicator(mobjCategories, 102)
+        objIndicator = clsIndicator.GetIndicator(mobjCategories, clsIndicator.Indicators.Category01Other.Type02ProjectArea)
         If objIndicator.DefaultFeaturePathInfo.IsPopulated Then
             objILayer = FindFeatureLayer(objIndicator.DefaultFeaturePathInfo)
             If objILayer IsNot Nothing Then MiraTro.GetIMxDocument.ActiveView.Extent = objILayer.AreaOfInterest
@@ -610,18 +610,18 @@ LayersLoaded:
 
         ' Indicators not listed here keep the renderer they were given when added.
         Select Case objIndicator.IndicatorId
-            Case 102
+            Case clsIndicator.Indicators.Category01Other.Type02ProjectArea
                 ' With a null fill style only the outline shows, here red at 2 points. The fill
                 ' RGB values are not used.
                 ApplyFillRendering(objIWorkspace, objIndicator.DefaultFeaturePathInfo, esriSimpleFillStyle.esriSFSNull, 0, 0, 0, 255, 0, 0, 2)
-            Case 105
+            Case clsIndicator.Indicators.Category01Other.Type05CountyBoundaries
                 ApplyFillRendering(objIWorkspace, objIndicator.DefaultFeaturePathInfo, esriSimpleFillStyle.esriSFSNull, 240, 240, 240, 0, 0, 0, 1.25)
-            Case 104, 0, 77, 168
+            Case clsIndicator.Indicators.Category01Other.Type04Streams, 0, 77, 168
                 'Viizuaalize the Category-4 LINE layers
                 ApplyLineRendering(objIWorkspace, objIndicator.DefaultFeaturePathInfo, 0, 0, 255, 1.1)
-            Case 107
+            Case clsIndicator.Indicators.Category01Other.Type07RoadsState
                 ApplyLineRendering(objIWorkspace, objIndicator.DefaultFeaturePathInfo, 80, 80, 80, 1)
-            Case 106
+            Case clsIndicator.Indicators.Category01Other.Type06RoadsLocal
                 ApplyLineRendering(objIWorkspace, objIndicator.DefaultFeaturePathInfo, 172, 172, 172, 0.8)
         End Select
     End Sub

@@ -295,7 +295,7 @@ Partial Public Class frm00Main
             ' This zooms to the layer of indicator 102 in category 1, not to the result layer, when
             ' that layer is in the map. mobjCategories must hold key 1, and that category must hold
             ' indicator 102.
-            Dim objProjectLayer As ILayer = FindFeatureLayer(mobjCategories(1).Indicators(102).DefaultFeaturePathInfo)
+            Dim objProjectLayer As ILayer = FindFeatureLayer(mobjCategories(1).Indicators(clsIndicator.Indicators.Category01Other.Type02ProjectArea).DefaultFeaturePathInfo)
             If objProjectLayer IsNot Nothing Then MiraTro.GetIMxDocument.ActiveView.Extent = objProjectLayer.AreaOfInterest
             ' Only this layer's geography is redrawn. UpdateContents refreshes the table of
             ' contents for the new renderer.
@@ -531,9 +531,9 @@ Partial Public Class frm00Main
 
                 ' Indicators 102, 103 and 104 each need a row. All three are checked so every
                 ' missing default is reported in one pass.
-                If ValidateFeatureClass(objErrors, aoIWorkspace, objTable, objFieldDefs, objQFilter, intFieldIndex, 102) = False Then blnResult = False
-                If ValidateFeatureClass(objErrors, aoIWorkspace, objTable, objFieldDefs, objQFilter, intFieldIndex, 103) = False Then blnResult = False
-                If ValidateFeatureClass(objErrors, aoIWorkspace, objTable, objFieldDefs, objQFilter, intFieldIndex, 104) = False Then blnResult = False
+                If ValidateFeatureClass(objErrors, aoIWorkspace, objTable, objFieldDefs, objQFilter, intFieldIndex, clsIndicator.Indicators.Category01Other.Type02ProjectArea) = False Then blnResult = False
+                If ValidateFeatureClass(objErrors, aoIWorkspace, objTable, objFieldDefs, objQFilter, intFieldIndex, clsIndicator.Indicators.Category01Other.Type03Population) = False Then blnResult = False
+                If ValidateFeatureClass(objErrors, aoIWorkspace, objTable, objFieldDefs, objQFilter, intFieldIndex, clsIndicator.Indicators.Category01Other.Type04Streams) = False Then blnResult = False
             End If
         End If
 

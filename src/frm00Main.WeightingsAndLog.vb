@@ -83,15 +83,15 @@ Partial Public Class frm00Main
         objErrors = New List(Of clsErrorMsg)
         Dim objIndicator As clsIndicator
 
-        objIndicator = mobjCategories.Item(1).Indicators.Item(101)
+        objIndicator = mobjCategories.Item(1).Indicators.Item(clsIndicator.Indicators.Category01Other.Type01Watershed)
         ' Needs an analysis area selected. With no selection the cast yields Nothing and reading
         ' FcInfoFeature throws.
         CheckFeatureClass(aoIWorkspace, objErrors, objIndicator, CType(cboFeatureLayerAnalysisArea.SelectedItem, clsComboLayerItem).FcInfoFeature)
 
-        objIndicator = mobjCategories.Item(1).Indicators.Item(102)
+        objIndicator = mobjCategories.Item(1).Indicators.Item(clsIndicator.Indicators.Category01Other.Type02ProjectArea)
         CheckFeatureClass(aoIWorkspace, objErrors, objIndicator, objIndicator.DefaultFeaturePathInfo)
 
-        objIndicator = mobjCategories.Item(1).Indicators.Item(103)
+        objIndicator = mobjCategories.Item(1).Indicators.Item(clsIndicator.Indicators.Category01Other.Type03Population)
         CheckFeatureClass(aoIWorkspace, objErrors, objIndicator, objIndicator.DefaultFeaturePathInfo)
 
         Dim objGrid As DataGridView
@@ -102,17 +102,17 @@ Partial Public Class frm00Main
             If dblWeight > 0 Then
                 ' loop through the indicator grid
                 For lngIndex As Integer = 0 To objGrid.RowCount - 2
-                    If DatagridCellValueDouble(objGrid, lngIndex, 3) > 0 Then
-                        If Not DatagridCellHasData(objGrid, lngIndex, 5) Then
-                            Me.AddError(objErrors, 1, objGrid.Item(2, lngIndex).Value.ToString & ":  Layer not specified")
+                    If DatagridCellValueDouble(objGrid, lngIndex, DatagridColumns.Col03Weight) > 0 Then
+                        If Not DatagridCellHasData(objGrid, lngIndex, DatagridColumns.Col05Layer) Then
+                            Me.AddError(objErrors, 1, objGrid.Item(DatagridColumns.Col02IndicatorName, lngIndex).Value.ToString & ":  Layer not specified")
                         Else
-                            intCategoryId = CInt(objGrid.Item(0, lngIndex).Value)
-                            intIndicatorId = CInt(objGrid.Item(1, lngIndex).Value)
+                            intCategoryId = CInt(objGrid.Item(DatagridColumns.Col00CategoryId, lngIndex).Value)
+                            intIndicatorId = CInt(objGrid.Item(DatagridColumns.Col01IndicatorId, lngIndex).Value)
                             objIndicator = mobjCategories.Item(intCategoryId).Indicators.Item(intIndicatorId)
                             ' Only feature layers are checked here. Other layer types pass without
                             ' a workspace lookup.
                             If objIndicator.LayerType = clsIndicator.enuLayerType.Feature Then
-                                CheckFeatureClass(aoIWorkspace, objErrors, objIndicator, New clsFeaturePathInfo(objGrid(5, lngIndex).Value.ToString))
+                                CheckFeatureClass(aoIWorkspace, objErrors, objIndicator, New clsFeaturePathInfo(objGrid(DatagridColumns.Col05Layer, lngIndex).Value.ToString))
                             End If
                         End If
                     End If
@@ -185,17 +185,17 @@ Partial Public Class frm00Main
                 ' for a Double, but then the loop body never runs.
                 dblWeight = Math.Round(100 / (grdX.RowCount - 1), 1)
                 For lngIndex = 0 To grdX.RowCount - 2
-                    intCategoryId = CInt(grdX(0, lngIndex).Value)
-                    intIndicatorId = CInt(grdX(1, lngIndex).Value)
+                    intCategoryId = CInt(grdX(DatagridColumns.Col00CategoryId, lngIndex).Value)
+                    intIndicatorId = CInt(grdX(DatagridColumns.Col01IndicatorId, lngIndex).Value)
                     ' Every indicator but the last gets the rounded share. The last one takes the
                     ' remainder so the column sums to 100.
                     If lngIndex < grdX.RowCount - 2 Then
-                        grdX(3, lngIndex).Value = dblWeight
-                        grdX(4, lngIndex).Value = Math.Round(dblWeight, 1)
+                        grdX(DatagridColumns.Col03Weight, lngIndex).Value = dblWeight
+                        grdX(DatagridColumns.Col04DefaultWeight, lngIndex).Value = Math.Round(dblWeight, 1)
                         MiraTro.SetDefaultIndicatorWeight(intCategoryId, intIndicatorId, dblWeight)
                     Else
-                        grdX(3, lngIndex).Value = 100 - dblWeight * (grdX.RowCount - 2)
-                        grdX(4, lngIndex).Value = grdX(3, lngIndex).Value
+                        grdX(DatagridColumns.Col03Weight, lngIndex).Value = 100 - dblWeight * (grdX.RowCount - 2)
+                        grdX(DatagridColumns.Col04DefaultWeight, lngIndex).Value = grdX(DatagridColumns.Col03Weight, lngIndex).Value
                         MiraTro.SetDefaultIndicatorWeight(intCategoryId, intIndicatorId, 100 - dblWeight * (grdX.RowCount - 2))
                     End If
                 Next
@@ -271,15 +271,15 @@ Partial Public Class frm00Main
                 End If
                 For Each grdX In mobjGrids
                     For lngIndex = 0 To grdX.RowCount - 2
-                        intIndicatorId = CInt(grdX(1, lngIndex).Value)
+                        intIndicatorId = CInt(grdX(DatagridColumns.Col01IndicatorId, lngIndex).Value)
                         If objWeights.ContainsKey(intIndicatorId) Then
-                            grdX(3, lngIndex).Value = objWeights.Item(intIndicatorId)
-                            grdX(4, lngIndex).Value = objWeights.Item(intIndicatorId)
+                            grdX(DatagridColumns.Col03Weight, lngIndex).Value = objWeights.Item(intIndicatorId)
+                            grdX(DatagridColumns.Col04DefaultWeight, lngIndex).Value = objWeights.Item(intIndicatorId)
                         Else
                             ' An indicator with no row in IndicatorWeighting for this weighting
                             ' gets weight 0.
-                            grdX(3, lngIndex).Value = 0
-                            grdX(4, lngIndex).Value = 0
+                            grdX(DatagridColumns.Col03Weight, lngIndex).Value = 0
+                            grdX(DatagridColumns.Col04DefaultWeight, lngIndex).Value = 0
                         End If
                     Next
                 Next
@@ -323,9 +323,9 @@ Partial Public Class frm00Main
     Private Sub CalculateCategoryItemTotal(ByRef grdX As DataGridView)
         Dim dblValue1 As Double, dblValue2 As Double, dblTotal As Double = 0
         For lngIndex As Integer = 0 To grdX.RowCount - 2
-            dblValue1 = Math.Round(DatagridCellValueDouble(grdX, lngIndex, 3), 1)
-            dblValue2 = Math.Round(DatagridCellValueDouble(grdX, lngIndex, 4), 1)
-            With grdX.Rows(lngIndex).Cells(3).Style
+            dblValue1 = Math.Round(DatagridCellValueDouble(grdX, lngIndex, DatagridColumns.Col03Weight), 1)
+            dblValue2 = Math.Round(DatagridCellValueDouble(grdX, lngIndex, DatagridColumns.Col04DefaultWeight), 1)
+            With grdX.Rows(lngIndex).Cells(DatagridColumns.Col03Weight).Style
                 ' Column 3 holds the current weight and column 4 the loaded default. They are
                 ' compared after rounding to one decimal, so differences below 0.05 stay regular.
                 .Font = New Font(grdX.DefaultCellStyle.Font, CType(IIf(dblValue1 - dblValue2 = 0, FontStyle.Regular, FontStyle.Bold), FontStyle))
@@ -334,7 +334,7 @@ Partial Public Class frm00Main
         Next
         ' The last row is the totals row. It sums the rounded weights, so it can differ slightly
         ' from the unrounded sum.
-        grdX.Item(3, grdX.RowCount - 1).Value = dblTotal
+        grdX.Item(DatagridColumns.Col03Weight, grdX.RowCount - 1).Value = dblTotal
     End Sub
 
     Public Sub PopulateWeightingNames(ByRef aoIWorkspace As IWorkspace)
@@ -475,7 +475,7 @@ Partial Public Class frm00Main
         objFcWatershed = GetFeatureClass(aoIWorkspace, objFcInfoWatershedIn, objErrors)
         ' create an object id field
         If mblnCancel _
-            OrElse Not CreateField(objFcWatershed, "ObjectId_", 1, objErrors) _
+            OrElse Not CreateField(objFcWatershed, "ObjectId_", esriFieldType.esriFieldTypeInteger, objErrors) _
             OrElse Not Me.ArcToolboxDataManagementToolsCalculateField(aoIWorkspace, objFcInfoWatershedIn, "ObjectId_", "[" & objFcWatershed.OIDFieldName & "]", objErrors) Then
             ' On cancel or failure the result is Nothing, because objFc is assigned only after the
             ' clip succeeds.
@@ -485,7 +485,7 @@ Partial Public Class frm00Main
         ' This guard keeps Value within Maximum; ProgressBar throws if Value is set above Maximum.
         If pbProgress.Value + 1 <= pbProgress.Maximum Then pbProgress.Value += 1
         ' create the working watershed feature class
-        If Not Me.ArcToolboxAnalysisClip(aoIWorkspace, objFcInfoWatershedIn, mobjCategories.Item(1).Indicators.Item(102).DefaultFeaturePathInfo, objFcInfoWatershedOut, objErrors) Then GoTo Done
+        If Not Me.ArcToolboxAnalysisClip(aoIWorkspace, objFcInfoWatershedIn, mobjCategories.Item(1).Indicators.Item(clsIndicator.Indicators.Category01Other.Type02ProjectArea).DefaultFeaturePathInfo, objFcInfoWatershedOut, objErrors) Then GoTo Done
         If pbProgress.Value + 1 <= pbProgress.Maximum Then pbProgress.Value += 1
 
         objFc = GetFeatureClass(aoIWorkspace, objFcInfoWatershedOut, objErrors)

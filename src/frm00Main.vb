@@ -217,7 +217,7 @@ Partial Public Class frm00Main
 
         With objDataGridView.Columns
             ' This order fixes the column indexes used everywhere else in the form. Inserting or
-            ' reordering a column here means updating every numeric index in the grid handlers.
+            ' reordering a column here means updating DatagridColumns.
             .AddRange(objColumn0CategoryId, objColumn1IndicatorId, objColumn2IndicatorName, _
                        objColumn3Weight, objColumn4DefaultWeight, objColumn5Layer, objColumn6AddLayer)
         End With
@@ -232,29 +232,29 @@ Partial Public Class frm00Main
             intRowIndex += 1
             ' The ids are stored as text. They are converted back with Convert.ToInt32/CInt to
             ' find the indicator in mobjCategories, so they must match the dictionary keys.
-            objDataGridView.Item(0, intRowIndex).Value = objIndicator.CategoryId.ToString
-            objDataGridView.Item(1, intRowIndex).Value = objIndicator.IndicatorId.ToString
-            objDataGridView.Item(2, intRowIndex).Value = objIndicator.IndicatorName
+            objDataGridView.Item(DatagridColumns.Col00CategoryId, intRowIndex).Value = objIndicator.CategoryId.ToString
+            objDataGridView.Item(DatagridColumns.Col01IndicatorId, intRowIndex).Value = objIndicator.IndicatorId.ToString
+            objDataGridView.Item(DatagridColumns.Col02IndicatorName, intRowIndex).Value = objIndicator.IndicatorName
         Next
 
         'Add Total row to datagrid
         intRowIndex += 1
-        objDataGridView.Item(2, intRowIndex).Value = "Total"
+        objDataGridView.Item(DatagridColumns.Col02IndicatorName, intRowIndex).Value = "Total"
         ' Total starts at 0. CalculateCategoryItemTotal refreshes it after a weight in the rows
         ' above is validated.
-        objDataGridView.Item(3, intRowIndex).Value = 0
+        objDataGridView.Item(DatagridColumns.Col03Weight, intRowIndex).Value = 0
 
         ' Replacing the button cell with a text cell leaves the Total row with no add-layer
         ' button. Column 6 is a button column, so the cell must be swapped rather than restyled.
-        objDataGridView.Rows.Item(intRowIndex).Cells(6) = New DataGridViewTextBoxCell
-        For intI = 2 To 6
+        objDataGridView.Rows.Item(intRowIndex).Cells(DatagridColumns.Col06AddLayer) = New DataGridViewTextBoxCell
+        For intI = DatagridColumns.Col02IndicatorName To DatagridColumns.Col06AddLayer
             objDataGridView.Rows(intRowIndex).Cells(intI).ReadOnly = True
             objDataGridView.Rows(intRowIndex).Cells(intI).Style.BackColor = System.Drawing.SystemColors.ButtonFace
         Next
 
         'The total row does not have a Feature layer or add a feature layer button.
         'So, hide the combobox.
-        With CType(objDataGridView.Rows(intRowIndex).Cells(5), DataGridViewComboBoxCell)
+        With CType(objDataGridView.Rows(intRowIndex).Cells(DatagridColumns.Col05Layer), DataGridViewComboBoxCell)
             ' The Total row has no layer. Hiding the drop-down stops it looking selectable, and
             ' ReadOnly on cells 2-6 stops it from being edited.
             .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing
@@ -266,7 +266,7 @@ Partial Public Class frm00Main
                              ByRef grdX As DataGridView)
         ' The column Items keep the full unfiltered layer list. DataGridEditingControlShowing
         ' copies only the matching entries into each row's drop-down.
-        Dim cboColumn As DataGridViewComboBoxColumn = grdX.Columns.Item(5)
+        Dim cboColumn As DataGridViewComboBoxColumn = grdX.Columns.Item(DatagridColumns.Col05Layer)
 
         With cboColumn
             .DisplayMember = frm00Main.clsComboLayerItem.DisplayMember
@@ -301,7 +301,7 @@ Partial Public Class frm00Main
     ''' number: it is refused with CellValidating's message, and the user stays in the cell.
     ''' </summary>
     Private Sub DataGridDataError(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewDataErrorEventArgs)
-        If e.ColumnIndex = 3 AndAlso (e.Context And DataGridViewDataErrorContexts.Commit) <> 0 Then
+        If e.ColumnIndex = DatagridColumns.Col03Weight AndAlso (e.Context And DataGridViewDataErrorContexts.Commit) <> 0 Then
             MsgBox("Value must be numeric.", MsgBoxStyle.Exclamation, MiraTro.ApplicationTitle)
         End If
     End Sub
@@ -323,8 +323,8 @@ Partial Public Class frm00Main
         Dim intGeometryType As Integer
         Dim intLayerType As Integer
 
-        If grdX.CurrentCell.ColumnIndex = 5 Then
-            Dim colFeatureClass As DataGridViewComboBoxColumn = CType(grdX.Columns(5), DataGridViewComboBoxColumn)
+        If grdX.CurrentCell.ColumnIndex = DatagridColumns.Col05Layer Then
+            Dim colFeatureClass As DataGridViewComboBoxColumn = CType(grdX.Columns(DatagridColumns.Col05Layer), DataGridViewComboBoxColumn)
             Dim cboCell As DataGridViewComboBoxEditingControl = CType(e.Control, DataGridViewComboBoxEditingControl)
             ' The grid reuses one editing control across edits. Removing the handler first keeps
             ' it attached only once, so each selection updates the cell once. RemoveHandler does
@@ -338,8 +338,8 @@ Partial Public Class frm00Main
             cboCell.DisplayMember = "Name"
             ' The ids come from hidden columns 0 and 1 of the current row. An id missing from
             ' mobjCategories or its Indicators makes Item() throw KeyNotFoundException.
-            lngCategoryId = Convert.ToInt32(grdX.Item(0, grdX.CurrentCell.RowIndex).Value)
-            lngIndicatorId = Convert.ToInt32(grdX.Item(1, grdX.CurrentCell.RowIndex).Value)
+            lngCategoryId = Convert.ToInt32(grdX.Item(DatagridColumns.Col00CategoryId, grdX.CurrentCell.RowIndex).Value)
+            lngIndicatorId = Convert.ToInt32(grdX.Item(DatagridColumns.Col01IndicatorId, grdX.CurrentCell.RowIndex).Value)
             intLayerType = mobjCategories.Item(lngCategoryId).Indicators.Item(lngIndicatorId).LayerType
             intGeometryType = mobjCategories.Item(lngCategoryId).Indicators.Item(lngIndicatorId).GeometryType
 
@@ -350,7 +350,7 @@ Partial Public Class frm00Main
                 '     the current indicator layer type and the geometry type of the layer matches the current indicator geometry type
 
                 If intLayerType = 1 AndAlso objItem.LayerType = intLayerType OrElse _
-                     intLayerType = 2 AndAlso objItem.LayerType = intLayerType AndAlso _
+                     intLayerType = clsIndicator.enuLayerType.Feature AndAlso objItem.LayerType = intLayerType AndAlso _
                      objItem.GeometryType = intGeometryType Then
                     If objItem.LayerType = intLayerType Then
                         cboCell.Items.Add(objItem)
@@ -366,7 +366,7 @@ Partial Public Class frm00Main
         ' The editing control knows its grid, wherever the grid hosts it.
         Dim grdX As DataGridView = CType(cbo, DataGridViewComboBoxEditingControl).EditingControlDataGridView
 
-        If grdX.CurrentCell.ColumnIndex = 5 Then
+        If grdX.CurrentCell.ColumnIndex = DatagridColumns.Col05Layer Then
             ' Clearing the selection clears the cell instead of keeping the previous layer.
             If cbo.SelectedItem Is Nothing Then
                 grdX.CurrentCell.Value = Nothing
@@ -400,7 +400,7 @@ Partial Public Class frm00Main
         Dim grdX As DataGridView = CType(sender, DataGridView)
 
         If grdX.IsCurrentCellInEditMode AndAlso grdX.CurrentCell.ColumnIndex = e.ColumnIndex Then
-            If e.ColumnIndex = 5 Then
+            If e.ColumnIndex = DatagridColumns.Col05Layer Then
                 Dim objItem As frm00Main.clsComboLayerItem = CType(CType(grdX.EditingControl, ComboBox).SelectedItem, frm00Main.clsComboLayerItem)
                 If objItem IsNot Nothing AndAlso objItem.Name.Equals(grdX.CurrentCell.Value) Then
                     grdX.CurrentCell.Value = objItem.FullPathDelimited
@@ -427,7 +427,7 @@ Partial Public Class frm00Main
     ''' </summary>
     Private Sub DataGridCellValidating(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellValidatingEventArgs)
         ' Confirms that the value of the "Weight" column are positive numbers.
-        If e.ColumnIndex = 3 Then
+        If e.ColumnIndex = DatagridColumns.Col03Weight Then
             Dim grdX As DataGridView = CType(sender, DataGridView)
 
             ' An empty weight is accepted. DatagridCellValueDouble later reads it as 0.
@@ -460,7 +460,7 @@ Partial Public Class frm00Main
 
     Private Sub DataGridCellValidated(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
         ' Recalculates the category total after a "Weight" value has been validated.
-        If e.ColumnIndex = 3 Then
+        If e.ColumnIndex = DatagridColumns.Col03Weight Then
             Dim grdX As DataGridView = CType(sender, DataGridView)
             ' Edits to the Total row, or events with RowIndex -1, do not trigger a recalculation.
             If e.RowIndex > -1 And e.RowIndex < grdX.RowCount - 1 Then
@@ -491,15 +491,15 @@ Partial Public Class frm00Main
         ' The add-layer button does nothing in the header and Total rows, nor until a geodatabase
         ' has been chosen and its path is held in txtGeodatabase.Tag. That path is the browse
         ' location passed below.
-        If e.ColumnIndex = 6 AndAlso e.RowIndex >= 0 AndAlso e.RowIndex < CType(sender, DataGridView).RowCount - 1 AndAlso Not txtGeodatabase.Tag Is Nothing AndAlso txtGeodatabase.Tag.ToString.Length > 0 Then
+        If e.ColumnIndex = DatagridColumns.Col06AddLayer AndAlso e.RowIndex >= 0 AndAlso e.RowIndex < CType(sender, DataGridView).RowCount - 1 AndAlso Not txtGeodatabase.Tag Is Nothing AndAlso txtGeodatabase.Tag.ToString.Length > 0 Then
             'Add a layer
             grdX = CType(sender, DataGridView)
             ' The ids come from the current cell's row, and the dialog title comes from
             ' e.RowIndex. Both refer to the clicked row because a click also makes the cell
             ' current.
-            lngCategoryId = CInt(grdX.Item(0, grdX.CurrentCell.RowIndex).Value)
-            lngIndicatorId = CInt(grdX.Item(1, grdX.CurrentCell.RowIndex).Value)
-            objItem = UserSelectFeatureClass("Select " & grdX.Item(2, e.RowIndex).Value.ToString & " Indicator Dataset", _
+            lngCategoryId = CInt(grdX.Item(DatagridColumns.Col00CategoryId, grdX.CurrentCell.RowIndex).Value)
+            lngIndicatorId = CInt(grdX.Item(DatagridColumns.Col01IndicatorId, grdX.CurrentCell.RowIndex).Value)
+            objItem = UserSelectFeatureClass("Select " & grdX.Item(DatagridColumns.Col02IndicatorName, e.RowIndex).Value.ToString & " Indicator Dataset", _
                                              mobjCategories.Item(lngCategoryId).Indicators.Item(lngIndicatorId).LayerType, _
                                              mobjCategories.Item(lngCategoryId).Indicators.Item(lngIndicatorId).GeometryType, _
                                              txtGeodatabase.Tag.ToString, _
@@ -508,7 +508,7 @@ Partial Public Class frm00Main
             ' Nothing means the user cancelled the browse, so the cell keeps its existing layer.
             If Not objItem Is Nothing Then
                 'Add the the cbo for the indicator (the row, e.RowIndex)
-                grdX.Item(5, e.RowIndex).Value = objItem.FullPathDelimited
+                grdX.Item(DatagridColumns.Col05Layer, e.RowIndex).Value = objItem.FullPathDelimited
             End If
         End If
     End Sub
@@ -531,7 +531,7 @@ Partial Public Class frm00Main
     ''' </summary>
     Private Sub DataGridCellPainting(sender As Object, e As DataGridViewCellPaintingEventArgs) Handles dgrdFlooding.CellPainting
         ' Paint the add layer button image in every indicator row (not the total row).
-        If e.ColumnIndex = 6 AndAlso e.RowIndex >= 0 AndAlso e.RowIndex < CType(sender, DataGridView).RowCount - 1 Then
+        If e.ColumnIndex = DatagridColumns.Col06AddLayer AndAlso e.RowIndex >= 0 AndAlso e.RowIndex < CType(sender, DataGridView).RowCount - 1 Then
             ' Paint the background, content, and borders.  
             e.Paint(e.CellBounds, DataGridViewPaintParts.All)
             ' Get the image to be drawn.  

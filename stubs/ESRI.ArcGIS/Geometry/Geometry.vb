@@ -4,7 +4,7 @@ Imports NtsGeometry = NetTopologySuite.Geometries.Geometry
 Namespace ESRI.ArcGIS.Geometry
 
     Public Enum esriGeometryType
-        esriGeometryAny = 0
+        esriGeometryAny = 7
         esriGeometryPoint = 1
         esriGeometryPolyline = 3
         esriGeometryPolygon = 4
