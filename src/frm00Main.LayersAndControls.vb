@@ -239,8 +239,8 @@ Partial Public Class frm00Main
 
         pEnumGxObjects = Nothing
 
-        Dim strProgIdLabel As String
-        Dim strRequestedLocation As String
+        Dim strTypePrefix As String
+        Dim strRequestedType As String
 
         ' If the dialog is cancelled, nothing is added and the function returns Nothing.
         If pGxDialog.DoModalOpen(Me.Handle.ToInt32, pEnumGxObjects) = True Then
@@ -270,14 +270,14 @@ Partial Public Class frm00Main
                 ' A requested type of esriGeometryAny skips the shape-type check and accepts any feature class.
                 If ((Not eRequestedType = esriGeometryType.esriGeometryAny) AndAlso (Not pFeatureClass.ShapeType = eRequestedType)) Then
                     'type mis-match
-                    strProgIdLabel = "esriGeometry"
+                    strTypePrefix = "esriGeometry"
                     ' The message uses the enum name without its prefix, for example
                     ' esriGeometryPolygon becomes "polygon".
-                    strRequestedLocation = [Enum].GetName(GetType(esriGeometryType), eRequestedType)
-                    If strRequestedLocation.IndexOf(strProgIdLabel) = 0 Then
-                        strRequestedLocation = strRequestedLocation.Substring(strProgIdLabel.Length).ToLower
+                    strRequestedType = [Enum].GetName(GetType(esriGeometryType), eRequestedType)
+                    If strRequestedType.IndexOf(strTypePrefix) = 0 Then
+                        strRequestedType = strRequestedType.Substring(strTypePrefix.Length).ToLower
                     End If
-                    MsgBox("The requested feature class is not of type " & strRequestedLocation & ".", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, ApplicationTitle)
+                    MsgBox("The requested feature class is not of type " & strRequestedType & ".", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, ApplicationTitle)
                     GoTo CleanUp
                 End If
 

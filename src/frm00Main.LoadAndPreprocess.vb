@@ -65,7 +65,7 @@ Partial Public Class frm00Main
     ''' totals are recalculated.
     ''' </summary>
     Private Sub FormSettingsLoad(ByVal aoIWorkspace As ESRI.ArcGIS.Geodatabase.IWorkspace)
-        Dim dblA As Double
+        Dim dblWeight As Double
         Dim intCategoryId As Integer
         Dim intIndicatorId As Integer
         Dim objIndicator As clsIndicator
@@ -113,17 +113,17 @@ Partial Public Class frm00Main
             End If
 
             '---Category weights---
-            dblA = MiraTro.GetUserCategorySetting(2).Weight
+            dblWeight = MiraTro.GetUserCategorySetting(2).Weight
             ' N1 rounds to one decimal and adds group separators for the current culture, so
             ' 1234.56 shows as "1,234.6" in en-US.
-            txtCategoryWeightingFactorFlooding.Text = dblA.ToString("N1")
+            txtCategoryWeightingFactorFlooding.Text = dblWeight.ToString("N1")
 
-            dblA = MiraTro.GetUserCategorySetting(4).Weight
-            txtCategoryWeightingFactorWaterQuality.Text = dblA.ToString("N1")
+            dblWeight = MiraTro.GetUserCategorySetting(4).Weight
+            txtCategoryWeightingFactorWaterQuality.Text = dblWeight.ToString("N1")
 
-            dblA = MiraTro.GetUserCategorySetting(3).Weight
-            txtCategoryWeightingFactorWatershedHealth.Text = dblA.ToString("N1")
-            txtCategoryWeightingFactorTotal.Text = dblA.ToString("N1")
+            dblWeight = MiraTro.GetUserCategorySetting(3).Weight
+            txtCategoryWeightingFactorWatershedHealth.Text = dblWeight.ToString("N1")
+            txtCategoryWeightingFactorTotal.Text = dblWeight.ToString("N1")
 
             '---Set the grids---
             For Each objDatagrid In mobjGrids
@@ -270,8 +270,8 @@ Finish:
     Private Function PreProcessData(ByRef aoIWorkspace As ESRI.ArcGIS.Geodatabase.IWorkspace,
                                     ByRef aoIFeatureClassWatershedWorking As ESRI.ArcGIS.Geodatabase.IFeatureClass, ByRef intWatershedWorkingOid As Integer, ByRef strWatershedWorkingOidFieldName As String, ByRef objFcInfoWatershedWorking As clsFeaturePathInfo,
                                     ByRef aoIFeatureClassWatershed As ESRI.ArcGIS.Geodatabase.IFeatureClass, ByVal intFieldOid As Integer,
-                                    ByRef objErrors1 As List(Of clsErrorMsg)) As Boolean
-        Dim GPFieldMap As ESRI.ArcGIS.Geoprocessing.GPFieldMappingClass
+                                    ByRef objAllErrors As List(Of clsErrorMsg)) As Boolean
+        Dim objFieldMapping As ESRI.ArcGIS.Geoprocessing.GPFieldMappingClass
         Dim blnSuccess As Boolean
         Dim blnRasterFound As Boolean
         Dim dblW As Double
@@ -291,20 +291,20 @@ Finish:
         objIndicator = clsIndicator.GetIndicator(mobjCategories, clsIndicator.Indicators.Category01Other.Type03Population)
         ' A failure here skips 104 and every grid indicator, because all later work sits inside
         ' the Else branch.
-        PreProcessData = PreprocessCalculateWeightedPolygonValue(aoIWorkspace, objFcInfoWatershedWorking, objIndicator.DefaultFeaturePathInfo, objIndicator.Fields(0), 1, clsIndicator.Indicators.Category01Other.Type03Population, objErrors1)
+        PreProcessData = PreprocessCalculateWeightedPolygonValue(aoIWorkspace, objFcInfoWatershedWorking, objIndicator.DefaultFeaturePathInfo, objIndicator.Fields(0), 1, clsIndicator.Indicators.Category01Other.Type03Population, objAllErrors)
         If mblnCancel Then GoTo Finish
         If PreProcessData = False Then
-            Call PrependError(objErrors1, 2, "Error processing " & objIndicator.DefaultFeaturePathInfo.FeatureNameNoSuffix)
+            Call PrependError(objAllErrors, 2, "Error processing " & objIndicator.DefaultFeaturePathInfo.FeatureNameNoSuffix)
         Else
             ' Setting Value above Maximum throws ArgumentOutOfRangeException, so every increment
             ' is guarded.
             If pbProgress.Value + 1 <= pbProgress.Maximum Then pbProgress.Value += 1
 
             objIndicator = clsIndicator.GetIndicator(mobjCategories, clsIndicator.Indicators.Category01Other.Type04Streams)
-            PreProcessData = PreprocessCalculateLinearLengthInFeet(aoIWorkspace, objFcInfoWatershedWorking, objIndicator.DefaultFeaturePathInfo, 1, clsIndicator.Indicators.Category01Other.Type04Streams, objErrors1)
+            PreProcessData = PreprocessCalculateLinearLengthInFeet(aoIWorkspace, objFcInfoWatershedWorking, objIndicator.DefaultFeaturePathInfo, 1, clsIndicator.Indicators.Category01Other.Type04Streams, objAllErrors)
             If mblnCancel Then GoTo Finish
             If PreProcessData = False Then
-                Call PrependError(objErrors1, 2, "Error processing " & objIndicator.DefaultFeaturePathInfo.FullPathDefaultWorkspace(aoIWorkspace))
+                Call PrependError(objAllErrors, 2, "Error processing " & objIndicator.DefaultFeaturePathInfo.FullPathDefaultWorkspace(aoIWorkspace))
             Else
                 If pbProgress.Value + 1 <= pbProgress.Maximum Then pbProgress.Value += 1
 
@@ -388,11 +388,11 @@ Finish:
                                          clsIndicator.Indicators.Category04WaterQuality.Type08SiteSpecificWaterQualityIssues
 
                                         '---Determine the field map---
-                                        GPFieldMap = GetSumFieldMapping(aoIWorkspace, objFcInfoWatershedWorking, objInput, objIndicator.Fields(0))
+                                        objFieldMapping = GetSumFieldMapping(aoIWorkspace, objFcInfoWatershedWorking, objInput, objIndicator.Fields(0))
 
                                         blnSuccess = PreprocessPointCountItem(aoIWorkspace, intCategoryId, intIndicatorId,
                                                                               objFcInfoWatershedWorking, objInput, "",
-                                                                              objIndicator.Fields(0), GPFieldMap, objErrors)
+                                                                              objIndicator.Fields(0), objFieldMapping, objErrors)
 
                                     Case clsIndicator.Indicators.Category02Flooding.Type05ErosionPotential
                                         blnSuccess = PreprocessArea(aoIWorkspace, objFcInfoWatershedWorking, objInput, objIndicator.Fields(0) & " = 'Potentially highly erodible land' OR " & objIndicator.Fields(0) & " = 'Highly erodible land'", intCategoryId, intIndicatorId, objErrors)
@@ -431,12 +431,12 @@ Finish:
 
                                 '---Add the error---
                                 If blnSuccess = False Then
-                                    ' The indicator's own errors move into objErrors1 after a
+                                    ' The indicator's own errors move into objAllErrors after a
                                     ' summary line. They are then cleared so the next indicator
                                     ' starts with an empty list.
-                                    Call AddError(objErrors1, 1, objIndicator.IndicatorName & " not processed.")
+                                    Call AddError(objAllErrors, 1, objIndicator.IndicatorName & " not processed.")
                                     For Each objErr In objErrors
-                                        Call objErrors1.Add(objErr)
+                                        Call objAllErrors.Add(objErr)
                                     Next
                                     Call objErrors.Clear()
                                 End If

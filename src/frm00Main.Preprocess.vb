@@ -162,13 +162,13 @@ Partial Public Class frm00Main
         ' Create the input field
         '
         Dim objGPFieldMapInput1 As ESRI.ArcGIS.Geoprocessing.IGPFieldMap
-        Dim objIndex1, objIndex2 As Integer
+        Dim intFieldMapIndex, intInputFieldIndex As Integer
         ' strField must exist in the join dataset, because the input field is taken from the
         ' default field mapping built from it.
-        objIndex1 = objGPFieldMappingClass.FindFieldMap(strField)
-        objGPFieldMapInput1 = objGPFieldMappingClass.GetFieldMap(objIndex1)
-        objIndex2 = objGPFieldMapInput1.FindInputField(objIDETable, strField)
-        objIField = objGPFieldMapInput1.GetField(objIndex2)
+        intFieldMapIndex = objGPFieldMappingClass.FindFieldMap(strField)
+        objGPFieldMapInput1 = objGPFieldMappingClass.GetFieldMap(intFieldMapIndex)
+        intInputFieldIndex = objGPFieldMapInput1.FindInputField(objIDETable, strField)
+        objIField = objGPFieldMapInput1.GetField(intInputFieldIndex)
 
         objGPFieldMap = New GPFieldMapClass
         Call CType(objGPFieldMap, ESRI.ArcGIS.Geoprocessing.IGPFieldMap).AddInputField(objIDETable, objIField, 0, 0)
@@ -256,7 +256,7 @@ Partial Public Class frm00Main
         ' read at once and no feature reference is kept across iterations.
         objFeatureCursor = objFClass.Search(Nothing, True)
 
-        Dim AreaInSquareUnits1 As Double
+        Dim dblAreaInSquareUnits As Double
         objFeature = objFeatureCursor.NextFeature
         Dim objIndicator As clsIndicator
         objIndicator = mobjCategories(intCategoryId).Indicators(intIndicatorId)
@@ -265,15 +265,15 @@ Partial Public Class frm00Main
         Do Until objFeature Is Nothing
 
             intTargetFid = CType(objFeature.Value(intTargetFidOrdinal), Integer)
-            AreaInSquareUnits1 = CType(objFeature.Shape, IArea).Area
+            dblAreaInSquareUnits = CType(objFeature.Shape, IArea).Area
 
             If objIndicator.DataValues.ContainsKey(intTargetFid) Then
                 ' The join layer can cut a target feature into several pieces, and their areas are
                 ' summed. For example, pieces of 120.5 and 79.5 square units give 200 for that
                 ' target id. Units are those of the intersect output's coordinate system.
-                objIndicator.DataValues(intTargetFid) += AreaInSquareUnits1
+                objIndicator.DataValues(intTargetFid) += dblAreaInSquareUnits
             Else
-                objIndicator.DataValues.Add(intTargetFid, AreaInSquareUnits1)
+                objIndicator.DataValues.Add(intTargetFid, dblAreaInSquareUnits)
             End If
 
             objFeature = objFeatureCursor.NextFeature

@@ -40,8 +40,9 @@ Partial Public Class frm00Main
 		Dim blnReturn As Boolean
 		Dim dblLength As Double
 		Dim dblScore As Double
-		Dim lngVaa As Integer
-		Dim lngComid As Integer
+		Dim intGridCodeField As Integer
+		Dim intPieceFid As Integer
+		Dim intWorkingFid As Integer
 		Dim objFcInfoDissolve As clsFeaturePathInfo = Nothing
 		Dim objFcInfoIntersect As clsFeaturePathInfo = Nothing
 		Dim objFcInfoWatershedWorkingIntersect As clsFeaturePathInfo = Nothing
@@ -51,7 +52,7 @@ Partial Public Class frm00Main
 		Dim objFeature As IFeature = Nothing
 		Dim objIndicator As clsIndicator
 
-		Dim dicComid As Dictionary(Of Integer, List(Of MeasureValue))
+		Dim dicWorkingPieces As Dictionary(Of Integer, List(Of MeasureValue))
 
 		WriteLogMsgDetail(True, "PreProcessRiparian")
 		WriteLogMsgDetail(True, "        Watershed Working Layer = " & objFcInfoWatershedWorking.FullPathDefaultWorkspace(aoIWorkspace))
@@ -78,14 +79,14 @@ Partial Public Class frm00Main
 		objFeatureClass = GetFeatureClass(aoIWorkspace, objFcInfoIntersect, objErrors)
 		objFeatureCursor = objFeatureClass.Search(Nothing, True)
 		objFeature = objFeatureCursor.NextFeature()
-        Dim dicFwaToVaa As New Dictionary(Of Integer, Double)
+        Dim dicPolygonScores As New Dictionary(Of Integer, Double)
 		' RasterToPolygon writes each cell value into grid_code; polygons with a null value get no
 		' entry below.
-		lngVaa = objFeatureClass.Fields.FindField("grid_code")
+		intGridCodeField = objFeatureClass.Fields.FindField("grid_code")
 
         Do While Not objFeature Is Nothing
-            If Not objFeature.Value(lngVaa) Is System.DBNull.Value Then
-                dicFwaToVaa.Add(objFeature.OID, CInt(objFeature.Value(lngVaa)))
+            If Not objFeature.Value(intGridCodeField) Is System.DBNull.Value Then
+                dicPolygonScores.Add(objFeature.OID, CInt(objFeature.Value(intGridCodeField)))
             End If
             System.Windows.Forms.Application.DoEvents()
             objFeature = objFeatureCursor.NextFeature()
@@ -111,8 +112,8 @@ Partial Public Class frm00Main
         Do While Not objFeature Is Nothing
 
             ' Value(2) is the FID of the clipped polygon this piece came from; every such FID must
-            ' be in dicFwaToVaa or the lookup throws KeyNotFoundException.
-            dicResults.Add(objFeature.OID, dicFwaToVaa(objFeature.Value(2)))
+            ' be in dicPolygonScores or the lookup throws KeyNotFoundException.
+            dicResults.Add(objFeature.OID, dicPolygonScores(objFeature.Value(2)))
             System.Windows.Forms.Application.DoEvents()
             objFeature = objFeatureCursor.NextFeature()
         Loop
@@ -130,21 +131,21 @@ Partial Public Class frm00Main
         objFeatureClass = GetFeatureClass(aoIWorkspace, objFcInfoWatershedWorkingIntersectTable, objErrors)
         objFeatureCursor = objFeatureClass.Search(Nothing, True)
         objFeature = objFeatureCursor.NextFeature()
-        dicComid = New Dictionary(Of Integer, List(Of MeasureValue))
+        dicWorkingPieces = New Dictionary(Of Integer, List(Of MeasureValue))
 
         Do While Not objFeature Is Nothing
-            ' Here lngVaa holds the FID of the piece in the _3 layer and lngComid the FID of the
-            ' watershed feature, both from the intersect's ONLY_FID columns.
-            lngVaa = objFeature.Value(2)
-            lngComid = objFeature.Value(3)
-            dblScore = dicResults(lngVaa)
+            ' Here intPieceFid holds the FID of the piece in the _3 layer and intWorkingFid the FID
+            ' of the watershed feature, both from the intersect's ONLY_FID columns.
+            intPieceFid = objFeature.Value(2)
+            intWorkingFid = objFeature.Value(3)
+            dblScore = dicResults(intPieceFid)
             dblLength = DirectCast(objFeature.Shape, ICurve).Length
 
-            If Not dicComid.ContainsKey(lngComid) Then
-                dicComid.Add(lngComid, New List(Of MeasureValue))
+            If Not dicWorkingPieces.ContainsKey(intWorkingFid) Then
+                dicWorkingPieces.Add(intWorkingFid, New List(Of MeasureValue))
             End If
 
-            dicComid(lngComid).Add(New MeasureValue(dblLength, dblScore, 0))
+            dicWorkingPieces(intWorkingFid).Add(New MeasureValue(dblLength, dblScore, 0))
 
             System.Windows.Forms.Application.DoEvents()
             objFeature = objFeatureCursor.NextFeature()
@@ -154,19 +155,19 @@ Partial Public Class frm00Main
         ' Length-weighted mean of the scores in each watershed, in the data's own length units.
         ' For pieces of 300 with score 2 and 100 with score 4: 300/400*2 + 100/400*4 = 2.5. If
         ' every piece has zero length, 0/0 gives NaN rather than an exception.
-        For Each lngComid In dicComid.Keys
+        For Each intWorkingFid In dicWorkingPieces.Keys
             Dim dblTotalLength As Double = 0
             Dim dblScoreSum As Double = 0
 
 
-            For Each oMeasureValue In dicComid(lngComid)
+            For Each oMeasureValue In dicWorkingPieces(intWorkingFid)
                 dblTotalLength += oMeasureValue.Measure
             Next
             dblScoreSum = 0
-            For Each oMeasureValue In dicComid(lngComid)
+            For Each oMeasureValue In dicWorkingPieces(intWorkingFid)
                 dblScoreSum += CDbl(oMeasureValue.Measure / dblTotalLength * oMeasureValue.Value1)
             Next
-            objIndicator.DataValues.Add(lngComid, dblScoreSum)
+            objIndicator.DataValues.Add(intWorkingFid, dblScoreSum)
         Next
 
 
@@ -205,7 +206,7 @@ Cleanup:
 		Dim objFeature As IFeature = Nothing
 		Dim objFcIntersect As clsFeaturePathInfo
 		Dim sngDistance As Double
-		Dim lngComidIndex As Integer
+		Dim intWorkingFid As Integer
 		Dim objIndicator As clsIndicator
 		Dim dicIntersectValues As Dictionary(Of Integer, Double)
 
@@ -230,11 +231,11 @@ Cleanup:
         dicIntersectValues = New Dictionary(Of Integer, Double)
 
         Do While Not objFeature Is Nothing
-            lngComidIndex = objFeature.Value(2)
-            If dicIntersectValues.ContainsKey(lngComidIndex) Then
-                dicIntersectValues(lngComidIndex) += DirectCast(objFeature.Shape, ICurve).Length
+            intWorkingFid = objFeature.Value(2)
+            If dicIntersectValues.ContainsKey(intWorkingFid) Then
+                dicIntersectValues(intWorkingFid) += DirectCast(objFeature.Shape, ICurve).Length
             Else
-                dicIntersectValues.Add(lngComidIndex, DirectCast(objFeature.Shape, ICurve).Length)
+                dicIntersectValues.Add(intWorkingFid, DirectCast(objFeature.Shape, ICurve).Length)
             End If
             System.Windows.Forms.Application.DoEvents()
             objFeature = objFeatureCursor.NextFeature()
@@ -244,12 +245,12 @@ Cleanup:
         ' Clearing first means a rerun replaces earlier values.
         objIndicator.DataValues.Clear()
 
-        For Each lngComidIndex In dicIntersectValues.Keys
-            sngDistance = dicIntersectValues(lngComidIndex)
+        For Each intWorkingFid In dicIntersectValues.Keys
+            sngDistance = dicIntersectValues(intWorkingFid)
             ' Conversion happens once per watershed on the summed length, using the intersect
             ' output class, whose units the lengths are in.
             sngDistance = ConvertToFeet(objFeatureClass, sngDistance)
-            objIndicator.DataValues.Add(lngComidIndex, sngDistance)
+            objIndicator.DataValues.Add(intWorkingFid, sngDistance)
         Next
 
         blnReturn = True
@@ -285,8 +286,8 @@ Cleanup:
 		Dim objFeature As IFeature
 		Dim objQueryFilter As IQueryFilter
 		Dim objFcIntersect As clsFeaturePathInfo
-		Dim lngComidIndex As Integer
-		Dim lngOidIndex As Integer
+		Dim intWorkingFid As Integer
+		Dim intTargetFid As Integer
 		Dim objIndicator As clsIndicator
 		Dim objFids As System.Collections.Generic.List(Of Integer)
 		Dim dicIntersectValuesTotal As Dictionary(Of Integer, Double)
@@ -349,20 +350,20 @@ Cleanup:
         Do While Not objFeature Is Nothing
             ' Value(2) is the watershed FID and Value(3) the FID of the target feature the piece
             ' came from.
-            lngComidIndex = objFeature.Value(2)
-            lngOidIndex = objFeature.Value(3)
-            If objFids.Contains(lngOidIndex) Then
-                If dicIntersectValues.ContainsKey(lngComidIndex) Then
-                    dicIntersectValues(lngComidIndex) += DirectCast(objFeature.Shape, ICurve).Length
+            intWorkingFid = objFeature.Value(2)
+            intTargetFid = objFeature.Value(3)
+            If objFids.Contains(intTargetFid) Then
+                If dicIntersectValues.ContainsKey(intWorkingFid) Then
+                    dicIntersectValues(intWorkingFid) += DirectCast(objFeature.Shape, ICurve).Length
                 Else
-                    dicIntersectValues.Add(lngComidIndex, DirectCast(objFeature.Shape, ICurve).Length)
+                    dicIntersectValues.Add(intWorkingFid, DirectCast(objFeature.Shape, ICurve).Length)
                 End If
             End If
             ' Every piece counts toward the total, matching or not.
-            If dicIntersectValuesTotal.ContainsKey(lngComidIndex) Then
-                dicIntersectValuesTotal(lngComidIndex) += DirectCast(objFeature.Shape, ICurve).Length
+            If dicIntersectValuesTotal.ContainsKey(intWorkingFid) Then
+                dicIntersectValuesTotal(intWorkingFid) += DirectCast(objFeature.Shape, ICurve).Length
             Else
-                dicIntersectValuesTotal.Add(lngComidIndex, DirectCast(objFeature.Shape, ICurve).Length)
+                dicIntersectValuesTotal.Add(intWorkingFid, DirectCast(objFeature.Shape, ICurve).Length)
             End If
             System.Windows.Forms.Application.DoEvents()
             objFeature = objFeatureCursor.NextFeature()
@@ -371,11 +372,11 @@ Cleanup:
         objIndicator.DataValues.Clear()
 
         ' For example, 250 matching out of 1000 total gives 0.25.
-        For Each lngComidIndex In dicIntersectValuesTotal.Keys
-            If Not dicIntersectValues.ContainsKey(lngComidIndex) Then
-                objIndicator.DataValues.Add(lngComidIndex, 0)
+        For Each intWorkingFid In dicIntersectValuesTotal.Keys
+            If Not dicIntersectValues.ContainsKey(intWorkingFid) Then
+                objIndicator.DataValues.Add(intWorkingFid, 0)
             Else
-                objIndicator.DataValues.Add(lngComidIndex, dicIntersectValues(lngComidIndex) / dicIntersectValuesTotal(lngComidIndex))
+                objIndicator.DataValues.Add(intWorkingFid, dicIntersectValues(intWorkingFid) / dicIntersectValuesTotal(intWorkingFid))
             End If
         Next
 
@@ -409,8 +410,8 @@ Cleanup:
 		Dim sngLength As Double
 		Dim sngValue1 As Double
 		Dim sngValue2 As Double
-		Dim lngStreamcat As Integer
-		Dim lngComid As Integer
+		Dim intWorkingFid As Integer
+		Dim intTargetFid As Integer
 		Dim objIndicator As clsIndicator
 		Dim intField1Index As Integer
 		Dim intField2Index As Integer
@@ -467,25 +468,25 @@ Cleanup:
 		dicResults = New Dictionary(Of Integer, MeasureValue)
 
 		Do While Not objFeature Is Nothing
-			' lngStreamcat holds the watershed FID and lngComid the target feature FID, from the
+			' intWorkingFid holds the watershed FID and intTargetFid the target feature FID, from the
 			' ONLY_FID columns.
-			lngStreamcat = objFeature.Value(2)
-			lngComid = objFeature.Value(3)
+			intWorkingFid = objFeature.Value(2)
+			intTargetFid = objFeature.Value(3)
 			sngLength = DirectCast(objFeature.Shape, ICurve).Length
-            If dicTarget.ContainsKey(lngComid) Then
-                oMeasureValue = dicTarget(lngComid)
+            If dicTarget.ContainsKey(intTargetFid) Then
+                oMeasureValue = dicTarget(intTargetFid)
                 ' Example: a 1000-long feature with Value1 50 and a 200-long piece here adds
                 ' 200/1000*50 = 10. A zero-length target feature gives NaN or Infinity here.
                 sngValue1 = sngLength / oMeasureValue.Measure * oMeasureValue.Value1
                 sngValue2 = sngLength / oMeasureValue.Measure * oMeasureValue.Value2
-                If dicResults.ContainsKey(lngStreamcat) Then
+                If dicResults.ContainsKey(intWorkingFid) Then
                     ' Updating through the dictionary indexer works only because MeasureValue is a
                     ' class; as a Structure these lines would not compile.
-                    dicResults(lngStreamcat).Value1 += sngValue1
-                    dicResults(lngStreamcat).Value2 += sngValue2
+                    dicResults(intWorkingFid).Value1 += sngValue1
+                    dicResults(intWorkingFid).Value2 += sngValue2
                 Else
                     ' Measure stays 0; only the two apportioned values are summed.
-                    dicResults.Add(lngStreamcat, New MeasureValue(0, sngValue1, sngValue2))
+                    dicResults.Add(intWorkingFid, New MeasureValue(0, sngValue1, sngValue2))
                 End If
             End If
             System.Windows.Forms.Application.DoEvents()
@@ -493,10 +494,10 @@ Cleanup:
 		Loop
         objIndicator = mobjCategories(intCategoryId).Indicators(intIndicatorId)
         objIndicator.DataValues.Clear()
-        For Each lngStreamcat In dicResults.Keys
+        For Each intWorkingFid In dicResults.Keys
             ' For Value1 10 and Value2 30 this gives 0.25; if both are 0 the result is NaN.
-            sngValue1 = dicResults(lngStreamcat).Value1 / (dicResults(lngStreamcat).Value1 + dicResults(lngStreamcat).Value2)
-            objIndicator.DataValues.Add(lngStreamcat, sngValue1)
+            sngValue1 = dicResults(intWorkingFid).Value1 / (dicResults(intWorkingFid).Value1 + dicResults(intWorkingFid).Value2)
+            objIndicator.DataValues.Add(intWorkingFid, sngValue1)
         Next
 
 

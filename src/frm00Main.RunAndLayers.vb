@@ -33,8 +33,8 @@ Partial Public Class frm00Main
         Dim dtTimeEnd As DateTime
         Dim objIndicator As clsIndicator
         Dim dblCalculatedValue As Double
-        Dim dblWetlandAcres As Double
-        Dim dblTotalHabitatAcres As Double
+        Dim dblStreamLength As Double
+        Dim dblTmdlLength As Double
 
 
         dtTimeStart = System.DateTime.Now
@@ -128,11 +128,11 @@ Partial Public Class frm00Main
             Case clsIndicator.Indicators.Category04WaterQuality.Type05PercentofStreamMileswithTMDL
                 'Percent Armoring along the Shoreline
                 dblCalculatedValue = 0
-                dblTotalHabitatAcres = objIndicator.GetDataValue(intWatershedWorkingOid)
-                dblWetlandAcres = mobjCategories(1).Indicators(clsIndicator.Indicators.Category01Other.Type04Streams) _
+                dblTmdlLength = objIndicator.GetDataValue(intWatershedWorkingOid)
+                dblStreamLength = mobjCategories(1).Indicators(clsIndicator.Indicators.Category01Other.Type04Streams) _
                                    .GetDataValue(intWatershedWorkingOid)
-                If (dblWetlandAcres <> 0) Then
-                    dblCalculatedValue = (dblTotalHabitatAcres / dblWetlandAcres) * 100
+                If (dblStreamLength <> 0) Then
+                    dblCalculatedValue = (dblTmdlLength / dblStreamLength) * 100
                 End If
             Case clsIndicator.Indicators.Category04WaterQuality.Type06LegacyDamsPerSquareMile
                 'Density of Water Control Structures
@@ -279,8 +279,8 @@ Partial Public Class frm00Main
         End If
     End Sub
     Private Sub SettingsSave()
-        Dim intWatershedOid As Integer
-        Dim intIndicatorOid As Integer
+        Dim intStatus As Integer
+        Dim intIndicatorId As Integer
         Dim dblValue As Double
         Dim strIndicatorTableName As String
         Dim dataGrid As DataGridView
@@ -325,13 +325,13 @@ Partial Public Class frm00Main
                 ' column 1 the indicator and column 3 the weighting.
                 If DatagridCellHasData(dataGrid, intRow, DatagridColumns.Col05Layer) Then
                     intCategoryId = CInt(dataGrid.Item(DatagridColumns.Col00CategoryId, intRow).Value)
-                    intIndicatorOid = CInt(dataGrid.Item(DatagridColumns.Col01IndicatorId, intRow).Value)
+                    intIndicatorId = CInt(dataGrid.Item(DatagridColumns.Col01IndicatorId, intRow).Value)
                     dblValue = CDbl(dataGrid.Item(DatagridColumns.Col03Weight, intRow).Value)
 
                     strIndicatorTableName = dataGrid.Item(DatagridColumns.Col05Layer, intRow).Value.ToString()
 
                     'save
-                    MiraTro.SetUserIndicatorSetting(intCategoryId, intIndicatorOid, dblValue, New clsFeaturePathInfo(strIndicatorTableName), intWatershedOid)
+                    MiraTro.SetUserIndicatorSetting(intCategoryId, intIndicatorId, dblValue, New clsFeaturePathInfo(strIndicatorTableName), intStatus)
                 End If
             Next
         Next

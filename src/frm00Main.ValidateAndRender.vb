@@ -177,10 +177,10 @@ Partial Public Class frm00Main
 
         ' Every message gets black regular text, whatever its level. The dialog is modal, so the
         ' caller waits until it closes.
-        For Each objErrror As clsErrorMsg In objErrors
+        For Each objError As clsErrorMsg In objErrors
             objResults.RichTextBox1.SelectionColor = Color.Black
             objResults.RichTextBox1.SelectionFont = New Font(objResults.RichTextBox1.Font, FontStyle.Regular)
-            objResults.RichTextBox1.AppendText(objErrror.Message & vbCrLf)
+            objResults.RichTextBox1.AppendText(objError.Message & vbCrLf)
         Next
 
         objResults.ShowDialog()
@@ -220,8 +220,8 @@ Partial Public Class frm00Main
         Dim intNumBreaks As Integer
         Dim intColorFrom As Integer
         Dim intColorTo As Integer
-        Dim objColor1 As RgbColorClass
-        Dim objColor2 As RgbColorClass
+        Dim objColorFrom As RgbColorClass
+        Dim objColorTo As RgbColorClass
         Dim objColorRampAlgo As IAlgorithmicColorRamp
         Dim objFeatureClass As IFeatureClass
         Dim objFeatureLayer As IFeatureLayer
@@ -270,14 +270,14 @@ Partial Public Class frm00Main
 
         dblBreakValues = objClassifyGEN.ClassBreaks
 
-        objColor1 = New RgbColor
-        objColor2 = New RgbColor
+        objColorFrom = New RgbColor
+        objColorTo = New RgbColor
         objColorRampAlgo = New AlgorithmicColorRamp
 
-        objColor1.RGB = intColorFrom
-        objColor2.RGB = intColorTo
-        objColorRampAlgo.FromColor = objColor1
-        objColorRampAlgo.ToColor = objColor2
+        objColorFrom.RGB = intColorFrom
+        objColorTo.RGB = intColorTo
+        objColorRampAlgo.FromColor = objColorFrom
+        objColorRampAlgo.ToColor = objColorTo
         ' The HSV ramp runs from green for the lowest class to red for the highest.
         objColorRampAlgo.Algorithm = esriColorRampAlgorithm.esriHSVAlgorithm
         ' The ramp size equals the class count, so Color(i) exists for every i in 0 to 4 used in
@@ -449,7 +449,7 @@ Partial Public Class frm00Main
     End Function
     Private Function ValidateGeodatabase(ByRef aoIWorkspace As IWorkspace) As Boolean
         Dim objErrors As Generic.List(Of clsErrorMsg)
-        Dim strSQL As String
+        Dim strTableName As String
 
         ' The wait cursor is reset below only after any error dialog closes.
         Cursor.Current = Cursors.WaitCursor
@@ -462,24 +462,24 @@ Partial Public Class frm00Main
             objErrors.Add(New clsErrorMsg(1, "One or more files in the geodatabase are set to read-only and must be changed to read-write prior to continuing."))
         Else
 
-            ' strSQL holds the table name, which is matched against table aliases.
-            strSQL = "AnalysisFeatureClass"
-            ValidateTable(aoIWorkspace, objErrors, New clsFeaturePathInfo(aoIWorkspace.PathName, strSQL), New FieldDef() {New FieldDef("FeatureClass", esriFieldType.esriFieldTypeString)})
+            ' Each table name is matched against table aliases.
+            strTableName = "AnalysisFeatureClass"
+            ValidateTable(aoIWorkspace, objErrors, New clsFeaturePathInfo(aoIWorkspace.PathName, strTableName), New FieldDef() {New FieldDef("FeatureClass", esriFieldType.esriFieldTypeString)})
 
-            strSQL = "CategoryWeighting"
-            ValidateTable(aoIWorkspace, objErrors, New clsFeaturePathInfo(aoIWorkspace.PathName, strSQL), New FieldDef() {New FieldDef("WeightingId", esriFieldType.esriFieldTypeInteger), New FieldDef("WeightingValue", esriFieldType.esriFieldTypeDouble)})
+            strTableName = "CategoryWeighting"
+            ValidateTable(aoIWorkspace, objErrors, New clsFeaturePathInfo(aoIWorkspace.PathName, strTableName), New FieldDef() {New FieldDef("WeightingId", esriFieldType.esriFieldTypeInteger), New FieldDef("WeightingValue", esriFieldType.esriFieldTypeDouble)})
 
-            strSQL = "DefaultFeatureClassGeneral"
-            ValidateTable(aoIWorkspace, objErrors, New clsFeaturePathInfo(aoIWorkspace.PathName, strSQL), New FieldDef() {New FieldDef("GeneralDataId", esriFieldType.esriFieldTypeInteger), New FieldDef("FeatureClass", esriFieldType.esriFieldTypeString)})
+            strTableName = "DefaultFeatureClassGeneral"
+            ValidateTable(aoIWorkspace, objErrors, New clsFeaturePathInfo(aoIWorkspace.PathName, strTableName), New FieldDef() {New FieldDef("GeneralDataId", esriFieldType.esriFieldTypeInteger), New FieldDef("FeatureClass", esriFieldType.esriFieldTypeString)})
 
-            strSQL = "DefaultFeatureClassIndicator"
-            ValidateTable(aoIWorkspace, objErrors, New clsFeaturePathInfo(aoIWorkspace.PathName, strSQL), New FieldDef() {New FieldDef("IndicatorId", esriFieldType.esriFieldTypeInteger), New FieldDef("FeatureClass", esriFieldType.esriFieldTypeString)})
+            strTableName = "DefaultFeatureClassIndicator"
+            ValidateTable(aoIWorkspace, objErrors, New clsFeaturePathInfo(aoIWorkspace.PathName, strTableName), New FieldDef() {New FieldDef("IndicatorId", esriFieldType.esriFieldTypeInteger), New FieldDef("FeatureClass", esriFieldType.esriFieldTypeString)})
 
-            strSQL = "IndicatorWeighting"
-            ValidateTable(aoIWorkspace, objErrors, New clsFeaturePathInfo(aoIWorkspace.PathName, strSQL), New FieldDef() {New FieldDef("IndicatorId", esriFieldType.esriFieldTypeInteger), New FieldDef("WeightingId", esriFieldType.esriFieldTypeInteger), New FieldDef("WeightingValue", esriFieldType.esriFieldTypeDouble)})
+            strTableName = "IndicatorWeighting"
+            ValidateTable(aoIWorkspace, objErrors, New clsFeaturePathInfo(aoIWorkspace.PathName, strTableName), New FieldDef() {New FieldDef("IndicatorId", esriFieldType.esriFieldTypeInteger), New FieldDef("WeightingId", esriFieldType.esriFieldTypeInteger), New FieldDef("WeightingValue", esriFieldType.esriFieldTypeDouble)})
 
-            strSQL = "Normalization"
-            ValidateTable(aoIWorkspace, objErrors, New clsFeaturePathInfo(aoIWorkspace.PathName, strSQL), New FieldDef() {New FieldDef("IndicatorId", esriFieldType.esriFieldTypeInteger), New FieldDef("LowerLimit", esriFieldType.esriFieldTypeDouble), New FieldDef("Score", esriFieldType.esriFieldTypeDouble)})
+            strTableName = "Normalization"
+            ValidateTable(aoIWorkspace, objErrors, New clsFeaturePathInfo(aoIWorkspace.PathName, strTableName), New FieldDef() {New FieldDef("IndicatorId", esriFieldType.esriFieldTypeInteger), New FieldDef("LowerLimit", esriFieldType.esriFieldTypeDouble), New FieldDef("Score", esriFieldType.esriFieldTypeDouble)})
 
             ' Only the domain's presence is checked. Its values are not.
             ValidateDomain(aoIWorkspace, objErrors, "D_Weighting", esriFieldType.esriFieldTypeInteger)
