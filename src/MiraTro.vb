@@ -574,8 +574,7 @@ Public Class MiraTro
     ''' </summary>
     Private Function SettingsToXml() As String
         Dim objIndicatorSetting As clsIndicatorSetting
-        Dim xmlDoc As clsXmlDocumentEx = Nothing
-        xmlDoc = New clsXmlDocumentEx
+        Dim xmlDoc As New clsXmlDocumentEx
 
         xmlDoc.PreserveWhitespace = True
 

@@ -56,7 +56,7 @@ Public Class clsXmlDocumentEx
 
     ' An empty default is passed down, so a missing attribute fails IsNumeric and intValue keeps
     ' the caller's value; the result is True only when the attribute exists.
-    XmlGetAttributeInteger = CBool(XmlGetAttributeString(objXmlElement, strName, strValue, ""))
+    XmlGetAttributeInteger = XmlGetAttributeString(objXmlElement, strName, strValue, "")
 
     ' CInt rounds halves to the nearest even number, so "2.5" gives 2 and "3.5" gives 4, and a
     ' numeric text beyond the Integer range throws OverflowException.
@@ -72,7 +72,7 @@ Public Class clsXmlDocumentEx
 
     Dim strValue As String = ""
 
-    XmlGetAttributeDouble = CBool(XmlGetAttributeString(objXmlElement, strName, strValue, ""))
+    XmlGetAttributeDouble = XmlGetAttributeString(objXmlElement, strName, strValue, "")
 
     ' IsNumeric and CDbl follow the current culture, so whether "1,5" reads as 1.5 depends on the
     ' machine's settings.

@@ -340,9 +340,9 @@ Partial Public Class frm00Main
     If blnFullRelease Then
       ' aoIGPResult is still Nothing here when Execute threw. The raster conversions and zonal
       ' statistics pass True to get this full release.
-      clsGeneral.FinalReleaseComObject(CObj(aoIGPResult)) 'force a full release associated with geoprocessing on occasion
+      clsGeneral.FinalReleaseComObject(aoIGPResult) 'force a full release associated with geoprocessing on occasion
     Else
-      clsGeneral.ReleaseComObject(CObj(aoIGPResult))
+      clsGeneral.ReleaseComObject(aoIGPResult)
     End If
 
     Return blnSuccess
@@ -550,11 +550,11 @@ Partial Public Class frm00Main
       aoCommandItem.Execute()
     End If
 
-    clsGeneral.ReleaseComObject(CObj(aoCursorWatershedWorking))
-    clsGeneral.ReleaseComObject(CObj(aoFeatureWatershedWorking))
-    clsGeneral.ReleaseComObject(CObj(aoCursorWatershedWorking))
-    clsGeneral.ReleaseComObject(CObj(aoFeatureWatershedAnalysis))
-    clsGeneral.ReleaseComObject(CObj(aoFeatureWatershedWorking))
+    clsGeneral.ReleaseComObject(aoCursorWatershedWorking)
+    clsGeneral.ReleaseComObject(aoFeatureWatershedWorking)
+    clsGeneral.ReleaseComObject(aoCursorWatershedWorking)
+    clsGeneral.ReleaseComObject(aoFeatureWatershedAnalysis)
+    clsGeneral.ReleaseComObject(aoFeatureWatershedWorking)
 
     'return number processed
     Return intRow

@@ -711,14 +711,10 @@ CleanUp:
         'arguments: aoIFeatureClass - feature class associated with dblValue
         '           dblValue - value to convert
         'returns: dblValue converted to feet
-        Dim dblReturn As Double
-
         Dim dblConvFactor As Double = GetConversionFactorToFeetFeatureClass(aoIFeatureClass)
         ' The value is divided, so the factor is source units per foot. With a factor of 0.3048, 1
         ' unit becomes about 3.28 feet.
-        dblReturn = dblValue / dblConvFactor
-
-        ConvertToFeet = dblReturn
+        ConvertToFeet = dblValue / dblConvFactor
 
     End Function
 
@@ -728,13 +724,9 @@ CleanUp:
         'arguments: aoIFeatureClass - feature class associated with value to be converted into feet
         'returns: unit value to be multiplied by value associated with passed pFeatureClass such that value is represented in feet
 
-        'dim local variables
-        Dim pSpatRef As ISpatialReference
-
         ' Uses the spatial reference of the shape field, so values must be in the units of the
         ' feature class geometry.
-        pSpatRef = aoIFeatureClass.Fields.Field(aoIFeatureClass.Fields.FindField(aoIFeatureClass.ShapeFieldName)).GeometryDef.SpatialReference
-        GetConversionFactorToFeetFeatureClass = GetConversionFactorToFeetSpatialReference(pSpatRef)
+        GetConversionFactorToFeetFeatureClass = GetConversionFactorToFeetSpatialReference(aoIFeatureClass.Fields.Field(aoIFeatureClass.Fields.FindField(aoIFeatureClass.ShapeFieldName)).GeometryDef.SpatialReference)
 
     End Function
 

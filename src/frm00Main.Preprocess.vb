@@ -171,15 +171,15 @@ Partial Public Class frm00Main
         objIField = objGPFieldMapInput1.GetField(intInputFieldIndex)
 
         objGPFieldMap = New GPFieldMapClass
-        Call CType(objGPFieldMap, ESRI.ArcGIS.Geoprocessing.IGPFieldMap).AddInputField(objIDETable, objIField, 0, 0)
+        Call objGPFieldMap.AddInputField(objIDETable, objIField, 0, 0)
 
         '
         ' Set the output.
         '
-        CType(objGPFieldMap, ESRI.ArcGIS.Geoprocessing.IGPFieldMap).OutputField = CType(objIFieldEdit, ESRI.ArcGIS.Geodatabase.IField)
+        objGPFieldMap.OutputField = CType(objIFieldEdit, ESRI.ArcGIS.Geodatabase.IField)
         ' Sum merge rule: when several join features match one target, their values are added. For
         ' example, three matches of 1.5, 2 and 4 give 7.5.
-        CType(objGPFieldMap, ESRI.ArcGIS.Geoprocessing.IGPFieldMap).MergeRule = esriGPFieldMapMergeRule.esriGPFieldMapMergeRuleSum
+        objGPFieldMap.MergeRule = esriGPFieldMapMergeRule.esriGPFieldMapMergeRuleSum
 
         ' Removing the default maps leaves the summed field as the only field carried from the
         ' join data.

@@ -165,7 +165,7 @@ Partial Public Class frm00Main
             Next
             dblScoreSum = 0
             For Each oMeasureValue In dicWorkingPieces(intWorkingFid)
-                dblScoreSum += CDbl(oMeasureValue.Measure / dblTotalLength * oMeasureValue.Value1)
+                dblScoreSum += oMeasureValue.Measure / dblTotalLength * oMeasureValue.Value1
             Next
             objIndicator.DataValues.Add(intWorkingFid, dblScoreSum)
         Next

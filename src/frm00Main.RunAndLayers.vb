@@ -442,12 +442,12 @@ Partial Public Class frm00Main
 
         ' The cleanup and re-enabling below run whether the dialog or the loading succeeds, fails
         ' or is cancelled.
-        clsGeneral.ReleaseComObject(CObj(objGxDialog))
-        clsGeneral.ReleaseComObject(CObj(objGxDialog))
-        clsGeneral.ReleaseComObject(CObj(objIEnumGxObject))
-        clsGeneral.ReleaseComObject(CObj(objIGxObject))
-        clsGeneral.ReleaseComObject(CObj(objIWorkspaceFactory))
-        clsGeneral.ReleaseComObject(CObj(objIWorkspace))
+        clsGeneral.ReleaseComObject(objGxDialog)
+        clsGeneral.ReleaseComObject(objGxDialog)
+        clsGeneral.ReleaseComObject(objIEnumGxObject)
+        clsGeneral.ReleaseComObject(objIGxObject)
+        clsGeneral.ReleaseComObject(objIWorkspaceFactory)
+        clsGeneral.ReleaseComObject(objIWorkspace)
         EnableForm(True)
         UpdateControlState()
 
@@ -565,9 +565,9 @@ LayersLoaded:
             If objILayer IsNot Nothing Then MiraTro.GetIMxDocument.ActiveView.Extent = objILayer.AreaOfInterest
         End If
         ' These release the workspace and factory that belong to the caller.
-        clsGeneral.ReleaseComObject(CObj(aoIWorkspaceFactory))
-        clsGeneral.ReleaseComObject(CObj(aoIWorkspace))
-        clsGeneral.ReleaseComObject(CObj(objILayer))
+        clsGeneral.ReleaseComObject(aoIWorkspaceFactory)
+        clsGeneral.ReleaseComObject(aoIWorkspace)
+        clsGeneral.ReleaseComObject(objILayer)
         System.Windows.Forms.Cursor.Current = Cursors.Default
     End Sub
 
@@ -683,12 +683,12 @@ LayersLoaded:
         ' The layer's renderer is replaced outright, so any symbology set before this call is
         ' lost. A layer that is not in the map, e.g. one that failed to load, is passed over.
         If objIGeoFeatureLayer IsNot Nothing Then objIGeoFeatureLayer.Renderer = objISimpleRenderer
-        clsGeneral.ReleaseComObject(CObj(objIFeatureLayer))
-        clsGeneral.ReleaseComObject(CObj(objISimpleRenderer))
-        clsGeneral.ReleaseComObject(CObj(objISimpleFillSymbol))
-        clsGeneral.ReleaseComObject(CObj(objILineSymbol))
-        clsGeneral.ReleaseComObject(CObj(objIRgbLineColor))
-        clsGeneral.ReleaseComObject(CObj(objIRgbFillColor))
+        clsGeneral.ReleaseComObject(objIFeatureLayer)
+        clsGeneral.ReleaseComObject(objISimpleRenderer)
+        clsGeneral.ReleaseComObject(objISimpleFillSymbol)
+        clsGeneral.ReleaseComObject(objILineSymbol)
+        clsGeneral.ReleaseComObject(objIRgbLineColor)
+        clsGeneral.ReleaseComObject(objIRgbFillColor)
 
     End Sub
 
@@ -723,10 +723,10 @@ LayersLoaded:
 
         objISimpleRenderer.Symbol = objILineSymbol
         If objIGeoFeatureLayer IsNot Nothing Then objIGeoFeatureLayer.Renderer = objISimpleRenderer
-        clsGeneral.ReleaseComObject(CObj(objIFeatureLayer))
-        clsGeneral.ReleaseComObject(CObj(objISimpleRenderer))
-        clsGeneral.ReleaseComObject(CObj(objILineSymbol))
-        clsGeneral.ReleaseComObject(CObj(objIRgbColor))
+        clsGeneral.ReleaseComObject(objIFeatureLayer)
+        clsGeneral.ReleaseComObject(objISimpleRenderer)
+        clsGeneral.ReleaseComObject(objILineSymbol)
+        clsGeneral.ReleaseComObject(objIRgbColor)
 
     End Sub
     ''' <summary>

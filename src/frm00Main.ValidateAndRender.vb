@@ -186,12 +186,9 @@ Partial Public Class frm00Main
         objResults.ShowDialog()
     End Sub
     Private Sub AddError(ByRef objErrors As Generic.List(Of clsErrorMsg), ByVal intLevel As Integer, ByVal strMessage As String)
-        Dim objError As clsErrorMsg
-
         ' objErrors is ByRef, so a list created here becomes the caller's list.
         If objErrors Is Nothing Then objErrors = New Generic.List(Of clsErrorMsg)
-        objError = New clsErrorMsg(intLevel, strMessage)
-        objErrors.Add(objError)
+        objErrors.Add(New clsErrorMsg(intLevel, strMessage))
     End Sub
     Private Sub PrependError(ByRef objErrors As Generic.List(Of clsErrorMsg), ByRef intLevel As Integer, ByRef strMsg As String)
         Dim objError As clsErrorMsg
@@ -318,7 +315,6 @@ Partial Public Class frm00Main
         Dim oISimpleLineSymbol As ISimpleLineSymbol
         Dim oIColorRamp As IRgbColor
 
-        oIClassBreaksRenderer = New ClassBreaksRenderer
         oIClassBreaksRenderer = New ClassBreaksRenderer
 
         Try

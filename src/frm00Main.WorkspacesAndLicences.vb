@@ -322,9 +322,7 @@ Partial Public Class frm00Main
     Private Function GetRasterPath(ByRef aoIRasterLayer As IRasterLayer) As String
         'formats the path of the raster by Removing "\Band_1" from the filepath.
         Dim intPos As Integer = aoIRasterLayer.FilePath.LastIndexOf("\")
-        Dim strPath As String = aoIRasterLayer.FilePath.Substring(0, intPos)
-
-        Return strPath
+        Return aoIRasterLayer.FilePath.Substring(0, intPos)
 
     End Function
 #End Region
