@@ -4,15 +4,15 @@ Imports ESRI.ArcGIS.Geodatabase
 Imports nsSellanoDst
 
 ''' <summary>
-''' Job 11 (Run the analysis) and the preprocessing and rendering it rests on (issues 5 and 6), on the
-''' sample geodatabase. Expected values are worked out by hand from the sample.
+''' Running the analysis, and the preprocessing and rendering it rests on, on the sample geodatabase.
+''' Expected values are worked out by hand from the sample.
 ''' </summary>
 Public Class AnalysisTests
 
     Private Const Tolerance As Integer = 6
 
     <Fact>
-    Public Sub Job11_RunRefusesWithoutSpatialAnalystLicence()
+    Public Sub RunRefusesWithoutSpatialAnalystLicence()
         Dim strGdb As String = Nothing
         Dim frm As frm00Main = ShowCustomRun(strGdb)
         Dim btnRun As Button = Control(Of Button)(frm, "btnRun")
@@ -30,7 +30,7 @@ Public Class AnalysisTests
     End Sub
 
     <Fact>
-    Public Sub Job11_RunAnalysisScoresStoresLogsAndDrawsTheResults()
+    Public Sub RunAnalysisScoresStoresLogsAndDrawsTheResults()
         Dim strGdb As String = Nothing
         Dim frm As frm00Main = ShowCustomRun(strGdb)
         Dim objDialogs As New List(Of String)
@@ -138,7 +138,7 @@ Public Class AnalysisTests
     End Sub
 
     <Fact>
-    Public Sub Issue5_WorkingFeatureClassAndEveryPreprocessingBranch()
+    Public Sub WorkingFeatureClassAndEveryPreprocessingBranch()
         Dim strGdb As String = Nothing
         Dim frm As frm00Main = ShowCustomRun(strGdb)
         Dim objErrors As Object = Nothing

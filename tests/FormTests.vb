@@ -6,7 +6,8 @@ Imports ESRI.ArcGIS.Geometry
 Imports nsSellanoDst
 
 ''' <summary>
-''' Jobs 4-10 and 12 (job 5 runs the handler of job 4), driven through frm00Main's buttons, lists, text boxes
+''' The main form's work from choosing the geodatabase to closing the form (the load-default-layers
+''' button runs the geodatabase button's handler), driven through frm00Main's buttons, lists, text boxes
 ''' and grids on the stand-in ArcMap, with a copy of the sample geodatabase (see README.md).
 ''' </summary>
 Public Class FormTests
@@ -76,7 +77,7 @@ Public Class FormTests
 #End Region
 
     <Fact>
-    Public Sub Job4_ValidGeodatabaseLoadsWeightingsAreasDefaultsLayersAndSettings()
+    Public Sub ValidGeodatabaseLoadsWeightingsAreasDefaultsLayersAndSettings()
         Dim strGdb As String = Nothing
         Dim frm As frm00Main = ShowFormWithSample(strGdb)
         AssertAnswered()
@@ -132,7 +133,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub Job4_InvalidGeodatabaseListsEveryErrorAndLoadsNothing()
+    Public Sub InvalidGeodatabaseListsEveryErrorAndLoadsNothing()
         Dim frm As frm00Main = ShowForm()
         Dim strGdb As String = SampleCopy()
         File.Delete(Path.Combine(strGdb, "IndicatorWeighting.tsv"))
@@ -168,7 +169,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub Job4_LoadingErrorsAreShown()
+    Public Sub LoadingErrorsAreShown()
         ' A default dataset that the geodatabase lacks: listed, and the rest still loads.
         Dim frm As frm00Main = ShowForm()
         Dim strGdb As String = SampleCopy()
@@ -194,7 +195,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub Job4_ReadOnlyFileRefusesTheGeodatabase()
+    Public Sub ReadOnlyFileRefusesTheGeodatabase()
         Dim frm As frm00Main = ShowForm()
         Dim strGdb As String = SampleCopy()
         File.SetAttributes(Path.Combine(strGdb, "Normalization.tsv"), FileAttributes.ReadOnly)
@@ -212,7 +213,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub Job6_AnalysisAreaPolygonIsListedSelectedAndAddedHiddenOtherGeometryRefused()
+    Public Sub AnalysisAreaPolygonIsListedSelectedAndAddedHiddenOtherGeometryRefused()
         Dim strGdb As String = Nothing
         Dim frm As frm00Main = ShowFormWithSample(strGdb)
         AssertAnswered()
@@ -253,7 +254,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub Job7_ResultsLocationIsSetInsideAGeodatabaseRefusedOutsideAndDefaultsToGdbResults()
+    Public Sub ResultsLocationIsSetInsideAGeodatabaseRefusedOutsideAndDefaultsToGdbResults()
         Dim strFirstGdb As String = Nothing
         Dim frm As frm00Main = ShowFormWithSample(strFirstGdb)
         AssertAnswered()
@@ -287,7 +288,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub Job8_DefaultWeightingsSetCategoryAndIndicatorWeights()
+    Public Sub DefaultWeightingsSetCategoryAndIndicatorWeights()
         Dim frm As frm00Main = ShowFormWithSample()
         AssertAnswered()
         Dim objGrids As DataGridView() = Grids(frm)   ' Flooding, Water Quality, Watershed Health
@@ -315,7 +316,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub Job9_CategoryWeightRefusesBadValuesAndUpdatesTotalBoldStatusAndRun()
+    Public Sub CategoryWeightRefusesBadValuesAndUpdatesTotalBoldStatusAndRun()
         Dim frm As frm00Main = ShowFormWithSample()
         AssertAnswered()
         SelectWeighting(frm, "Custom Weighting")
@@ -351,7 +352,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub Job9_GridWeightRefusesBadValuesAndUpdatesTotalBoldStatusAndRun()
+    Public Sub GridWeightRefusesBadValuesAndUpdatesTotalBoldStatusAndRun()
         Dim frm As frm00Main = ShowFormWithSample()
         AssertAnswered()
         SelectWeighting(frm, "Custom Weighting")
@@ -387,7 +388,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub Job10_FeatureLayerDropDownIsFilteredAndAChoiceStoresThePath()
+    Public Sub FeatureLayerDropDownIsFilteredAndAChoiceStoresThePath()
         Dim strGdb As String = Nothing
         Dim frm As frm00Main = ShowFormWithSampleLayers(strGdb)
 
@@ -409,7 +410,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub Job10_AddLayerButtonPutsTheBrowsedDatasetInTheRowEveryListAndTheMap()
+    Public Sub AddLayerButtonPutsTheBrowsedDatasetInTheRowEveryListAndTheMap()
         Dim strGdb As String = Nothing
         Dim frm As frm00Main = ShowFormWithSample(strGdb)
         AssertAnswered()
@@ -439,7 +440,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub Job12_CloseWhenIdleClosesAndSavesTheSettings()
+    Public Sub CloseWhenIdleClosesAndSavesTheSettings()
         Dim strGdb As String = Nothing
         Dim frm As frm00Main = ShowFormWithSample(strGdb)
         AssertAnswered()
@@ -456,7 +457,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub Job12_CloseWhileRunningAsksAndOnlyYesCancels()
+    Public Sub CloseWhileRunningAsksAndOnlyYesCancels()
         Dim frm As frm00Main = ShowForm()
         CallPrivate(frm, "EnableForm", False)
         Dim btnClose As Button = Control(Of Button)(frm, "btnClose")

@@ -7,8 +7,8 @@ Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Geodatabase
 Imports nsSellanoDst
 
-''' <summary>Jobs 1, 2, 3 and 13: the extension as the host registers, starts and persists it, and the
-''' main form as the host's command opens it.</summary>
+''' <summary>The extension as the host registers, starts and persists it, and the main form as the host's
+''' command opens it.</summary>
 Public Class HostTests
 
     ' The CLSIDs of the ComClass attributes of MiraTro and clsCommandMain.
@@ -20,7 +20,7 @@ Public Class HostTests
     End Function
 
     <Fact>
-    Public Sub Job1_RegisterFunctionsPutTheClsidsInAndOutOfTheCategories()
+    Public Sub RegisterFunctionsPutTheClsidsInAndOutOfTheCategories()
         Dim objHost As ArcMap.ArcMapHost = Host
         Try
             objHost.Unregister()
@@ -38,7 +38,7 @@ Public Class HostTests
     End Sub
 
     <Fact>
-    Public Sub Job2_StartedExtensionWiresDocumentEventsAndAnswersTheExtensionsDialog()
+    Public Sub StartedExtensionWiresDocumentEventsAndAnswersTheExtensionsDialog()
         Dim objExtension As MiraTro = Extension()
         Assert.NotNull(objExtension)
         Assert.Same(Host.Application, MiraTro.AppHandle)
@@ -60,7 +60,7 @@ Public Class HostTests
     End Sub
 
     <Fact>
-    Public Sub Job3_CommandOpensTheFormWithGridsMapLayersAndTheSavedGeodatabase()
+    Public Sub CommandOpensTheFormWithGridsMapLayersAndTheSavedGeodatabase()
         OpenDocument()
         Dim strGdb As String = SampleCopy()
         Dim objWorkspace As IFeatureWorkspace = CType(New FileGDBWorkspaceFactoryClass().OpenFromFile(strGdb, 0), IFeatureWorkspace)
@@ -125,7 +125,7 @@ Public Class HostTests
     End Sub
 
     <Fact>
-    Public Sub Job13_SettingsComeBackWithTheDocumentFileAndCloseWithIt()
+    Public Sub SettingsComeBackWithTheDocumentFileAndCloseWithIt()
         Dim strDoc As String = Path.Combine(NewTempFolder(), "Settings.dstdoc")
         OpenDocument(strDoc)
         Dim frm As New frm00Main

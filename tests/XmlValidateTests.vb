@@ -3,7 +3,7 @@ Imports nsSellanoDst
 Public Class XmlValidateTests
 
     <Fact>
-    Public Sub Job14_ValidateListsSchemaErrorsAndNoneForAValidFile()
+    Public Sub ValidateListsSchemaErrorsAndNoneForAValidFile()
         Dim strFolder As String = TestHelpers.NewTempFolder()
         Dim strXsd As String = Path.Combine(strFolder, "s.xsd")
         File.WriteAllText(strXsd, "<xs:schema xmlns:xs=""http://www.w3.org/2001/XMLSchema"" targetNamespace=""urn:t"" xmlns=""urn:t"" elementFormDefault=""qualified"">" &
