@@ -32,7 +32,7 @@ Partial Public Class frm00Main
         'objects
         Dim lngLayerCount As Integer
         Dim pFLayer As IFeatureLayer
-        Dim pouter As ICompositeLayer
+        Dim pGroupLayer As ICompositeLayer
         Dim pRLayer As IRasterLayer
         Dim dictReturn As New Dictionary(Of String, clsComboLayerItem)
 #End Region
@@ -52,14 +52,14 @@ Partial Public Class frm00Main
                 ElseIf TypeOf map.Layer(lngLayerCount) Is IGroupLayer Then
 
                     'do layer group now
-                    pouter = map.Layer(lngLayerCount)
-                    If pouter.Count > 0 Then
-                        For lngLayerIndex1 As Integer = 0 To pouter.Count - 1
-                            If TypeOf pouter.Layer(lngLayerIndex1) Is IFeatureLayer Then
-                                pFLayer = pouter.Layer(lngLayerIndex1)
+                    pGroupLayer = map.Layer(lngLayerCount)
+                    If pGroupLayer.Count > 0 Then
+                        For lngGroupLayerIndex As Integer = 0 To pGroupLayer.Count - 1
+                            If TypeOf pGroupLayer.Layer(lngGroupLayerIndex) Is IFeatureLayer Then
+                                pFLayer = pGroupLayer.Layer(lngGroupLayerIndex)
                                 GetFeatureLayerInfo(dictReturn, pFLayer)
-                            ElseIf TypeOf pouter.Layer(lngLayerIndex1) Is IRasterLayer Then
-                                pRLayer = pouter.Layer(lngLayerIndex1)
+                            ElseIf TypeOf pGroupLayer.Layer(lngGroupLayerIndex) Is IRasterLayer Then
+                                pRLayer = pGroupLayer.Layer(lngGroupLayerIndex)
                                 GetRasterLayerInfo(dictReturn, pRLayer)
                             End If
                         Next

@@ -321,16 +321,16 @@ Partial Public Class frm00Main
     End Sub
 
     Private Sub CalculateCategoryItemTotal(ByRef grdX As DataGridView)
-        Dim dblValue1 As Double, dblValue2 As Double, dblTotal As Double = 0
+        Dim dblWeight As Double, dblDefaultWeight As Double, dblTotal As Double = 0
         For lngIndex As Integer = 0 To grdX.RowCount - 2
-            dblValue1 = Math.Round(DatagridCellValueDouble(grdX, lngIndex, DatagridColumns.Col03Weight), 1)
-            dblValue2 = Math.Round(DatagridCellValueDouble(grdX, lngIndex, DatagridColumns.Col04DefaultWeight), 1)
+            dblWeight = Math.Round(DatagridCellValueDouble(grdX, lngIndex, DatagridColumns.Col03Weight), 1)
+            dblDefaultWeight = Math.Round(DatagridCellValueDouble(grdX, lngIndex, DatagridColumns.Col04DefaultWeight), 1)
             With grdX.Rows(lngIndex).Cells(DatagridColumns.Col03Weight).Style
                 ' Column 3 holds the current weight and column 4 the loaded default. They are
                 ' compared after rounding to one decimal, so differences below 0.05 stay regular.
-                .Font = New Font(grdX.DefaultCellStyle.Font, CType(IIf(dblValue1 - dblValue2 = 0, FontStyle.Regular, FontStyle.Bold), FontStyle))
+                .Font = New Font(grdX.DefaultCellStyle.Font, CType(IIf(dblWeight - dblDefaultWeight = 0, FontStyle.Regular, FontStyle.Bold), FontStyle))
             End With
-            dblTotal += dblValue1
+            dblTotal += dblWeight
         Next
         ' The last row is the totals row. It sums the rounded weights, so it can differ slightly
         ' from the unrounded sum.
